@@ -1,0 +1,49 @@
+Partial Class frmCWMain
+    Inherits DevComponents.DotNetBar.Office2007RibbonForm
+
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Private WithEvents RibbonMain As DevComponents.DotNetBar.RibbonControl
+    Private WithEvents RibbonPanel1 As DevComponents.DotNetBar.RibbonPanel
+    Private WithEvents RibbonPanel2 As DevComponents.DotNetBar.RibbonPanel
+    Private WithEvents rbTabTools As DevComponents.DotNetBar.RibbonTabItem
+    Private WithEvents rbTabPreview As DevComponents.DotNetBar.RibbonTabItem
+    Private WithEvents btnStart As DevComponents.DotNetBar.Office2007StartButton
+    Private WithEvents ItemContainer1 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents ItemContainer2 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents ItemContainer3 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnOpenMain As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnSaveMain As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnPrint As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer4 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents lblRecentDocuments As DevComponents.DotNetBar.LabelItem
+    Private WithEvents btnMRU1 As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnMRU2 As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnMRU3 As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnMRU4 As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer5 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnOptions As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnExit As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents SuperTooltip1 As DevComponents.DotNetBar.SuperTooltip
+    Private WithEvents rbFilter As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents ItemContainer6 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnComponents As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnNonPlated As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnPlated As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer7 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnTraces As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnPads As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnFilledAreas As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer8 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnOutlines As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnNotes As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents rbShow As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents ItemContainer9 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnShowComponents As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnShowNonPlatedHoles As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnShowPlatedHoles As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer10 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnShowTraces As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnShowPads As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnShowFilledAreas As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer11 As DevComponents.DotNetBar.ItemContainer
+End Class

@@ -1,0 +1,55 @@
+Partial Class frmCWMain
+    Inherits DevComponents.DotNetBar.Office2007RibbonForm
+
+    Private WithEvents btnShowKeepouts As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnShowNotes As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents rbPreview As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents btnOpen As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnSave As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer12 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnZoomExtents As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnZoomWindow As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnZoom As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents ItemContainer13 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnPan As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnTopView As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnBottomView As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents DockContainerItem1 As DevComponents.DotNetBar.DockContainerItem
+    Private WithEvents DockContainerItem2 As DevComponents.DotNetBar.DockContainerItem
+    Private WithEvents DockContainerItem3 As DevComponents.DotNetBar.DockContainerItem
+    Private WithEvents DockContainerItem4 As DevComponents.DotNetBar.DockContainerItem
+    Private WithEvents DotNetBarManager1 As DevComponents.DotNetBar.DotNetBarManager
+    Private WithEvents DockSite4 As DevComponents.DotNetBar.DockSite
+    Private WithEvents DockSite1 As DevComponents.DotNetBar.DockSite
+    Private WithEvents DockSite2 As DevComponents.DotNetBar.DockSite
+    Private WithEvents DockSite3 As DevComponents.DotNetBar.DockSite
+    Private WithEvents DockSite5 As DevComponents.DotNetBar.DockSite
+    Private WithEvents DockSite6 As DevComponents.DotNetBar.DockSite
+    Private WithEvents DockSite7 As DevComponents.DotNetBar.DockSite
+    Private WithEvents DockSite8 As DevComponents.DotNetBar.DockSite
+    Private WithEvents ItemContainerPrint As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents lblPrintMenu As DevComponents.DotNetBar.LabelItem
+    Private WithEvents btnPrintSub As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnPrintPreview As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnShowFiltered As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnPageSetup As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents rbFilterSettings As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents ItemContainer16 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnImportFilters As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnExportFilters As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnHelp As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents rbWindows As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents ItemContainer17 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnHorizontal As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnVertical As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnArrange As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents rbLibrary As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents btnSaveAs As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents rbSolidWorks As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents ItemContainer18 As DevComponents.DotNetBar.ItemContainer
+    Private WithEvents btnToCAD As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnFromCAD As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents btnToBMPart As DevComponents.DotNetBar.ButtonItem
+    Private WithEvents rbCompare As DevComponents.DotNetBar.RibbonBar
+    Private WithEvents btnCompare As DevComponents.DotNetBar.ButtonItem
+End Class

@@ -280,7 +280,8 @@ Public Class clsECADRevisions
 
     ''' <summary>Accepts (marks every instance Accepted, and with applyToData applies the changes to the
     ''' current data) or rejects a revision. An accepted revision becomes Pending with pending, else
-    ''' rvsRebuild when ECAD-owned (the CAD model must follow) or Changed when CAD-owned.</summary>
+    ''' Changed (an ECAD-owned one then waits for the CAD build). A decision on an ECAD revision is still
+    ''' to be answered to ECAD unless markSynchronised.</summary>
     Public Sub AcceptRejectRevision(ByVal index As Integer, ByVal accept As Boolean, ByVal applyToData As Boolean,
                                     ByVal markSynchronised As Boolean, ByVal pending As Boolean, ByVal unused As Boolean)
         Dim r = Revisions(index)
@@ -289,14 +290,17 @@ Public Class clsECADRevisions
                 r.UndoData = objECAD.CopyOf()
                 objECAD.ApplyChanges(r.objECAD)
             End If
-            r.Status = If(pending, clsRevision.RevisionStatus.Pending,
-                       If(r.Owner = clsRevision.RevisionOwner.eECAD, clsRevision.RevisionStatus.rvsRebuild, clsRevision.RevisionStatus.Changed))
+            r.Status = If(pending, clsRevision.RevisionStatus.Pending, clsRevision.RevisionStatus.Changed)
             r.SetInstanceStatus(clsInstance.RevisionStatus.Accepted)
         Else
             r.Status = clsRevision.RevisionStatus.Rejected
             r.SetInstanceStatus(clsInstance.RevisionStatus.Rejected)
         End If
-        If markSynchronised Then r.synchronised = True
+        If markSynchronised Then
+            r.synchronised = True
+        ElseIf r.Owner = clsRevision.RevisionOwner.eECAD Then
+            r.synchronised = False
+        End If
     End Sub
 
     ''' <summary>Returns a revision to undecided; unless keepData, the current data goes back to what it
@@ -311,10 +315,10 @@ Public Class clsECADRevisions
         r.SetRevisionStatus(clsRevision.RevisionStatus.None, True)
     End Sub
 
-    ''' <summary>After a CAD build or update: Pending and rvsRebuild revisions become current.</summary>
+    ''' <summary>After a CAD build or update: Pending revisions and accepted ECAD revisions become current.</summary>
     Public Sub AcceptPendingChanges()
         For Each r In If(Revisions, New clsRevision() {})
-            If r.Status = clsRevision.RevisionStatus.Pending OrElse r.Status = clsRevision.RevisionStatus.rvsRebuild Then r.Status = clsRevision.RevisionStatus.REV_CURRENT
+            If r.Status = clsRevision.RevisionStatus.Pending OrElse (r.Status = clsRevision.RevisionStatus.Changed AndAlso r.Owner = clsRevision.RevisionOwner.eECAD) Then r.Status = clsRevision.RevisionStatus.REV_CURRENT
         Next
     End Sub
 

@@ -239,6 +239,21 @@ Public Class JobsEDMDTests
             Assert.True(frm.OpenECADFile(EcadChange(baseline, "ECAD_Change_1.idx")))
             Assert.Single(frm.MdiChildren)
             Assert.Equal(3, revs.nRevisions)
+
+            ' the user accepts it in the revision tree: the decision is sent back, and the build takes the change
+            Dim tv = Child(frm).ctlUDTTree2.Controls.OfType(Of TreeView)().Single()
+            tv.SelectedNode = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text.StartsWith("Revision 2"))
+            tv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(m) m.Text = "Accept Change").PerformClick()
+            Answer(Press("OK"))
+            ClickItem(frm, "btnSync")
+            Dim response = Assert.Single(written().Where(Function(f) f.Contains("MCAD_Response_")))
+            Assert.Contains("IsAccepted>true<", File.ReadAllText(response))
+            Assert.Equal(2, Directory.GetFiles(mOutbox, "*.eml").Length)
+            Assert.False(DirectCast(Member(frm, "btnSync"), DevComponents.DotNetBar.ButtonItem).Enabled)
+            Assert.True(frm.Build(True))
+            Dim ok As Boolean
+            Assert.Equal(30.0, swCADFunc.clsSWFunc.Instance().ExportAssembly(ok, False).objECAD.Boards(0).Components(0).Instances(0).Xpos, 2)
+            Assert.Equal(clsRevision.RevisionStatus.REV_CURRENT, revs.Revisions(2).Status)
         Finally
             Done(frm)
         End Try

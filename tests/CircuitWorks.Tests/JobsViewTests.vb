@@ -497,7 +497,8 @@ Public Class JobsViewTests
         Assert.False(clsLibrary.Instance.IsComponentInLibrary(New clsComponent With {.Name = "R0805", .PartNumber = "RES 10K"}, False, True, False, False))
     End Sub
 
-    ' F4: a decision in the revision tree changes the board, redraws it (F6, major change) and sets the ribbon.
+    ' F4: a decision in the revision tree changes the board, redraws it (F6, major change) and sets the ribbon;
+    ' an accepted change not built yet makes closing ask.
     <Fact>
     Public Sub AcceptUndoAndRejectAChange()
         Run(Sub(frm, child)
@@ -507,11 +508,13 @@ Public Class JobsViewTests
                 Command(child, "Accept Change", True)
                 Assert.Equal(30.0, r2())
                 Assert.NotEqual(drawn, Shot(child))
-                Assert.False(Btn(frm, "btnComponents").Enabled)      ' the board must be rebuilt first
-                Pick(child, "Revision 1 - c1.idx - accepted, to rebuild", True)
+                Assert.True(Btn(frm, "btnToCAD").Enabled)       ' the accepted change can be built
+                Answer(Press("Cancel"))
+                child.Close()
+                Assert.Equal((0, 1), (PendingAnswers(), frm.MdiChildren.Length))
+                Pick(child, "Revision 1 - c1.idx - accepted", True)
                 Command(child, "Undo Decision", True)
                 Assert.Equal(25.0, r2())
-                Assert.True(Btn(frm, "btnComponents").Enabled)
                 Pick(child, "Revision 1 - c1.idx", True)
                 Command(child, "Reject Change", True)
                 Assert.Equal(clsRevision.RevisionStatus.Rejected, revs.Revisions(1).Status)

@@ -143,12 +143,12 @@ Public Class TreeTests
         AddHandler ctl.DataMajorChange, Sub() log.Add("major")
         Assert.Equal("3RV0.0.0", Pick(tv, revs, "Revision 1 - c1.idx"))
         Menu(tv, "Accept Change").PerformClick()
-        Assert.Equal(RS.rvsRebuild, revs.Revisions(1).Status)
+        Assert.Equal(RS.Changed, revs.Revisions(1).Status)
         Assert.Equal(clsInstance.RevisionStatus.Accepted, revs.Revisions(1).objECAD.Boards(0).Components(0).Instances(0).Status)
         Assert.Equal(50, R2x(revs))
         Assert.Equal({"accepted 3", "major"}, log)
         Assert.NotNull(Find(tv.Nodes, "R2 - moved, accepted"))
-        Assert.Equal("3RV0.0.0", Pick(tv, revs, "Revision 1 - c1.idx - accepted, to rebuild"))
+        Assert.Equal("3RV0.0.0", Pick(tv, revs, "Revision 1 - c1.idx - accepted"))
     End Sub
 
     <Fact>
@@ -166,7 +166,7 @@ Public Class TreeTests
         Assert.Equal(70, R2x(revs))
         Pick(tv, revs, "Revision 1 - c1.idx - rejected")
         Assert.False(Menu(tv, "Undo Decision").Enabled)
-        Pick(tv, revs, "Revision 2 - c2.idx - accepted, to rebuild")
+        Pick(tv, revs, "Revision 2 - c2.idx - accepted")
         Menu(tv, "Undo Decision").PerformClick()
         Assert.Equal(RS.None, revs.Revisions(2).Status)
         Assert.Equal(10, R2x(revs))

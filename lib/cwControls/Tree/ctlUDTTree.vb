@@ -515,12 +515,13 @@ Namespace cwUDTTree
             mnuReport.Available = has AndAlso mRevisionTree
         End Sub
 
-        ' Revisions are decided in order (each applies to the data the earlier ones left), and only the
-        ' latest decision can be undone (its undo data predates every later one).
+        ' ECAD revisions are decided in order (each applies to the data the earlier ones left; a CAD revision
+        ' is in the data from the start), and only the latest decision can be undone (its undo data predates
+        ' every later one).
         Private Function CanDecide(ByVal i As Integer) As Boolean
             If i < 1 OrElse i >= mRevs.nRevisions OrElse mRevs.Revisions(i).Status <> RS.None Then Return False
             For j = 1 To i - 1
-                If mRevs.Revisions(j).Status = RS.None Then Return False
+                If mRevs.Revisions(j).Status = RS.None AndAlso mRevs.Revisions(j).Owner = clsRevision.RevisionOwner.eECAD Then Return False
             Next
             Return True
         End Function

@@ -262,6 +262,7 @@ Partial Public Class frmCWMain
             ' The dialog result is not checked, so the library is set up again after every close
             ' of the dialog, including Cancel.
             objDatabase.SetupCWLibrary("", True)
+            ResetEDMDMessaging()
 
             'update components with current properties
             If Not (objRevisions Is Nothing) Then

@@ -43,7 +43,8 @@ Namespace EDMD
                 If id IsNot Nothing Then mIds(id) = el
             Next
             Dim board = Kids(body, "Item").FirstOrDefault(Function(i) Geo(i) = "BOARD_OUTLINE")
-            boardInfo.boardName = If(board Is Nothing, "", Txt(board, "Name"))
+            ' a change message holds no board item: the board folder it lies in names the board
+            boardInfo.boardName = If(board Is Nothing, Path.GetFileName(Path.GetDirectoryName(Path.GetFullPath(fileName))), Txt(board, "Name"))
             Dim pi = Kid(root, "ProcessInstruction")
             If pi Is Nothing OrElse Not Kind(pi).EndsWith("SendChanges") Then Return
             mChanges = NewChanges()

@@ -310,19 +310,29 @@ Public Class JobsEDMDTests
         End Try
     End Sub
 
+    ' J6, with EDMD turned on in the options of the running program: messaging starts then.
     <Fact>
     Public Sub NewMessageForAnOpenBoardAsksAndMergesIt()
-        Dim baseline = EcadBaseline()
-        Dim frm As New frmCWMain(False)     ' as the CAD add-in creates it: messaging starts
+        clsOptions.Instance.UseEDMD = False
+        Dim baseline = EcadBaseline(), prompt = ""
+        Dim frm = NewMain()
         Try
-            frm.Show()
             Assert.True(frm.OpenECADFile(baseline))
             Dim revs = Child(frm).objRevisions
-            Answer(Press("Yes"))
+            Answer(Sub(dlg)
+                       DirectCast(OptionEditor(dlg, "Use EDMD"), CheckBox).Checked = True
+                       Press("OK")(dlg)
+                   End Sub)
+            ClickItem(frm, "btnOptions")
+            Answer(Sub(dlg)
+                       prompt = AllControls(dlg).OfType(Of Label)().Single().Text
+                       Press("Yes")(dlg)
+                   End Sub)
             EcadChange(baseline, "ECAD_Change_1.idx")
             WaitFor(Function() revs.nRevisions = 2)
             Assert.Single(frm.MdiChildren)
             Assert.Equal(0, PendingAnswers())
+            Assert.Equal(cwLanguage.clsLanguage.langStr(1358, "PCB1"), prompt)
         Finally
             Done(frm)
         End Try

@@ -23,7 +23,7 @@ Public Class frmEDMDReport
             Dim row As ListViewItem = lvReport.Items.Add(langStr(3005) & " " & i)
             row.SubItems.Add(System.IO.Path.GetFileName(rev.ECADFilePath))
             row.SubItems.Add(Trim(rev.EDMDChangedBy & " " & If(rev.EDMDChangedDate = Nothing, "", rev.EDMDChangedDate.ToString())))
-            row.SubItems.Add(If(rev.Status = clsRevision.RevisionStatus.None, "", rev.Status.ToString()))
+            row.SubItems.Add(If(rev.Status = clsRevision.RevisionStatus.None, "", langStr(If(rev.Status = clsRevision.RevisionStatus.Rejected, 3009, 3008))))
             row.Font = New Font(lvReport.Font, FontStyle.Bold)
             Dim instances() As clsInstance = rev.objECAD.Boards(0).GetAllInstances()
             If instances Is Nothing Then Continue For

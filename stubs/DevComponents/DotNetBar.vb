@@ -508,20 +508,28 @@ Namespace DevComponents.DotNetBar
         ' Mono raises no MdiChildActivate when closing a child activates the next one, nor when a click
         ' activates another child (Windows does), so the main window would keep working on the old
         ' child: raise it once the child is gone, and when a child other than the last one activates.
+        ' Mono takes a child out before its FormClosed, so a child maximised as it closes leaves its
+        ' successor normal: maximise that one once the child is gone, as Windows does.
         Private mLastActive As Form
         Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
             MyBase.OnControlAdded(e)
             If TypeOf e.Control Is MdiClient Then
-                AddHandler e.Control.ControlRemoved, Sub() If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf ChildGone))
-                AddHandler e.Control.ControlAdded, Sub(o, a) If TypeOf a.Control Is Form Then AddHandler DirectCast(a.Control, Form).Activated, AddressOf ChildActivated
+                AddHandler e.Control.ControlRemoved, Sub(o, a) If IsHandleCreated Then BeginInvoke(New Action(Of Form)(AddressOf ChildGone), a.Control)
+                AddHandler e.Control.ControlAdded, Sub(o, a) If TypeOf a.Control Is Form Then AddHandler DirectCast(a.Control, Form).Activated, AddressOf ChildActivated : AddHandler DirectCast(a.Control, Form).FormClosing, AddressOf ChildClosing
             End If
         End Sub
-        Private Sub ChildGone()
-            If Not IsDisposed Then OnMdiChildActivate(EventArgs.Empty)
+        Private Sub ChildGone(gone As Form)
+            If IsDisposed Then Return
+            If gone.WindowState = FormWindowState.Maximized AndAlso ActiveMdiChild IsNot Nothing Then ActiveMdiChild.WindowState = FormWindowState.Maximized
+            OnMdiChildActivate(EventArgs.Empty)
         End Sub
         ' Deferred, so that a child closing meanwhile is done with its own closing events first.
         Private Sub ChildActivated(sender As Object, e As EventArgs)
             If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub() If Not IsDisposed AndAlso sender IsNot mLastActive AndAlso sender Is ActiveMdiChild Then OnMdiChildActivate(EventArgs.Empty)))
+        End Sub
+        ' A click on the close box of another child activates it first (Windows does), so the main window hears its close.
+        Private Sub ChildClosing(sender As Object, e As FormClosingEventArgs)
+            If sender IsNot mLastActive AndAlso e.CloseReason <> CloseReason.MdiFormClosing Then DirectCast(sender, Form).Activate() : OnMdiChildActivate(EventArgs.Empty)
         End Sub
         Protected Overrides Sub OnMdiChildActivate(e As EventArgs)
             mLastActive = ActiveMdiChild

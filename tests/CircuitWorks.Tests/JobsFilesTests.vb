@@ -290,15 +290,20 @@ Public Class JobsFilesTests
             w.Close()
             Application.DoEvents()
             Assert.Equal(2, frm.MdiChildren.Length)
+            frm.MdiChildren.First(Function(c) c IsNot w).Activate() ' the changed board's window is the inactive one now
+            Application.DoEvents()
             Answer(Say("No"))
             w.Close()
             Application.DoEvents()
             Assert.Single(frm.MdiChildren)
             Assert.Contains("save the changes to other.emn", Said.Single())
+            Assert.Equal(FormWindowState.Maximized, Child(frm).WindowState)
+            Assert.False(Member(frm, "btnCompare").Enabled)    ' one board left to compare
+            ClickItem(frm, "btnProperties")
             Child(frm).Close()                                 ' unchanged: no question
             Application.DoEvents()
             Assert.Empty(frm.MdiChildren)
-            Assert.False(Member(frm, "btnSave").Enabled)       ' nothing left to save
+            Assert.False(Member(frm, "btnSave").Enabled Or Member(frm, "barProperties").Visible) ' nothing left to save or show
         End Sub)
     End Sub
 

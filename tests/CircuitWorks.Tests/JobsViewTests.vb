@@ -108,9 +108,21 @@ Public Class JobsViewTests
         Application.DoEvents()
     End Sub
 
-    ' A command of the tree's context menu.
+    ' A command of the tree's context menu (one the menu offers).
     Private Shared Sub Command(ByVal child As frmCWChild, ByVal text As String, Optional ByVal lower As Boolean = False)
-        Tree(If(lower, child.ctlUDTTree2, child.ctlUDTTree)).ContextMenuStrip.Items.Cast(Of ToolStripItem).Single(Function(m) m.Text = text).PerformClick()
+        Dim item = Tree(If(lower, child.ctlUDTTree2, child.ctlUDTTree)).ContextMenuStrip.Items.Cast(Of ToolStripItem).Single(Function(m) m.Text = text)
+        Assert.True(item.Available, text)
+        item.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ' A right-click on a node of the board tree: the mouse moves onto it and the context menu opens.
+    Private Shared Sub RightClick(ByVal child As frmCWChild, ByVal text As String)
+        Dim tv = Tree(child.ctlUDTTree), n = Node(child.ctlUDTTree, text)
+        n.EnsureVisible()
+        Dim p As New Point(n.Bounds.X + 5, n.Bounds.Y + n.Bounds.Height \ 2)
+        Cursor.Position = tv.PointToScreen(p)
+        tv.ContextMenuStrip.Show(tv, p)
         Application.DoEvents()
     End Sub
 
@@ -465,7 +477,7 @@ Public Class JobsViewTests
         File.WriteAllText(model, "")
         Try
             Run(Sub(frm, child)
-                    Pick(child, "SOIC8 (PN-U1)")
+                    RightClick(child, "SOIC8 (PN-U1)")
                     Answer(Press("Cancel"))
                     Command(child, "Associate Model...")
                     Assert.False(clsLibrary.Instance.IsComponentInLibrary(found, False, True, False, False))

@@ -492,6 +492,9 @@ Namespace cwUDTTree
 
 #Region "Context menu, revision decisions"
         Private Sub menu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles menu.Opening
+            ' Mono opens the menu before NodeMouseClick: the node under the mouse is selected first, as a right-click does.
+            Dim n = tv.GetNodeAt(tv.PointToClient(Control.MousePosition))
+            If n IsNot Nothing AndAlso Not mSelected.Contains(n) Then tv.SelectedNode = n
             UpdateMenu()
             e.Cancel = Not menu.Items.Cast(Of ToolStripItem).Any(Function(m) m.Available)
         End Sub

@@ -443,9 +443,11 @@ Public Class JobsViewTests
     Public Sub ClosingThePanelHidesIt()
         Run(Sub(frm, child)
                 Pick(child, "R1")
+                Dim scale = CDbl(View(child, "S"))
                 ClickItem(frm, "btnProperties")
                 DirectCast(Part(frm.ctlInstance, "Close"), Button).PerformClick()
                 Assert.False(Pane(frm, "barProperties").Visible)
+                Assert.Equal(scale, CDbl(View(child, "S")), 6)  ' C1-C12: the preview is back at its size and scale
                 Assert.Empty(child.ctlPreview.SelectedInstances)
             End Sub, Function(frm) OpenB1(frm))
     End Sub

@@ -44,6 +44,8 @@ Namespace cwPreviewCtl
 
         Private mRevs As clsECADRevisions, mRev As Integer = 1, mData As clsUDTDEF
         Private ReadOnly mView As New View
+        ' The board size seen (mm) when the scale was last set other than by a resize, and the scale a resize last set.
+        Private mSeenW, mSeenH, mSized As Double
         Private ReadOnly mLayers(HL) As Bitmap
         Private mScreen As Bitmap
         Private ReadOnly mShow() As Boolean = {True, True, True, True, True, True, True, True, True, True}
@@ -203,7 +205,11 @@ Namespace cwPreviewCtl
             Next
             If mScreen IsNot Nothing Then mScreen.Dispose()
             mScreen = New Bitmap(w, h)
-            If mView.W > 1 AndAlso mView.H > 1 Then mView.S *= Math.Min(w / mView.W, h / mView.H) ' what was seen stays in sight
+            If mView.W > 1 AndAlso mView.H > 1 Then
+                ' what was seen when the scale was last set stays in sight at any size, so a resize and its undoing cancel out
+                If mView.S <> mSized Then mSeenW = mView.W / mView.S : mSeenH = mView.H / mView.S
+                mView.S = Math.Min(w / mSeenW, h / mSeenH) : mSized = mView.S
+            End If
             mView.W = w : mView.H = h
         End Sub
 

@@ -420,6 +420,11 @@ Public Class JobsViewTests
                 Pick(child, "SOIC8 (PN-U1)")
                 Assert.True(frm.ctlComponent.Visible And Not frm.ctlFileInfo.Visible)
                 Assert.Equal("SOIC8", Part(frm.ctlComponent, "Name").Text)
+                Pick(child, "Hole 1")
+                Assert.True(frm.ctlHole.Visible)
+                Pick(child, "Components (2)")                  ' a branch: the panel shows the list's first row
+                Assert.True(frm.ctlComponent.Visible And Not frm.ctlHole.Visible)
+                Assert.Equal("R0805", Part(frm.ctlComponent, "Name").Text)
             End Sub)
     End Sub
 

@@ -359,6 +359,9 @@ Namespace cwPropertiesCtl
                 Next
             Next
             RefreshCurrentView()
+            ' RefreshCurrentView keeps the old row without a word: a new list picks its first row, and the panel follows it.
+            lst.SelectedIndex = -1
+            If rows.Count > 0 Then lst.SelectedIndex = 0
         End Sub
 
         ''' <summary>Reads the row captions again from the data, keeping the chosen row.</summary>

@@ -375,7 +375,7 @@ Partial Public Class frmCWMain
         Dim objRules As clsRules = OpenFilterRulesFile(sErrorMessage, blnOK, blnCanceled)
         ' On success the rules are stored in the child form, applied to the board data and then
         ' shown.
-        If blnOK Then
+        If blnOK And Not blnCanceled Then
             objChildForm.SetobjRules(objRules)
             LoadFilterData(objRevisions.objECAD, objRules)
             objChildForm.DisplayData(False)

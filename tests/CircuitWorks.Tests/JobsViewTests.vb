@@ -360,6 +360,10 @@ Public Class JobsViewTests
                 Assert.Equal(1, PendingAnswers())
             End Sub)
         Run(Sub(frm, child)
+                Dim rules = child.GetobjRules
+                Answer(ChooseFile(file), Press("Cancel"))      ' Cancel in the preview: the board keeps its rules
+                ClickItem(frm, "btnImportFilters")
+                Assert.Same(rules, child.GetobjRules)
                 Answer(ChooseFile(file), Press("Apply"))
                 ClickItem(frm, "btnImportFilters")
                 Assert.Equal(0, PendingAnswers())

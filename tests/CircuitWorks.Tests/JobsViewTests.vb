@@ -108,9 +108,21 @@ Public Class JobsViewTests
         Application.DoEvents()
     End Sub
 
-    ' A command of the tree's context menu.
+    ' A command of the tree's context menu (one the menu offers).
     Private Shared Sub Command(ByVal child As frmCWChild, ByVal text As String, Optional ByVal lower As Boolean = False)
-        Tree(If(lower, child.ctlUDTTree2, child.ctlUDTTree)).ContextMenuStrip.Items.Cast(Of ToolStripItem).Single(Function(m) m.Text = text).PerformClick()
+        Dim item = Tree(If(lower, child.ctlUDTTree2, child.ctlUDTTree)).ContextMenuStrip.Items.Cast(Of ToolStripItem).Single(Function(m) m.Text = text)
+        Assert.True(item.Available, text)
+        item.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ' A right-click on a node of the board tree: the mouse moves onto it and the context menu opens.
+    Private Shared Sub RightClick(ByVal child As frmCWChild, ByVal text As String)
+        Dim tv = Tree(child.ctlUDTTree), n = Node(child.ctlUDTTree, text)
+        n.EnsureVisible()
+        Dim p As New Point(n.Bounds.X + 5, n.Bounds.Y + n.Bounds.Height \ 2)
+        Cursor.Position = tv.PointToScreen(p)
+        tv.ContextMenuStrip.Show(tv, p)
         Application.DoEvents()
     End Sub
 
@@ -348,6 +360,10 @@ Public Class JobsViewTests
                 Assert.Equal(1, PendingAnswers())
             End Sub)
         Run(Sub(frm, child)
+                Dim rules = child.GetobjRules
+                Answer(ChooseFile(file), Press("Cancel"))      ' Cancel in the preview: the board keeps its rules
+                ClickItem(frm, "btnImportFilters")
+                Assert.Same(rules, child.GetobjRules)
                 Answer(ChooseFile(file), Press("Apply"))
                 ClickItem(frm, "btnImportFilters")
                 Assert.Equal(0, PendingAnswers())
@@ -408,6 +424,11 @@ Public Class JobsViewTests
                 Pick(child, "SOIC8 (PN-U1)")
                 Assert.True(frm.ctlComponent.Visible And Not frm.ctlFileInfo.Visible)
                 Assert.Equal("SOIC8", Part(frm.ctlComponent, "Name").Text)
+                Pick(child, "Hole 1")
+                Assert.True(frm.ctlHole.Visible)
+                Pick(child, "Components (2)")                  ' a branch: the panel shows the list's first row
+                Assert.True(frm.ctlComponent.Visible And Not frm.ctlHole.Visible)
+                Assert.Equal("R0805", Part(frm.ctlComponent, "Name").Text)
             End Sub)
     End Sub
 
@@ -431,9 +452,11 @@ Public Class JobsViewTests
     Public Sub ClosingThePanelHidesIt()
         Run(Sub(frm, child)
                 Pick(child, "R1")
+                Dim scale = CDbl(View(child, "S"))
                 ClickItem(frm, "btnProperties")
                 DirectCast(Part(frm.ctlInstance, "Close"), Button).PerformClick()
                 Assert.False(Pane(frm, "barProperties").Visible)
+                Assert.Equal(scale, CDbl(View(child, "S")), 6)  ' C1-C12: the preview is back at its size and scale
                 Assert.Empty(child.ctlPreview.SelectedInstances)
             End Sub, Function(frm) OpenB1(frm))
     End Sub
@@ -465,7 +488,7 @@ Public Class JobsViewTests
         File.WriteAllText(model, "")
         Try
             Run(Sub(frm, child)
-                    Pick(child, "SOIC8 (PN-U1)")
+                    RightClick(child, "SOIC8 (PN-U1)")
                     Answer(Press("Cancel"))
                     Command(child, "Associate Model...")
                     Assert.False(clsLibrary.Instance.IsComponentInLibrary(found, False, True, False, False))

@@ -230,7 +230,7 @@ Public Class clsComponent
     Inherits clsBaseComponent
     Public CADConfig As String = ""
     Public HasCWX As Boolean
-    ''' <summary>The footprint pads, positions relative to the component origin.</summary>
+    ''' <summary>The footprint pads, positions and outlines relative to the component origin (the CAD build draws them with no offset).</summary>
     Public Pins() As clsPad
 
     Public ReadOnly Property nPins As Integer

@@ -50,16 +50,16 @@ Namespace cwPADSUDT
             Return revs
         End Function
 
-        ''' <summary>Copies the loops of src into dst, mirrored in X (arcs turn the other way) and then rotated.</summary>
+        ''' <summary>Copies the loops of src into dst, mirrored in X (arcs turn the other way), rotated and then moved by (dx, dy).</summary>
         Friend Shared Sub CopyShape(src As clsBaseGeometry, dst As clsBaseGeometry, deg As Double, mirror As Boolean,
-                                     Optional depth As Double = -1)
+                                     Optional depth As Double = -1, Optional dx As Double = 0, Optional dy As Double = 0)
             Dim c = Math.Cos(deg * Math.PI / 180), s = Math.Sin(deg * Math.PI / 180)
             For i = 0 To src.nExtrusions - 1
                 Dim e = src.Extrusions(i)
                 Dim n = dst.AddExtrusion(e.ExtrudeType, If(depth < 0, e.Depth, depth))
                 For Each p In e.Points
                     Dim x = If(mirror, -p.X, p.X)
-                    n.AddPoint(x * c - p.Y * s, x * s + p.Y * c, If(mirror AndAlso p.Angle <> 360, -p.Angle, p.Angle))
+                    n.AddPoint(x * c - p.Y * s + dx, x * s + p.Y * c + dy, If(mirror AndAlso p.Angle <> 360, -p.Angle, p.Angle))
                 Next
             Next
         End Sub
@@ -410,7 +410,8 @@ Namespace cwPADSUDT
             i.Xpos = x : i.Ypos = y : i.Rotation = ori : i.OnTop = Not bottom : i.PartNumber = c.PartNumber
         End Sub
 
-        ''' <summary>A pin of a decal as a pad at its terminal; Layer is the copper level until Finish.</summary>
+        ''' <summary>A pin of a decal as a pad at its terminal, its outline in the decal's coordinates; Layer is the
+        ''' copper level until Finish.</summary>
         Private Function NewPad(pd As PinDef) As clsPad
             Dim d = pd.Pad
             Dim p As New clsPad With {.Name = pd.Name, .Xpos = pd.X, .Ypos = pd.Y, .PadType = d.Shape, .Width = d.Size,
@@ -425,8 +426,8 @@ Namespace cwPADSUDT
             ElseIf h > 0 Then
                 g.AddCircle(d.Off, 0, h)
             End If
-            CopyShape(g, p.Shape, d.Ori, False)
-            If d.Drill > 0 Then p.Shape.AddCircle(0, 0, d.Drill / 2, ET.CUT)
+            CopyShape(g, p.Shape, d.Ori, False, , pd.X, pd.Y)
+            If d.Drill > 0 Then p.Shape.AddCircle(pd.X, pd.Y, d.Drill / 2, ET.CUT)
             If d.Drill > 0 AndAlso Not d.Plated Then p.AddProperty("PLATED", "N")
             If d.Off <> 0 Then p.AddProperty("OFFSET", d.Off.ToString("R", Inv))
             Return p
@@ -526,7 +527,7 @@ Namespace cwPADSUDT
                             .Rotation = (If(inst.OnTop, pin.Rotation, 180 - pin.Rotation) + inst.Rotation) Mod 360, .Layer = pin.Layer}
                         If Not inst.OnTop Then p.Layer = If(pin.Layer = names(1), names(nCu), If(pin.Layer = names(nCu), names(1), pin.Layer))
                         clsTransform.ToBoardXY(inst, pin.Xpos, pin.Ypos, p.Xpos, p.Ypos)
-                        CopyShape(pin.Shape, p.Shape, inst.Rotation, Not inst.OnTop)
+                        CopyShape(pin.Shape, p.Shape, inst.Rotation, Not inst.OnTop, , inst.Xpos - p.Xpos, inst.Ypos - p.Ypos)
                         b.AddPad(p)
                         Dim drill = PadDrill(pin)
                         If drill > 0 Then b.AddHole(New clsHole(p.Xpos, p.Ypos, drill, pin.GetProperty("PLATED") <> "N") With {.HoleType = "PIN", .Name = p.Name})

@@ -416,7 +416,7 @@ Public Class frmCWChild
 
     ''' <summary>
     ''' Only IDF 2.0, 3.0 and 4.0 are written; any other format returns False. BoardFile is ByVal,
-    ''' so FindLibraryFile lower-cases only this copy, and the lower-cased path is the one written.
+    ''' so FindLibraryFile lower-cases the extension of only this copy, and that path is the one written.
     ''' </summary>
     Public Function SaveECADFileForCWlite(ByVal BoardFile As String, ByVal Libraryfile As String, ByVal FileType As eSourceFormat) As Boolean
         Cursor.Current = Cursors.WaitCursor
@@ -1358,10 +1358,10 @@ Public Class frmCWChild
         Dim Length As Integer
 
         LibraryFile = ""
-        ' FileNameIn is ByRef, so the caller's file name comes back lower-cased (its folder as it was). With Find set on a
+        ' FileNameIn is ByRef, so the caller's file name comes back with its extension lower-cased. With Find set on a
         ' library extension, it comes back as the matching board path. The extension is taken as
         ' the last four characters, so the name needs at least four; Mid rejects a start below 1.
-        FileNameIn = IO.Path.Combine(IO.Path.GetDirectoryName(FileNameIn), IO.Path.GetFileName(FileNameIn).ToLower)
+        FileNameIn = Mid(FileNameIn, 1, Len(FileNameIn) - 4) & Mid(FileNameIn, Len(FileNameIn) - 3).ToLower
         Length = Len(FileNameIn)
         Ext = Mid(FileNameIn, Length - 3).ToLower
 

@@ -107,16 +107,16 @@ Partial Public Class frmCWMain
     End Function
 
     ''' <summary>
-    ''' FileNameIn is lowered in place and, for a library file found with Find set, replaced with
-    ''' its board file path, so the caller's string changes. It must be at least four characters
-    ''' long; shorter, Pos - 3 drops below 1 and Mid throws.
+    ''' FileNameIn's extension (its last four characters) is lowered in place and, for a library
+    ''' file found with Find set, replaced with its board file path, so the caller's string changes.
+    ''' It must be at least four characters long; shorter, Pos - 3 drops below 1 and Mid throws.
     ''' </summary>
     Private Function FindLibraryFile(ByRef FileNameIn As String, ByRef LibraryFile As String, ByVal Find As Boolean) As Boolean
         Dim Pos As Integer
         Dim strExt As String
 
         LibraryFile = ""
-        FileNameIn = IO.Path.Combine(IO.Path.GetDirectoryName(FileNameIn), IO.Path.GetFileName(FileNameIn).ToLower)
+        FileNameIn = Mid(FileNameIn, 1, Len(FileNameIn) - 4) & Mid(FileNameIn, Len(FileNameIn) - 3).ToLower
 
         Pos = Len(FileNameIn)
         ' The extension is taken as the last four characters: for "board.emn", Pos is 9 and Mid

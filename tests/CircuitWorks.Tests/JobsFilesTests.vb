@@ -145,6 +145,8 @@ Public Class JobsFilesTests
             Assert.Equal(2, frm.MdiChildren.Length)
             Assert.Contains("library file for this board could not be found", Said(0))
             Assert.Contains("The following warnings were found", Said(2))
+            Assert.True(frm.OpenECADFile(Board("MyBoard")))    ' capitals in the name: the pair opens with its parts, no question
+            Assert.True(Child(frm).GetobjRevisions.objECAD.Boards(0).Components(0).Shape.nExtrusions > 0)
         End Sub)
     End Sub
 
@@ -232,7 +234,7 @@ Public Class JobsFilesTests
 
     <Fact>
     Public Sub A7_SaveWritesTheFileAndAFailedSaveKeepsTheChangesMark()
-        OnBoard("save", Sub(frm, file)
+        OnBoard("Save", Sub(frm, file)
             Moved(frm)
             ClickItem(frm, "btnSave")
             Assert.Contains("26.4 12.7 0 90 TOP", System.IO.File.ReadAllText(file)) ' R1 moved 1 mm...
@@ -243,7 +245,7 @@ Public Class JobsFilesTests
             Child(frm).Close()
             Application.DoEvents()
             Assert.Single(frm.MdiChildren)                     ' still asks before the changes are lost
-            Assert.Contains("save the changes to save.emn", Said.Single())
+            Assert.Contains("save the changes to Save.emn", Said.Single())
             Answer(Press("No"))
         End Sub)
     End Sub

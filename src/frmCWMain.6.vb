@@ -183,10 +183,10 @@ Partial Public Class frmCWMain
                             ElseIf dlgAnswer = DialogResult.Cancel Then
                                 Success = False
                             Else
-                                'Check if source library files exist in the default folder for source format files.
+                                'Open the board without a library file?
                                 dlgAnswer = ShowMessage(langStr(16, ShortAppname), MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
                                 If (dlgAnswer = Windows.Forms.DialogResult.Yes) Then
-                                    'Library files were found.
+                                    'Yes: open it without one.
                                     objWait.Show() : Application.DoEvents()
                                     objRevisions = GetECADObject(strFile, strLibraryFile, clsECADRevisions.eSourceFormat.IDF3, ErrorsFound, objErrors)
                                     objWait.Close()

@@ -42,12 +42,15 @@ Namespace cwLibrary
             AddHandler grid.DataError, Sub(s, e) e.ThrowException = False   ' a bad height stays in the cell
         End Sub
 
-        ''' <summary>Writes pending edits to the store and tells the program.</summary>
+        ''' <summary>Writes pending edits to the store and tells the program; the user's current cell stays current
+        ''' (the save rebinds the grid, which moves it to the first column).</summary>
         Private Sub Commit()
             If IsDisposed Then Return
             BindingContext(grid.DataSource).EndCurrentEdit()
             If library.ComponentTable.GetChanges() Is Nothing Then Return
+            Dim cell = grid.CurrentCellAddress
             library.SaveLibrary()
+            If cell.X >= 0 AndAlso cell.Y < grid.RowCount Then grid.CurrentCell = grid(cell.X, cell.Y)
             RaiseEvent LibraryInfoChanged()
         End Sub
 

@@ -144,10 +144,14 @@ Public Class JobsEDMDTests
             Dim lib1 = Application.OpenForms.OfType(Of cwLibrary.frmMain)().Single()
             Press("Add")(lib1)
             Dim grid = AllControls(lib1).OfType(Of DataGridView)().Single()
-            grid.EndEdit()
-            For Each v In {("Name", "R0805"), ("PartNumber", "RES 10K"), ("ModelPath", model)}
-                grid.CurrentRow.Cells(v.Item1).Value = v.Item2
-            Next
+            ' the user types the name, Tab, the part number, Enter (each key as the grid gets it), then the model
+            Dim key = Sub(k As Keys)
+                          grid.GetType().GetMethod("ProcessDialogKey", AnyMember).Invoke(grid, {k})
+                          Application.DoEvents()
+                      End Sub
+            grid.EditingControl.Text = "R0805" : key(Keys.Tab)
+            grid.BeginEdit(True) : grid.EditingControl.Text = "RES 10K" : key(Keys.Enter)
+            grid.CurrentRow.Cells("ModelPath").Value = model
             grid.BeginEdit(False)
             grid.EndEdit()      ' the user leaves the row: the entry is stored
             Application.DoEvents()

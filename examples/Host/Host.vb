@@ -33,12 +33,9 @@ Module Host
                     Case "annotate" : ok = frm.AddAnnotations("RefDes", "PartNumber", 0, True)
                     Case "unannotate" : ok = frm.AddAnnotations("RefDes", "", 0, True) AndAlso frm.DeleteAnnotations()
                     Case "cancelannotate"
-                        ' the user cancels while the add-in scans the components
-                        Dim t As New Timer With {.Interval = 1, .Enabled = True}
-                        AddHandler t.Tick, Sub()
-                                               t.Stop()
-                                               frm.CancelAnnotations()
-                                           End Sub
+                        ' the user cancels while the add-in scans the components: the cancel waits in the window's queue
+                        ' and lands at the scan's first DoEvents, however short the scan
+                        frm.BeginInvoke(New MethodInvoker(AddressOf frm.CancelAnnotations))
                         ok = Not frm.AddAnnotations("RefDes", "", 0, True)
                     Case "properties"
                         ' the user picks the first component in the CAD assembly

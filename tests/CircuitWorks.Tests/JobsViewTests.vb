@@ -411,7 +411,7 @@ Public Class JobsViewTests
             End Sub)
     End Sub
 
-    ' E2: an edit is saved when the pick moves on; a test-point keep-out is written as itself.
+    ' E2: an edit is saved when the pick moves on; a test-point keep-out is written as itself; a new board name is saved (A7).
     <Fact>
     Public Sub AnEditIsSavedIntoTheItemWhenThePickMovesOn()
         Run(Sub(frm, child)
@@ -424,6 +424,21 @@ Public Class JobsViewTests
                 Assert.Equal(2 * If(cwOPTDEF.clsOptions.Instance.DisplayUnits = 0, 1, 0.0254), b.TestPKeepOuts(0).Height, 6)
                 Assert.Null(b.SilkKeepOuts)
             End Sub, Function(frm) OpenB1(frm))
+        Run(Sub(frm, child)     ' a new board name from either panel reaches the saved file
+                Dim emn = child.GetobjRevisions.ECADFilePath
+                Pick(child, "small_board")
+                ClickItem(frm, "btnProperties")
+                DirectCast(Part(frm.ctlGroup, "Items"), ListBox).SelectedIndex = 0
+                Part(frm.ctlBoard, "Name").Text = "board_panel"
+                DirectCast(Part(frm.ctlBoard, "Apply"), Button).PerformClick()
+                ClickItem(frm, "btnSave")
+                Assert.Contains("board_panel MM", File.ReadAllText(emn))
+                Pick(child, Tree(child.ctlUDTTree).Nodes(0).Text)
+                Part(frm.ctlFileInfo, "Board name").Text = "file_panel"
+                DirectCast(Part(frm.ctlFileInfo, "Apply"), Button).PerformClick()
+                ClickItem(frm, "btnSave")
+                Assert.Contains("file_panel MM", File.ReadAllText(emn))
+            End Sub)
     End Sub
 
     ' E3: Close saves the panel and hides it; the preview lets go of the pick.

@@ -9,7 +9,10 @@ Namespace cwPropertiesCtl
         Public Sub LoadUDT(ByVal objRevisions As clsECADRevisions, ByVal Mode As Integer)
             Dim r = objRevisions
             Bind(Mode)
-            AddText("Board name", Function() r.BoardName, Sub(v) r.BoardName = v)
+            AddText("Board name", Function() r.BoardName, Sub(v)
+                                                              r.BoardName = v
+                                                              r.objECAD.Boards(0).Name = v ' the name the tree shows and the writers take
+                                                          End Sub)
             AddText("Source format", Function() r.SourceFormat.ToString())
             AddText("Source application", Function() Trim(r.SourceAppName & " " & r.SourceAppVersion))
             AddText("ECAD file", Function() r.ECADFilePath)

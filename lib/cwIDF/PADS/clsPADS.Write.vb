@@ -69,7 +69,7 @@ Namespace cwPADSUDT
 
             Out.Add("!PADS-POWERPCB-V2007.0-" & {"MILS", "METRIC", "INCHES", "BASIC"}(CInt(u)) & "! DESIGN DATABASE ASCII FILE 1.0")
             Sec("*PCB*        GENERAL PARAMETERS OF THE PCB DESIGN")
-            Out.AddRange({"UNITS        " & If(basic, 0, CInt(u)), "MAXIMUMLAYER " & nCu, "JOBNAME      " & Tok(revs.BoardName)})
+            Out.AddRange({"UNITS        " & If(basic, 0, CInt(u)), "MAXIMUMLAYER " & nCu, "JOBNAME      " & Tok(If(b.Name <> "", b.Name, revs.BoardName))})
 
             Sec("*TEXT*       FREE TEXT")
             For Each n In If(b.Notes, {})

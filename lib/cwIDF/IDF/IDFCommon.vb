@@ -188,6 +188,12 @@ Namespace cwIDFCommon
             Return If(c.Instances, New clsInstance() {}).Where(Function(x) Not x.IsFilteredOut)
         End Function
 
+        ''' <summary>The name a writer gives the board: its own (the tree shows it, the board panel edits it), else the file's.</summary>
+        Friend Function BoardNameOf(ByVal revs As clsECADRevisions) As String
+            Dim b = revs.objECAD.Boards(0)
+            Return If(b.Name <> "", b.Name, revs.BoardName)
+        End Function
+
         ''' <summary>The date field of the IDF headers.</summary>
         Friend Function FileDate() As String
             Return Date.Now.ToString("yyyy\/MM\/dd\.HH\:mm\:ss", Inv)

@@ -16,7 +16,8 @@ Namespace cwUDTIDF
                 If LibraryFile = "" Then Return False
                 Dim v3 = IDFVersion >= 3, ver = If(v3, "3.0", "2.0"), own = If(v3, " UNOWNED", "")
                 Dim b = objRevisions.objECAD.Boards(0), nl = Environment.NewLine
-                Dim name = If(b.Name <> "", b.Name, If(objRevisions.BoardName <> "", objRevisions.BoardName, Path.GetFileNameWithoutExtension(BoardFile)))
+                Dim name = BoardNameOf(objRevisions)
+                If name = "" Then name = Path.GetFileNameWithoutExtension(BoardFile)
                 Dim stamp = FileDate()
 
                 Dim w As New StringBuilder

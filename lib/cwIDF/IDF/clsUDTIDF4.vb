@@ -14,7 +14,7 @@ Namespace cwUDTIDF4
                 Dim w As New StringBuilder("# IDF 4.0" & Environment.NewLine)
                 w.Append("IDF_Header (Version ""4.0"", Source " & S(Source) & ", File_Version ""1"", Date " &
                          S(FileDate()) & ", Units MM)" & nl)
-                w.Append("Board_Part (Name " & S(If(b.Name <> "", b.Name, objRevisions.BoardName)) & ", Thickness " & Fmt(b.Height) & Geo(b.Shape, True) & ")" & nl)
+                w.Append("Board_Part (Name " & S(BoardNameOf(objRevisions)) & ", Thickness " & Fmt(b.Height) & Geo(b.Shape, True) & ")" & nl)
                 For Each l In If(objRevisions.objECAD.Layers, New clsLayer() {})
                     w.Append("Layer (Name " & S(l.name) & ", Type " & l.type.ToString() & ", Thickness " & Fmt(l.height) & ")" & nl)
                 Next

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports cwUDTDEF
+Imports cwIDFCommon
 Imports ET = cwUDTDEF.clsExtrusion.enmExtrudeType
 Imports EC = cwUDTDEF.clsImportError.enumCodes
 Imports ES = cwUDTDEF.clsImportError.enumSeverity
@@ -69,7 +70,7 @@ Namespace cwPADSUDT
 
             Out.Add("!PADS-POWERPCB-V2007.0-" & {"MILS", "METRIC", "INCHES", "BASIC"}(CInt(u)) & "! DESIGN DATABASE ASCII FILE 1.0")
             Sec("*PCB*        GENERAL PARAMETERS OF THE PCB DESIGN")
-            Out.AddRange({"UNITS        " & If(basic, 0, CInt(u)), "MAXIMUMLAYER " & nCu, "JOBNAME      " & Tok(If(b.Name <> "", b.Name, revs.BoardName))})
+            Out.AddRange({"UNITS        " & If(basic, 0, CInt(u)), "MAXIMUMLAYER " & nCu, "JOBNAME      " & Tok(BoardNameOf(revs))})
 
             Sec("*TEXT*       FREE TEXT")
             For Each n In If(b.Notes, {})

@@ -476,7 +476,7 @@ Partial Public Class frmCWMain
                         NewItem.Text = objCompareIn.objResults.objECAD.Boards(0).Components(j).Instances(k).RefDes
                         Select Case objCompareIn.objResults.objECAD.Boards(0).Components(j).Instances(k).Changed
                             Case cwUDTDEF.clsInstance.InstanceChanged.Changed
-                                NewItem.SubItems.Add(langStr(1058, objCompareIn.objResults.objECAD.Boards(0).Components(j).Instances(k).RefDes, sNameB)) '& " Was Modified in "
+                                NewItem.SubItems.Add(langStr(1058, objCompareIn.objResults.objECAD.Boards(0).Components(j).Instances(k).RefDes, If(Obj1View, sNameA, sNameB))) '& " Was Modified in "
                                 ' Each nonzero axis of the location delta appends its own phrase,
                                 ' and zero axes are left out. Example: Ypos 0.0508 with millimetre
                                 ' display gives 0.0508 / 0.0254 = 2, shown as -2 when Obj1View is
@@ -561,7 +561,7 @@ Partial Public Class frmCWMain
                                     StrResult = ""
                                 End If
                             Case cwUDTDEF.clsInstance.InstanceChanged.HeightChanged
-                                NewItem.SubItems.Add(langStr(2161, objCompareIn.objResults.objECAD.Boards(0).Components(j).Instances(k).RefDes, sNameB))
+                                NewItem.SubItems.Add(langStr(2161, objCompareIn.objResults.objECAD.Boards(0).Components(j).Instances(k).RefDes, If(Obj1View, sNameA, sNameB)))
                                 NewItem.ImageIndex = 23
                                 ' A zero height delta leaves StrResult empty, so the row shows
                                 ' only the 2161 text.

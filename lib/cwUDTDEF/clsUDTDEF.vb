@@ -105,6 +105,30 @@ Public Class clsUDTDEF
         Next
     End Sub
 
+    ''' <summary>Puts the items of change d back as they are in before (removing those before lacks).</summary>
+    Friend Sub RestoreItems(ByVal d As clsUDTDEF, ByVal before As clsUDTDEF)
+        Dim t = Boards(0), s = d.Boards(0), b = before.Boards(0)
+        For Each holes In {s.NonPlatedHoles, s.PlatedHoles}
+            For Each h In If(holes, New clsHole() {})
+                Dim a = If(h.Plated, b.PlatedHoles, b.NonPlatedHoles), i = clsBoard.FindItem(a, clsBoard.HoleKey(h))
+                t.SetHole(clsBoard.HoleKey(h), h.Plated, If(i >= 0, a(i), Nothing))
+            Next
+        Next
+        For Each code In clsBoard.KeepoutCodes
+            Dim a = s.KeepoutList(code), o = b.KeepoutList(code)
+            For i = 0 To Cnt(a) - 1
+                Dim key = clsBoard.ItemKey(a(i), i), j = clsBoard.FindItem(o, key)
+                t.SetKeepout(code, key, If(j >= 0, o(j), Nothing))
+            Next
+        Next
+        For i = 0 To s.nComponents() - 1
+            For j = 0 To s.Components(i).nInstances - 1
+                Dim key = clsBoard.InstKey(s.Components(i), j), c As clsComponent = Nothing
+                t.SetInstance(key, b.FindInstance(key, c), c)
+            Next
+        Next
+    End Sub
+
     Friend Function LayerIndex(ByVal name As String) As Integer
         For i = 0 To nLayers - 1
             If SameText(Layers(i).name, name) Then Return i
@@ -293,6 +317,8 @@ Public Class clsECADRevisions
             r.Status = If(pending, clsRevision.RevisionStatus.Pending, clsRevision.RevisionStatus.Changed)
             r.SetInstanceStatus(clsInstance.RevisionStatus.Accepted)
         Else
+            ' A revision already in the data (held back from an accepted change) is taken out of it.
+            If applyToData AndAlso r.UndoData IsNot Nothing Then objECAD.RestoreItems(r.objECAD, r.UndoData)
             r.Status = clsRevision.RevisionStatus.Rejected
             r.SetInstanceStatus(clsInstance.RevisionStatus.Rejected)
         End If
@@ -304,14 +330,19 @@ Public Class clsECADRevisions
     End Sub
 
     ''' <summary>Returns a revision to undecided; unless keepData, the current data goes back to what it
-    ''' was before the revision was applied.</summary>
+    ''' was before the decision.</summary>
     Public Sub UndoChange(ByVal index As Integer, ByVal keepData As Boolean)
         Dim r = Revisions(index)
-        If Not keepData AndAlso r.UndoData IsNot Nothing Then
-            objECAD = r.UndoData
-            objECAD.Relink()
+        If r.Status = clsRevision.RevisionStatus.Rejected AndAlso r.UndoData IsNot Nothing Then
+            ' a revision rejected out of the data goes back in, to be decided again
+            If Not keepData Then objECAD.ApplyChanges(r.objECAD)
+        Else
+            If Not keepData AndAlso r.UndoData IsNot Nothing Then
+                objECAD = r.UndoData
+                objECAD.Relink()
+            End If
+            r.UndoData = Nothing
         End If
-        r.UndoData = Nothing
         r.SetRevisionStatus(clsRevision.RevisionStatus.None, True)
     End Sub
 

@@ -47,7 +47,7 @@ Public Class JobsEDMDTests
     End Sub
 
 #Region "Boards and messages"
-    ' Board PCB1 (50 x 40 mm) with R1 (R0805, RES 10K) at (10, 10), written by the ECAD side as <shared>\PCB1\<name>.
+    ' Board PCB1 (50 x 40 mm) with R1 and R2 (R0805, RES 10K) at (10, 10) and (20, 10), written by the ECAD side as <shared>\PCB1\<name>.
     Private Function EcadBaseline(Optional ByVal board As String = "PCB1", Optional ByVal name As String = "ECAD_base.idx") As String
         Dim revs As New clsECADRevisions With {.BoardName = board}
         revs.AddRevision()
@@ -58,6 +58,7 @@ Public Class JobsEDMDTests
         c.Height = 0.6
         Rect(c.Shape.AddExtrusion(, 0.6), -1, -0.6, 1, 0.6)
         With c.NewInstance("R1") : .Xpos = 10 : .Ypos = 10 : End With
+        With c.NewInstance("R2") : .Xpos = 20 : .Ypos = 10 : End With
         Dim f = Path.Combine(mShared, board, name)
         Assert.True(EDMDMain.FromUDT(board, revs, -1, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.Degrees, "ECADSYSTEM", 1, ".", False).Save(f, True, False, 1, ".", True))
         Return f
@@ -73,11 +74,12 @@ Public Class JobsEDMDTests
         With c.NewInstance("R1") : .Xpos = x : .Ypos = 10 : .Changed = clsInstance.InstanceChanged.Moved : End With
     End Sub
 
-    ' The ECAD side moves R1 on its baseline and writes the change message next to it as name.
+    ' The ECAD side moves R1 to x 30 and R2 to x 40 on its baseline and writes the change message next to it as name.
     Private Function EcadChange(ByVal baseline As String, ByVal name As String) As String
         Dim errs() As clsImportError = Nothing
         Dim ecad = EDMDMain.ToUDTAll(baseline, ".", errs, EDMDMain.Load(baseline, ".", errs), False, Nothing)
         MoveR1(ecad, 30)
+        With ecad.Revisions(1).objECAD.Boards(0).Components(0).NewInstance("R2") : .Xpos = 40 : .Ypos = 10 : .Changed = clsInstance.InstanceChanged.Moved : End With
         Dim msgs() As EDMDMain = Nothing
         EDMDMain.GetRevisionsToBeSaved(mShared, ".idx", ecad, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.angunit_degree, 1, ".", False, msgs)
         Dim f = Path.Combine(Path.GetDirectoryName(baseline), name)
@@ -244,19 +246,37 @@ Public Class JobsEDMDTests
             Assert.Single(frm.MdiChildren)
             Assert.Equal(3, revs.nRevisions)
 
-            ' the user accepts it in the revision tree: the decision is sent back, and the build takes the change
+            ' the user accepts it in the revision tree and answers with R2 unticked: R1 is accepted, R2 held back
             Dim tv = Child(frm).ctlUDTTree2.Controls.OfType(Of TreeView)().Single()
-            tv.SelectedNode = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text.StartsWith("Revision 2"))
-            tv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(m) m.Text = "Accept Change").PerformClick()
-            Answer(Press("OK"))
+            Dim decide = Sub(rev As String, cmd As String)
+                             tv.SelectedNode = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text.StartsWith(rev))
+                             tv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(m) m.Text = cmd).PerformClick()
+                         End Sub
+            decide("Revision 2", "Accept Change")
+            Answer(Sub(d)
+                       AllControls(d).OfType(Of AdvTree)().Single().Nodes(0).Nodes.Cast(Of Node)().Single(Function(n) n.Cells(0).Text = "R2").Cells(0).Checked = False
+                       Press("OK")(d)
+                   End Sub)
             ClickItem(frm, "btnSync")
             Dim response = Assert.Single(written().Where(Function(f) f.Contains("MCAD_Response_")))
             Assert.Contains("IsAccepted>true<", File.ReadAllText(response))
             Assert.Equal(2, Directory.GetFiles(mOutbox, "*.eml").Length)
+            ' rejecting the held-back R2 puts it back where it was; that answer is sent, and the build agrees
+            decide("Revision 3", "Reject Change")
+            Dim xOf = Function(d As clsUDTDEF) d.Boards(0).Components(0).Instances.ToDictionary(Function(i) i.RefDes, Function(i) Math.Round(i.Xpos, 2))
+            Assert.Equal(20.0, xOf(revs.objECAD)("R2"))
+            decide("Revision 3", "Undo Decision")                ' undone: R2 is moved again, to be decided anew
+            Assert.Equal(40.0, xOf(revs.objECAD)("R2"))
+            decide("Revision 3", "Reject Change")
+            Assert.Equal(20.0, xOf(revs.objECAD)("R2"))
+            Answer(Press("OK"))
+            ClickItem(frm, "btnSync")
+            Assert.Contains("IsAccepted>false<", File.ReadAllText(written().Where(Function(f) f.Contains("MCAD_Response_")).Except({response}).Single()))
             Assert.False(DirectCast(Member(frm, "btnSync"), DevComponents.DotNetBar.ButtonItem).Enabled)
             Assert.True(frm.Build(True))
             Dim ok As Boolean
-            Assert.Equal(30.0, swCADFunc.clsSWFunc.Instance().ExportAssembly(ok, False).objECAD.Boards(0).Components(0).Instances(0).Xpos, 2)
+            Dim built = xOf(swCADFunc.clsSWFunc.Instance().ExportAssembly(ok, False).objECAD)
+            Assert.Equal((30.0, 20.0), (built("R1"), built("R2")))
             Assert.Equal(clsRevision.RevisionStatus.REV_CURRENT, revs.Revisions(2).Status)
         Finally
             Done(frm)

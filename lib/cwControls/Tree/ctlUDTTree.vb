@@ -552,14 +552,15 @@ Namespace cwUDTTree
                 RaiseEvent ChangeUndone(r.Rev)
                 If restores Then RaiseEvent DataMajorChange()
             ElseIf CanDecide(i) Then
-                Dim accept = sender Is mnuAccept
-                mRevs.AcceptRejectRevision(i, accept, accept, False, False, False)
+                Dim accept = sender Is mnuAccept, restores = mRevs.Revisions(i).UndoData IsNot Nothing
+                mRevs.AcceptRejectRevision(i, accept, True, False, False, False)
                 Rebuild("", True)
                 If accept Then
                     RaiseEvent ChangeAccepted(r.Rev)
                     RaiseEvent DataMajorChange()
                 Else
                     RaiseEvent ChangeRejected(r.Rev)
+                    If restores Then RaiseEvent DataMajorChange()
                 End If
             End If
         End Sub

@@ -271,7 +271,7 @@ Public Class JobsFilesTests
                 ClickItem(frm, "btnSaveAs")
                 Assert.Equal(0, PendingAnswers())
                 Assert.Equal(target & "." & ext(i - 1), w.GetobjRevisions.ECADFilePath)
-                Assert.Contains("was saved to " & target & "." & ext(i - 1), Said.Last())
+                Assert.Contains("format to " & target & "." & ext(i - 1), Said.Last())
                 Assert.True(frm.OpenECADFile(w.GetobjRevisions.ECADFilePath), "format " & i)
                 Assert.Equal(2, Child(frm).GetobjRevisions.objECAD.Boards(0).nComponents)
                 Child(frm).Close()

@@ -508,6 +508,9 @@ Namespace DevComponents.DotNetBar
         ' Mono raises no MdiChildActivate when closing a child activates the next one, nor when a click
         ' activates another child (Windows does), so the main window would keep working on the old
         ' child: raise it once the child is gone, and when a child other than the last one activates.
+        ' Its Activated alone misses some: Mono skips it for a child that lost its last activation while
+        ' the focus was outside it (on the ribbon or a pane: no Deactivate then), so the focus that every
+        ' activation gives the child counts too.
         ' Mono takes a child out before its FormClosed, so a child maximised as it closes leaves its
         ' successor normal: maximise that one once the child is gone, as Windows does.
         Private mLastActive As Form
@@ -515,7 +518,7 @@ Namespace DevComponents.DotNetBar
             MyBase.OnControlAdded(e)
             If TypeOf e.Control Is MdiClient Then
                 AddHandler e.Control.ControlRemoved, Sub(o, a) If IsHandleCreated Then BeginInvoke(New Action(Of Form)(AddressOf ChildGone), a.Control)
-                AddHandler e.Control.ControlAdded, Sub(o, a) If TypeOf a.Control Is Form Then AddHandler DirectCast(a.Control, Form).Activated, AddressOf ChildActivated : AddHandler DirectCast(a.Control, Form).FormClosing, AddressOf ChildClosing
+                AddHandler e.Control.ControlAdded, Sub(o, a) If TypeOf a.Control Is Form Then AddHandler DirectCast(a.Control, Form).Activated, AddressOf ChildActivated : AddHandler a.Control.GotFocus, AddressOf ChildActivated : AddHandler DirectCast(a.Control, Form).FormClosing, AddressOf ChildClosing
             End If
         End Sub
         Private Sub ChildGone(gone As Form)

@@ -294,13 +294,25 @@ Public Class JobsViewTests
                 Assert.True(Btn(frm, "btnSelKeepouts").Checked)
                 ClickItem(frm, "btnSelKeepouts")
                 Assert.False(b.SelectionFilter.HasFlag(cwPreviewCtl.clsPreview.enSelectionFilter.Keepouts))
-                a.Activate() : Application.DoEvents()
+                TitleClick(a)
                 Assert.Contains("small.emn", frm.Text)
                 Assert.Same(a.GetobjRevisions, Member(frm, "objRevisions"))
                 Assert.Equal(Tuple.Create(False, True, "0 of 2 components filtered out"), state())
-                b.Activate() : Application.DoEvents()
+                TitleClick(b)
                 Assert.Equal(Tuple.Create(True, False, "0 of 1 components filtered out"), state())
             End Sub)
+    End Sub
+
+    ' A press on a board window's title bar as Mono's window manager gets it, with the focus on the
+    ' ribbon as after a ribbon command: the window losing its turn then hears no Deactivate, and Mono
+    ' raises no Activated when it comes back (C11 under Mono).
+    Private Shared Sub TitleClick(ByVal child As Form)
+        DirectCast(Member(child.MdiParent, "RibbonMain"), Control).Focus()
+        Dim p = child.PointToScreen(New Point(60, -8))
+        For Each m In {&HA1, &HA2}
+            GetType(Form).GetMethod("WndProc", AnyMember).Invoke(child, {Message.Create(child.Handle, m, New IntPtr(2), New IntPtr(p.Y << 16 Or p.X))})
+        Next
+        Application.DoEvents()
     End Sub
 
     ' C12: a tree pick highlights in the preview and shows its properties; a preview pick marks the tree.

@@ -29,7 +29,8 @@ Public Class clsCWCompare
     End Function
 
     ''' <summary>ignoreFiltered skips filtered items. With edmdMode or aFromCAD (one side read from
-    ''' CAD) a list that is empty on one side is not compared. newIDX3Project does not change the result.</summary>
+    ''' CAD) a list that is empty on one side, and a board outline or thickness that one side lacks, is not compared.
+    ''' newIDX3Project does not change the result.</summary>
     Public Function Compare(ByVal revA As clsRevision, ByVal verA As String, ByVal revB As clsRevision, ByVal verB As String,
                             ByVal nameA As String, ByVal nameB As String, ByVal compareLocations As Boolean,
                             ByVal ignoreFiltered As Boolean, ByVal cwToCw As Boolean, ByRef errorText As String,
@@ -144,7 +145,7 @@ Public Class clsCWCompare
         If compareLocations AndAlso ba.nInstances > 0 AndAlso bb.nInstances > 0 AndAlso Not ba.Instances(0).SamePlace(bb.Instances(0)) Then
             bits = IC.LocationChanged : SetDelta(d, ba.Instances(0), bb.Instances(0))
         End If
-        If Not Near(ba.Height, bb.Height) Then bits = bits Or IC.HeightChanged
+        If Not (skipEmpty AndAlso (ba.Height = 0 OrElse bb.Height = 0)) AndAlso Not Near(ba.Height, bb.Height) Then bits = bits Or IC.HeightChanged
         If bits = 0 Then Return
         Dim inst = If(bb.nInstances > 0, clsBoard.Clean(bb.Instances(0)), New clsInstance)
         inst.Changed = bits : inst.dLocation = d : inst.parentComponent = rb

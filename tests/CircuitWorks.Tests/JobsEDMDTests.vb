@@ -74,12 +74,15 @@ Public Class JobsEDMDTests
         With c.NewInstance("R1") : .Xpos = x : .Ypos = 10 : .Changed = clsInstance.InstanceChanged.Moved : End With
     End Sub
 
-    ' The ECAD side moves R1 to x 30 and R2 to x 40 on its baseline and writes the change message next to it as name.
-    Private Function EcadChange(ByVal baseline As String, ByVal name As String) As String
+    ' The ECAD side moves R1 to x 30 and R2 to x 40 on its baseline (or only R2, to r2) and writes the change message next to it as name.
+    Private Function EcadChange(ByVal baseline As String, ByVal name As String, Optional ByVal r2 As Double() = Nothing) As String
         Dim errs() As clsImportError = Nothing
         Dim ecad = EDMDMain.ToUDTAll(baseline, ".", errs, EDMDMain.Load(baseline, ".", errs), False, Nothing)
         MoveR1(ecad, 30)
-        With ecad.Revisions(1).objECAD.Boards(0).Components(0).NewInstance("R2") : .Xpos = 40 : .Ypos = 10 : .Changed = clsInstance.InstanceChanged.Moved : End With
+        Dim c = ecad.Revisions(1).objECAD.Boards(0).Components(0)
+        If r2 IsNot Nothing Then c.Instances = Nothing
+        r2 = If(r2, {40.0, 10.0})
+        With c.NewInstance("R2") : .Xpos = r2(0) : .Ypos = r2(1) : .Changed = clsInstance.InstanceChanged.Moved : End With
         Dim msgs() As EDMDMain = Nothing
         EDMDMain.GetRevisionsToBeSaved(mShared, ".idx", ecad, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.angunit_degree, 1, ".", False, msgs)
         Dim f = Path.Combine(Path.GetDirectoryName(baseline), name)
@@ -278,6 +281,18 @@ Public Class JobsEDMDTests
             Dim built = xOf(swCADFunc.clsSWFunc.Instance().ExportAssembly(ok, False).objECAD)
             Assert.Equal((30.0, 20.0), (built("R1"), built("R2")))
             Assert.Equal(clsRevision.RevisionStatus.REV_CURRENT, revs.Revisions(2).Status)
+            ' a further change moves R2 to (25, 15): the update of the built board applies it with no question of a board change
+            Assert.True(frm.OpenECADFile(EcadChange(baseline, "ECAD_Change_2.idx", {25.0, 15.0})))
+            decide("Revision 4", "Accept Change")
+            Dim said = ""
+            Answer(Sub(d)
+                       said = String.Join(" ", AllControls(d).OfType(Of Label)().Select(Function(l) l.Text))
+                       d.CancelButton.PerformClick()
+                   End Sub)
+            Assert.True(frm.Build(True), said)
+            Assert.Equal("The changes were applied.", said)
+            Dim moved = swCADFunc.clsSWFunc.Instance().ExportAssembly(ok, False).objECAD.Boards(0).Components(0).Instances.Single(Function(i) i.RefDes = "R2")
+            Assert.Equal((25.0, 15.0), (Math.Round(moved.Xpos, 2), Math.Round(moved.Ypos, 2)))
         Finally
             Done(frm)
         End Try

@@ -45,9 +45,9 @@ Public Class ModelTests
         Return d
     End Function
 
-    Private Shared Function Compare(ByVal cmp As clsCWCompare, ByVal a As clsECADRevisions, ByVal b As clsECADRevisions) As clsUDTDEF
+    Private Shared Function Compare(ByVal cmp As clsCWCompare, ByVal a As clsECADRevisions, ByVal b As clsECADRevisions, Optional ByVal edmdMode As Boolean = False) As clsUDTDEF
         Dim err As String = ""
-        Assert.True(cmp.Compare(a.latest, "", b.latest, "", "A", "B", True, False, True, err, False, False, False))
+        Assert.True(cmp.Compare(a.latest, "", b.latest, "", "A", "B", True, False, True, err, edmdMode, False, False))
         Return cmp.objResults.objECAD
     End Function
 
@@ -117,6 +117,8 @@ Public Class ModelTests
         Assert.Equal(IC.HeightChanged, res.Boards(0).Instances(0).Changed)
         Assert.Equal(2.0, res.Boards(0).Height)
         Assert.Equal(0, res.Boards(0).nComponents())
+        ' the EDMD mode leaves out a thickness one side lacks (the J1 job), not one both boards carry
+        Assert.Equal(IC.HeightChanged, Compare(New clsCWCompare, a, b, True).Boards(0).Instances(0).Changed)
 
         ' keep-out rows merge by their list code; both directions
         Assert.True(cmp.MergeChange("RK", 0, 0, False))

@@ -51,6 +51,11 @@ Friend Module JobHelpers
                End Sub
     End Function
 
+    ''' <summary>The text of a dialog: its labels, one after the other.</summary>
+    Friend Function TextOf(ByVal dlg As Form) As String
+        Return String.Join(" ", AllControls(dlg).OfType(Of Label)().Select(Function(l) l.Text))
+    End Function
+
     Friend Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
         For Each c As Control In parent.Controls
             Yield c

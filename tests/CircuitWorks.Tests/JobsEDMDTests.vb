@@ -286,7 +286,7 @@ Public Class JobsEDMDTests
             decide("Revision 4", "Accept Change")
             Dim said = ""
             Answer(Sub(d)
-                       said = String.Join(" ", AllControls(d).OfType(Of Label)().Select(Function(l) l.Text))
+                       said = TextOf(d)
                        d.CancelButton.PerformClick()
                    End Sub)
             Assert.True(frm.Build(True), said)

@@ -32,10 +32,6 @@ Public Class JobsFilesTests
         dlg.Close()
     End Sub
 
-    Private Shared Function TextOf(ByVal dlg As Form) As String
-        Return String.Join(" ", AllControls(dlg).OfType(Of Label)().Select(Function(l) l.Text))
-    End Function
-
     ''' <summary>Notes the dialog's text, then presses the button.</summary>
     Private Function Say(ByVal caption As String) As Action(Of Form)
         Return Sub(dlg)

@@ -139,7 +139,7 @@ Public Class clsCWCompare
     Private Shared Sub CompareBoard(ByVal ba As clsBoard, ByVal bb As clsBoard, ByVal rb As clsBoard, ByVal compareLocations As Boolean, ByVal skipEmpty As Boolean)
         Dim bits As IC = 0, dx, dy As Double
         Dim d As New clsLocation
-        If compareLocations AndAlso Not (skipEmpty AndAlso (ba.Shape.nExtrusions = 0 OrElse bb.Shape.nExtrusions = 0)) AndAlso ba.Shape.CompareTo(bb.Shape, dx, dy) <> 0 Then
+        If compareLocations AndAlso Not (skipEmpty AndAlso (ba.Shape.nExtrusions = 0 OrElse bb.Shape.nExtrusions = 0)) AndAlso ba.Shape.CompareTo(bb.Shape, dx, dy, False) <> 0 Then
             bits = IC.LocationChanged : d.Xpos = dx : d.Ypos = dy
         End If
         If compareLocations AndAlso ba.nInstances > 0 AndAlso bb.nInstances > 0 AndAlso Not ba.Instances(0).SamePlace(bb.Instances(0)) Then

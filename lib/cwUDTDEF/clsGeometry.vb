@@ -104,14 +104,15 @@ Public Class clsBaseGeometry
         Return e
     End Function
 
-    ''' <summary>0 = same points, 1 = every point moved by (dx, dy), 2 = different.</summary>
-    Friend Function CompareTo(ByVal other As clsBaseGeometry, ByRef dx As Double, ByRef dy As Double) As Integer
+    ''' <summary>0 = same points, 1 = every point moved by (dx, dy), 2 = different; withDepth False leaves the
+    ''' extrusion depths out (a board's depth is its thickness, compared as its height).</summary>
+    Friend Function CompareTo(ByVal other As clsBaseGeometry, ByRef dx As Double, ByRef dy As Double, Optional ByVal withDepth As Boolean = True) As Integer
         dx = 0 : dy = 0
         If nExtrusions <> other.nExtrusions Then Return 2
         Dim first = True
         For i = 0 To nExtrusions - 1
             Dim a = Extrusions(i), b = other.Extrusions(i)
-            If a.nPoints <> b.nPoints OrElse a.ExtrudeType <> b.ExtrudeType OrElse Not Near(a.Depth, b.Depth) Then Return 2
+            If a.nPoints <> b.nPoints OrElse a.ExtrudeType <> b.ExtrudeType OrElse (withDepth AndAlso Not Near(a.Depth, b.Depth)) Then Return 2
             For j = 0 To a.nPoints - 1
                 If Not Near(a.Points(j).Angle, b.Points(j).Angle) Then Return 2
                 Dim ex = b.Points(j).X - a.Points(j).X, ey = b.Points(j).Y - a.Points(j).Y

@@ -105,7 +105,7 @@ Public Class ModelTests
         bb.RouteKeepOuts(0).Height = 4
         bb.NonPlatedHoles = Nothing
         bb.AddHole(New clsHole(50, 50, 2, False))
-        bb.Height = 2
+        bb.Height = 2 : bb.Shape.Extrusions(0).Depth = 2     ' as the Properties pane sets a thickness: no outline row
         b.objECAD.Layers(1).height = 0.07
         Dim res = Compare(cmp, a, b)
         Dim k = res.Boards(0).RouteKeepOuts.Single()

@@ -30,7 +30,8 @@ Public Class clsCWCompare
 
     ''' <summary>ignoreFiltered skips filtered items. With edmdMode or aFromCAD (one side read from
     ''' CAD) a list that is empty on one side, and a board outline or thickness that one side lacks, is not compared.
-    ''' newIDX3Project does not change the result.</summary>
+    ''' newIDX3Project does not change the result. When B is itself a set of differences (the first pass's results
+    ''' in the EDMD update), the result holds B's own entries, each with its change, that A does not hold in the same state.</summary>
     Public Function Compare(ByVal revA As clsRevision, ByVal verA As String, ByVal revB As clsRevision, ByVal verB As String,
                             ByVal nameA As String, ByVal nameB As String, ByVal compareLocations As Boolean,
                             ByVal ignoreFiltered As Boolean, ByVal cwToCw As Boolean, ByRef errorText As String,
@@ -43,7 +44,7 @@ Public Class clsCWCompare
             Return False
         End If
         Dim a = revA.objECAD, b = revB.objECAD
-        Dim skipEmpty = edmdMode OrElse aFromCAD
+        Dim changes = IsChangeSet(b), skipEmpty = (edmdMode OrElse aFromCAD) AndAlso Not changes
         Dim r As New clsUDTDEF
 
         If Not (skipEmpty AndAlso (a.nLayers = 0 OrElse b.nLayers = 0)) Then
@@ -106,6 +107,7 @@ Public Class clsCWCompare
             r.Boards(0) = rb
             r.nBoards = 1
         End If
+        If changes Then r = EntriesListed(b, r)
         objResults = New clsRevision With {.objECAD = r}
         Return True
     End Function
@@ -113,6 +115,41 @@ Public Class clsCWCompare
     Private Shared Function Find(ByVal d As Dictionary(Of String, Integer), ByVal key As String) As Integer
         Dim i As Integer
         Return If(d.TryGetValue(key, i), i, -1)
+    End Function
+
+    ''' <summary>A set of differences (a compare result): every item, and the board when it is there, carries its change.</summary>
+    Private Shared Function IsChangeSet(ByVal u As clsUDTDEF) As Boolean
+        Dim b = u.Boards(0), all = If(b.GetAllInstances(), New clsInstance() {}).Concat(If(b.Instances, New clsInstance() {}))
+        Return all.Any() AndAlso all.All(Function(i) i.Changed <> 0)
+    End Function
+
+    ''' <summary>A copy of the change set b without the entries whose items r does not list.</summary>
+    Private Shared Function EntriesListed(ByVal b As clsUDTDEF, ByVal r As clsUDTDEF) As clsUDTDEF
+        Dim n = b.CopyOf(), nb = n.Boards(0), rb = r.Boards(0)
+        n.Layers = n.Layers?.Where(Function(l) r.LayerIndex(l.name) >= 0).ToArray()
+        If rb.nInstances = 0 Then nb.Instances = Nothing
+        For Each it In nb.InstanceHolders()
+            For j = it.nInstances - 1 To 0 Step -1
+                If Not Lists(rb, it, j) Then nb.RemoveInstanceFromBoard(it.Instances(j))
+            Next
+        Next
+        n.nBoards = If(nb.nInstances > 0 OrElse nb.GetAllInstances() IsNot Nothing, 1, 0)
+        Return n
+    End Function
+
+    ''' <summary>Whether rb lists the item of instance j of it; for a component, with a change of the same kind, or
+    ''' at all when either side adds or removes it.</summary>
+    Private Shared Function Lists(ByVal rb As clsBoard, ByVal it As clsBaseComponent, ByVal j As Integer) As Boolean
+        If TypeOf it Is clsHole Then Return clsBoard.FindItem(If(CType(it, clsHole).Plated, rb.PlatedHoles, rb.NonPlatedHoles), clsBoard.HoleKey(it)) >= 0
+        If TypeOf it Is clsKeepout Then Return clsBoard.FindItem(rb.KeepoutList(CType(it, clsKeepout).TypeCode), clsBoard.ItemKey(it, -1)) >= 0
+        Dim key = clsBoard.InstKey(it, j), e = it.Instances(j).Changed
+        For Each c In If(rb.Components, New clsComponent() {})
+            For k = 0 To c.nInstances - 1
+                Dim rc = c.Instances(k).Changed
+                If SameText(clsBoard.InstKey(c, k), key) AndAlso (rc = IC.Added OrElse (e And (IC.Added Or IC.Removed)) <> 0 OrElse (rc And e) <> 0) Then Return True
+            Next
+        Next
+        Return False
     End Function
 
     Private Shared Function DisplayName(ByVal name As String, ByVal rev As clsRevision, ByVal fallback As String) As String

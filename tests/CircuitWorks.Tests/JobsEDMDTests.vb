@@ -293,6 +293,21 @@ Public Class JobsEDMDTests
             Assert.Equal("The changes were applied.", said)
             Dim moved = swCADFunc.clsSWFunc.Instance().ExportAssembly(ok, False).objECAD.Boards(0).Components(0).Instances.Single(Function(i) i.RefDes = "R2")
             Assert.Equal((25.0, 15.0), (Math.Round(moved.Xpos, 2), Math.Round(moved.Ypos, 2)))
+            ' then the user moves R1 on by 5 mm: the update lists that move alone, records it, and Sync sends it as a move
+            Inst(revs, "R1").Xpos = 35
+            Dim rows As String() = Nothing
+            Answer(Sub(d)
+                       rows = DirectCast(Member(frm, "lvResults"), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+                       Press("Yes")(d)
+                   End Sub, Press("OK"))
+            Assert.True(frm.Build(True))
+            Assert.Equal({"R1 was modified in PCB1"}, rows)
+            Dim sent = written()
+            Answer(Press("OK"))
+            ClickItem(frm, "btnSync")
+            Dim xml = File.ReadAllText(written().Except(sent).Single(Function(f) f.Contains("MCAD_Change_")))
+            Assert.Equal((1, 1), (xml.Split({"<computational:NewItem>"}, 0).Length - 1, xml.Split({"<computational:PredecessorItem>"}, 0).Length - 1))
+            Assert.Equal((35.0, 25.0), (xOf(revs.objECAD)("R1"), xOf(revs.objECAD)("R2")))
         Finally
             Done(frm)
         End Try

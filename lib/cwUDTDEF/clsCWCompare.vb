@@ -102,12 +102,15 @@ Public Class clsCWCompare
             Next
         Next
         CompareComponents(ba, bb, rb, compareLocations, ignoreFiltered)
+        If changes Then
+            r.Layers = DeepCopy(b.Layers)?.Where(Function(l) r.LayerIndex(l.name) >= 0).ToArray()
+            rb = EntriesListed(bb, rb)
+        End If
 
         If rb.nInstances > 0 OrElse rb.GetAllInstances() IsNot Nothing Then
             r.Boards(0) = rb
             r.nBoards = 1
         End If
-        If changes Then r = EntriesListed(b, r)
         objResults = New clsRevision With {.objECAD = r}
         Return True
     End Function
@@ -123,17 +126,15 @@ Public Class clsCWCompare
         Return all.Any() AndAlso all.All(Function(i) i.Changed <> 0)
     End Function
 
-    ''' <summary>A copy of the change set b without the entries whose items r does not list.</summary>
-    Private Shared Function EntriesListed(ByVal b As clsUDTDEF, ByVal r As clsUDTDEF) As clsUDTDEF
-        Dim n = b.CopyOf(), nb = n.Boards(0), rb = r.Boards(0)
-        n.Layers = n.Layers?.Where(Function(l) r.LayerIndex(l.name) >= 0).ToArray()
-        If rb.nInstances = 0 Then nb.Instances = Nothing
-        For Each it In nb.InstanceHolders()
+    ''' <summary>A copy of the change set's board bb without the entries whose items rb does not list.</summary>
+    Private Shared Function EntriesListed(ByVal bb As clsBoard, ByVal rb As clsBoard) As clsBoard
+        Dim n = DeepCopy(bb)
+        If rb.nInstances = 0 Then n.Instances = Nothing
+        For Each it In n.InstanceHolders()
             For j = it.nInstances - 1 To 0 Step -1
-                If Not Lists(rb, it, j) Then nb.RemoveInstanceFromBoard(it.Instances(j))
+                If Not Lists(rb, it, j) Then n.RemoveInstanceFromBoard(it.Instances(j))
             Next
         Next
-        n.nBoards = If(nb.nInstances > 0 OrElse nb.GetAllInstances() IsNot Nothing, 1, 0)
         Return n
     End Function
 

@@ -215,8 +215,8 @@ Public Class frmCWChild
     End Sub
 
     Public Sub SetDirtyFlag()
-        ' Assigning 0 stores the string "0". A fingerprint from GetUniqueID is either 20
-        ' characters (one per SHA-1 byte) or empty, so it never equals "0", and the next close
+        ' Assigning 0 stores the string "0". A fingerprint from GetUniqueID is either 28
+        ' characters (a Base64 SHA-1 digest) or empty, so it never equals "0", and the next close
         ' always treats the board as modified.
         DirtyFlag = 0
     End Sub
@@ -494,8 +494,8 @@ Public Class frmCWChild
                                        "ProStep EDMD 2.0 Archive (*.idz)|*.idz|ProStep EDMD 3.0 Archive (*.idz)|*.idz"
 
 
-            ' App_Path ends in a backslash, so GetDirectoryName returns that folder itself:
-            ' "C:\App\" gives "C:\App".
+            ' LastFolder holds the last board path, or App_Path, which ends in a backslash, so
+            ' GetDirectoryName returns that folder itself: "C:\App\" gives "C:\App".
             If cwOPTDEF.clsOptions.Instance.LastFolder = "" Then cwOPTDEF.clsOptions.Instance.LastFolder = App_Path()
 
             If BoardFileIn = "" Then
@@ -525,7 +525,7 @@ Public Class frmCWChild
             ' character is trimmed: "main.emn" becomes "main." and then "main". A name without a
             ' dot also gains one, so the trim always removes that dot.
             BoardFileIn = System.IO.Path.ChangeExtension(BoardFileIn, "")
-            BoardFileIn = BoardFileIn.Substring(0, BoardFileIn.Length - 1)
+            If BoardFileIn <> "" Then BoardFileIn = BoardFileIn.Substring(0, BoardFileIn.Length - 1)
             SaveFileDialog.FileName = BoardFileIn
 
             vbResult = SaveFileDialog.ShowDialog()
@@ -719,7 +719,7 @@ Public Class frmCWChild
                     ' stay in place even if SaveECADObject returns False.
                     objRevisions.ECADFilePath = BoardFileIn
                     objRevisions.SourceFormat = SourceFormat
-                    cwOPTDEF.clsOptions.Instance.LastFolder = IO.Path.GetDirectoryName(BoardFileIn)
+                    cwOPTDEF.clsOptions.Instance.LastFolder = BoardFileIn
                     SaveResult = SaveECADObject(BoardFileIn, LibraryOut, SourceFormat)
                 End If
             End If
@@ -884,8 +884,7 @@ Public Class frmCWChild
                 If Component.Buildstatus = enmBuildStatus.CAD Then
                     BoardFile = Component.CADPath
                     ' With DotWorks the dialog shows only the file name.
-                    If cwOPTDEF.clsOptions.Instance().IsSwXDotWorks Then BoardFile = System.IO.Path.GetFileName(BoardFile)
-                    frmDeleteComponent.SetCaption(Component.Name, BoardFile)
+                    frmDeleteComponent.SetCaption(Component.Name, If(cwOPTDEF.clsOptions.Instance().IsSwXDotWorks, System.IO.Path.GetFileName(BoardFile), BoardFile))
                     frmDeleteComponent.ShowDialog()
 
                     ' Only DeleteStatus 2 proceeds. It is reset to 0 after each item so the reused
@@ -1013,7 +1012,7 @@ Public Class frmCWChild
 
     Private Sub ctlUDTTree2_NodeSelectionChanged() Handles ctlUDTTree2.NodeSelectionChanged
         If Not Me.IsDisposed Then
-            RaiseEvent SaveProperties(1, False)
+            RaiseEvent SaveProperties(2, False)
         End If
     End Sub
 
@@ -1218,9 +1217,7 @@ Public Class frmCWChild
                     ErrForm.SetMessage(ErrorInfo)
                     ErrForm.ShowDialog()
                     If ErrForm.CriticalError Then
-                        ' A critical export error drops this form's reference to the revision set
-                        ' and forces a False result.
-                        objRevisions = Nothing
+                        ' A critical export error forces a False result; the board stays open.
                         SaveData = False
                     End If
                 End If
@@ -1314,10 +1311,9 @@ Public Class frmCWChild
 
     ''' <summary>
     ''' Fingerprints the board data for change tracking. The object is binary-serialized into
-    ''' memory, the bytes are read back as text and ASCII-encoded, and the SHA-1 digest is turned
-    ''' into a string. Only equality with DirtyFlag matters, not the form of the string. Any
-    ''' failure, such as a type in the graph that BinaryFormatter cannot serialize, returns an empty
-    ''' string.
+    ''' memory, and the SHA-1 digest of those bytes is turned into a Base64 string. Only equality
+    ''' with DirtyFlag matters, not the form of the string. Any failure, such as a type in the
+    ''' graph that BinaryFormatter cannot serialize, returns an empty string.
     ''' </summary>
     Private Function GetUniqueID(ByRef objECADin As cwUDTDEF.clsUDTDEF) As String
         Dim sha1 As New System.Security.Cryptography.SHA1CryptoServiceProvider
@@ -1332,8 +1328,8 @@ Public Class frmCWChild
             bf.Serialize(ms, objECADin)
             ms.Position = 0
             Dim sr As New StreamReader(ms)
-            bytes = ascii.GetBytes(sr.ReadToEnd)
-            hash = ascii.GetString(sha1.ComputeHash(bytes))
+            bytes = DirectCast(ms, MemoryStream).ToArray()
+            hash = Convert.ToBase64String(sha1.ComputeHash(bytes))
             sr.Close()
             Return hash
         Catch ex As Exception
@@ -1617,9 +1613,8 @@ Public Class frmCWChild
 
             Select Case DialogResult
                 Case DialogResult.Yes
-                    ' The form closes whatever SaveECADFile returns, including when the save
-                    ' dialog is cancelled.
-                    SaveECADFile(True)
+                    ' A cancelled or failed save keeps the form open.
+                    If Not SaveECADFile(True) Then e.Cancel = True
                 Case DialogResult.No
                     'Do nothing close.
                 Case Else

@@ -85,8 +85,8 @@ Partial Public Class frmCWMain
                 Select Case CByte(objRevisions.BuildStage)
                     Case cwEDMDUDT.clsECADBoard.buildStages.BOARD_FINISHED, _
                     cwEDMDUDT.clsECADBoard.buildStages.BUILD_ABORTED
-                        ' The stage byte is returned at once, so the progress bar is not ended
-                        ' here.
+                        ' The stage byte is returned at once, after the progress bar is ended.
+                        objCADInterface.EndSWProgressBar()
                         ModelBaseComponent = CByte(objRevisions.BuildStage)
                         Exit Function
                 End Select
@@ -107,7 +107,7 @@ Partial Public Class frmCWMain
                 ' cutFound then stops the outer loop.
                 If onlyCuts Then
                     For x = 0 To BaseComponentsIn.Length - 1
-                        For z = 0 To BaseComponentsIn(0).Shape.nExtrusions - 1
+                        For z = 0 To BaseComponentsIn(x).Shape.nExtrusions - 1
                             If BaseComponentsIn(x).Shape.Extrusions(z).ExtrudeType = clsExtrusion.enmExtrudeType.CUT Then
                                 ' The Z position comes from the first component, and its Shape
                                 ' must be a clsLocation or CType throws.

@@ -32,12 +32,20 @@ Partial Public Class frmCWMain
         'Increment progress bar by 1 everytime loop is run
         listCount = objRevisions.objECAD.nBoards
         ' Every board adds one for its outline, but components and keep areas are counted for
-        ' board 0 only. For example, 1 board, 20 components, 3 component keep-outs, 2 route
-        ' keep-outs and 1 route keep-in give a total of 27.
+        ' board 0 only, one for each item the loops below go through. For example, 1 board, 20
+        ' components, 3 component keep-outs, 2 route keep-outs and 1 route keep-in give 27.
         listCount += objRevisions.objECAD.Boards(0).nComponents
         listCount += objRevisions.objECAD.Boards(0).nCompKeepOuts
         listCount += objRevisions.objECAD.Boards(0).nRouteKeepOuts
         listCount += objRevisions.objECAD.Boards(0).nRouteKeepIns
+        listCount += objRevisions.objECAD.Boards(0).nCompKeepIns
+        listCount += objRevisions.objECAD.Boards(0).nViaKeepOuts
+        listCount += objRevisions.objECAD.Boards(0).nTraceKeepOuts
+        listCount += objRevisions.objECAD.Boards(0).nTestPKeepOuts
+        listCount += objRevisions.objECAD.Boards(0).nSilkKeepOuts
+        listCount += objRevisions.objECAD.Boards(0).nHoleKeepOuts
+        listCount += objRevisions.objECAD.Boards(0).nOtherOutlines
+        listCount += objRevisions.objECAD.Boards(0).nSoldermaskKeepOuts
         'listcount is being used to provide a max value for the progressbar and should only be initialized once
         lblCount.Text = " 0/" & listCount
 
@@ -367,7 +375,7 @@ Partial Public Class frmCWMain
                 ShowFeedback(langStr(40, False), NORMAL) 'this will auto-sort at the end of function objCADinterface.addComponentsToAssembly
             ElseIf clsOptions.Instance.FixComponents = False And clsOptions.Instance.FeatureTreeName > 0 Then
                 ShowFeedback(langStr(41, False), NORMAL)
-            ElseIf clsOptions.Instance.FixComponents And clsOptions.Instance.FeatureTreeName <> 0 Then
+            ElseIf clsOptions.Instance.FixComponents And clsOptions.Instance.FeatureTreeName = 0 Then
                 ShowFeedback(langStr(42, False), NORMAL)
             Else
                 ShowFeedback(langStr(6, False), NORMAL)

@@ -52,7 +52,7 @@ Partial Public Class frmCWMain
                     Dim frmECADInBoard As frmCWChild = Nothing
                     If Not frmECADChild Is Nothing Then
                         frmECADInBoard = frmECADChild
-                    Else
+                    ElseIf objrevisionsNew IsNot Nothing Then
                         frmECADInBoard = GetChildWindowFromBoardName(objrevisionsNew.BoardName)
                     End If
 
@@ -354,9 +354,8 @@ Partial Public Class frmCWMain
                                     objRevisions.AcceptRejectRevision(objRevisions.nRevisions - 1, True, True, False, True, False)
 
 
-                                    ' The return value is not used. Success here stays the
-                                    ' comparison result.
-                                    ApplyAllChangesToSW(objCompare.objResults)
+                                    ' A failed update is reported below, as for No.
+                                    Success = ApplyAllChangesToSW(objCompare.objResults)
 
                                     'rev status cannot be none for accept reject function to work 
                                     'and there can only be one revision if changes are made in cw in the child window
@@ -717,8 +716,8 @@ Partial Public Class frmCWMain
                 'Update the Name of the Board Component and add it to the assembly.
                 Dim board(0) As cwUDTDEF.clsBaseComponent
                 board(0) = objBoardChangesIn
-                ' The value returned is that of this add, whatever the steps above returned.
-                Success = objCADInterface.AddComponentsToAssembly(board, "", False, "", False, False)
+                ' It is added only when the steps above succeeded, and the add's result is returned.
+                If Success Then Success = objCADInterface.AddComponentsToAssembly(board, "", False, "", False, False)
 
             End If
 

@@ -148,9 +148,8 @@ Partial Public Class frmCWMain
                             NewItem.SubItems.Add(langStr(1591, objCompareIn.objResults.objECAD.Layers(i).name))
                             NewItem.ImageIndex = 35
                     End Select
-                    ' The layer height is passed as stored, unlike the board height below, which
-                    ' is divided by conversion and rounded.
-                    NewItem.SubItems.Add(langStr(1420, objCompareIn.objResults.objECAD.Layers(i).height) & suffix)
+                    ' The layer height is divided by conversion and rounded, as the board height below.
+                    NewItem.SubItems.Add(langStr(1420, Math.Round(objCompareIn.objResults.objECAD.Layers(i).height / conversion, 4)) & suffix)
                     NewItem.Tag = "LY," & i & ",0"
                     NewItem.ToolTipText = NewItem.Text & ": " & StrResult
 
@@ -184,8 +183,8 @@ Partial Public Class frmCWMain
                     NewItem = New ListViewItem
                     NewItem.Text = langStr(508) '"Board"
                     NewItem.SubItems.Add(langStr(1418))   '" Height: 
-                    ' Example of the board height: a stored height of 0.0508 with millimetre
-                    ' display gives 2; with mils, conversion is 1 and the value only goes through
+                    ' Example of the board height: a stored height of 0.0508 mm with mils display
+                    ' gives 2; with millimetres, conversion is 1 and the value only goes through
                     ' rounding.
                     NewItem.SubItems.Add(langStr(1420, Math.Round(objCompareIn.objResults.objECAD.Boards(0).Height / conversion, 4)) + suffix)
                     NewItem.ImageIndex = 24

@@ -125,8 +125,12 @@ Partial Public Class frmCWMain
                 FilesToSend = FilesToSend & rev3.fileName
             Next
             If cwOPTDEF.clsOptions.Instance.EDMDCommunication = 1 Then
-                Dim strSlagWort As String = langStr(1367, boards3(0).boardInfo.boardName)
-                MAPI.SendMail(cwOPTDEF.clsOptions.Instance.EDMDReceiverEmail, strSlagWort, "", FilesToSend)
+                Try
+                    Dim strSlagWort As String = langStr(1367, boards3(0).boardInfo.boardName)
+                    MAPI.SendMail(cwOPTDEF.clsOptions.Instance.EDMDReceiverEmail, strSlagWort, "", FilesToSend)
+                Catch ex As Exception
+                    MessageBox.Show("Error in sending email attachments!")
+                End Try
             End If
         End If
         ' Every revision is marked synchronised first. The new revision is then set back to False,

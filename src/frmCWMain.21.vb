@@ -437,7 +437,8 @@ Cancelled:
 
             End If
 
-            Return True
+            ' False when the save failed.
+            Return bGeneratedModel
 
         Catch ex As Exception
             ' Leaving the Models stage here is what stops BuildCADModelsFromAPI before its next

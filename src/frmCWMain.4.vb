@@ -659,7 +659,7 @@ Partial Public Class frmCWMain
             .HeaderText = clsLanguage.langStr(680)
             .BodyText = clsLanguage.langStr(681)
             If UseNewIcons Then
-                .BodyImage = CType(rm.GetObject("I_CWPlatedHole_20"), System.Drawing.Image)
+                .BodyImage = CType(rm.GetObject("I_CWPlatedHoles_20"), System.Drawing.Image)
             Else
                 .BodyImage = CType(rm.GetObject("PlatedHoles_16x16"), System.Drawing.Image)
             End If
@@ -713,7 +713,7 @@ Partial Public Class frmCWMain
             .HeaderText = clsLanguage.langStr(686)
             .BodyText = clsLanguage.langStr(687)
             If UseNewIcons Then
-                .BodyImage = CType(rm.GetObject("I_CWFilledArea_20"), System.Drawing.Image)
+                .BodyImage = CType(rm.GetObject("I_CWFilledAreas_20"), System.Drawing.Image)
             Else
                 .BodyImage = CType(rm.GetObject("Filled_Areas_16x16"), System.Drawing.Image)
             End If

@@ -241,7 +241,7 @@ Partial Public Class frmCWMain
 
             MarkLibraryComponents(objRevisions, False, False)
 
-            clsOptions.Instance.LastFolder = dlgOpen.FileName
+            clsOptions.Instance.LastFolder = strFile
             clsOptions.Instance.Save()
 
             objMRU.AddItem(strFile)

@@ -143,6 +143,7 @@ Partial Public Class frmCWMain
             If Not CADAssyCreated Then
 
                 ShowFeedback(clsLanguage.langStr(3, False), CWBuildOps.CWError)
+                Return False
 
             Else
 
@@ -166,8 +167,9 @@ Partial Public Class frmCWMain
 
             End If
         Catch ex As Exception
-            ' The Finally block still runs after this return, so the build stage, revision status
-            ' and menu are always restored.
+            ' The error is shown as a feedback line. The Finally block still runs after this
+            ' return, so the build stage, revision status and menu are always restored.
+            ShowFeedback(ex.Message, CWBuildOps.CWError)
             Return False
         Finally
             If Not objRevisions Is Nothing Then
@@ -268,14 +270,15 @@ Partial Public Class frmCWMain
                         objCADInterface.useTracesDecal = objSummaryForm.UseTraceDecals
                         objCADInterface.storeDecalsInModel = objSummaryForm.StoreDecalInModel
 
-                        ' The result is not checked, so pending revisions are accepted and the
-                        ' child form is refreshed even after a failed or cancelled build.
-                        ModelCADAssy()
+                        ' A failed build returns False before pending revisions are accepted. A
+                        ' cancelled one still accepts them and refreshes the child form.
+                        Dim built As Boolean = ModelCADAssy()
 
-                        If Not objRevisions Is Nothing Then
+                        If built AndAlso Not objRevisions Is Nothing Then
                             If objRevisions.AnyChangesOfType(clsRevision.RevisionStatus.Pending) Then objRevisions.AcceptPendingChanges()
                             objChildForm.DisplayData(True)
                         End If
+                        If Not built Then FormOnTop(False) : Return False
                     End If
 
                     FormOnTop(False)
@@ -406,6 +409,7 @@ StartModel:
 
                 'added because build could be cancelled when visibility filter is activated
                 If objRevisions.BuildStage <> clsECADRevisions.eBuildStage.BuildCAD Then
+                    objCADInterface.EndSWProgressBar()
                     Return objRevisions.BuildStage '3
                 End If
 
@@ -418,6 +422,7 @@ StartModel:
                 ' A failed model reporting 4 ends the whole group and hands 4 back to the caller.
                 ' Any other failure only shows feedback and the loop moves on.
                 If status = False And returnstatus = 4 Then
+                    objCADInterface.EndSWProgressBar()
                     Return 4
                 End If
 
@@ -433,10 +438,10 @@ StartModel:
                 End If
 
                 'if revisions is nothing then object manager was closed
-                If objRevisions Is Nothing Then Return enumBuildStatus.BuildCancelledByUser '3
+                If objRevisions Is Nothing Then objCADInterface.EndSWProgressBar() : Return enumBuildStatus.BuildCancelledByUser '3
 
                 'added because build could be cancelled when visibility filter is activated
-                If objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCancelledByVisFilter Then Return enumBuildStatus.BuildCancelledByUser '3
+                If objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCancelledByVisFilter Then objCADInterface.EndSWProgressBar() : Return enumBuildStatus.BuildCancelledByFilter '4
 
                 If status = True Then
                     ' Only active and passive parts are checked against the library here.

@@ -110,6 +110,7 @@ Partial Public Class frmCWMain
                                         lastButtonVal = clsOptions.Instance.LastOverwriteStatusForBoard
 
                                     End If
+                                    If formBrdOverwrite IsNot Nothing Then formBrdOverwrite.Dispose()
 
                                 End If
 
@@ -208,8 +209,7 @@ Partial Public Class frmCWMain
                             ' added. The generated path is replaced only if the download returns a
                             ' path.
                             path += ".sldprt"
-                            iReturn = objDatabase.GetPLMIDForDocument(path, plmid, False)
-                            swCADFunc.clsSWFunc.Instance.DownloadFileFromPlatform(plmid, swpath)
+                            If objDatabase.GetPLMIDForDocument(path, plmid, False) Then swCADFunc.clsSWFunc.Instance.DownloadFileFromPlatform(plmid, swpath)
 
                             If swpath <> "" Then
                                 ModelIn.CADPath = swpath

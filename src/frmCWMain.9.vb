@@ -44,10 +44,10 @@ Partial Public Class frmCWMain
       Dim blue As Byte
       Dim saturation As Byte
 
-      ' Copper is modelled in this method only in two cases: when this option is not PADS and
-      ' board 0 has copper, or when the option is FILLED. With PADS set, no copper, vias or filled
-      ' areas are built here.
-      If clsOptions.Instance.ModelCopperFeaturesAs = clsOptions.eModelCopperFeaturesAs.PADS Then
+      ' TRACES models the copper as traces and pads when board 0 has copper, FILLED as filled
+      ' areas, vias, pads and traces. With PADS set, no copper, vias or filled areas are built
+      ' here (the build summary skips their warnings too).
+      If clsOptions.Instance.ModelCopperFeaturesAs <> clsOptions.eModelCopperFeaturesAs.TRACES Then
         modelTracesAndPads = False
       Else
         modelTracesAndPads = True

@@ -693,6 +693,7 @@ Partial Public Class frmCWMain
         End If
       End If
     Catch ex As Exception
+      blnSuccess = False
     End Try
     Return blnSuccess
   End Function

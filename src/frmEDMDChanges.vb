@@ -370,11 +370,11 @@ Public Class frmEDMDChanges
                 End If
                 udtRev = DirectCast(nod.Tag, EDMDRevTag).UDTRev
                 If IsNothing(mEDMDRevs) = False Then
-                    If (IsNothing(changes) = False Or mEDMDRevs(0).MessageType = "New") Then
+                    If (IsNothing(changes) = False Or evRev.MessageType = "New") Then
                         mNew = True
                     End If
                 Else
-                    If (IsNothing(changes3X) = False Or mEDMD3XRevs(0).MessageType = "New") Then
+                    If (IsNothing(changes3X) = False Or ev3xRev.MessageType = "New") Then
                         mNew = True
                     End If
                 End If
@@ -389,9 +389,11 @@ Public Class frmEDMDChanges
                     ev3xRev.SetChanges(changes3X)
                 End If
                 ' Cleared for each message node, so each revision's SetChanges receives only the
-                ' changes ticked beneath that node.
+                ' changes ticked beneath that node, and only its own unticked instances move.
                 changes = Nothing
                 changes3X = Nothing
+                tickedInstances = Nothing
+                untickedInstances = Nothing
             Next
         End If
         Return mNew

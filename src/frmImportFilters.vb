@@ -110,8 +110,8 @@ Public Class frmImportFilters
                 With lvItem
                     .Text = sRule
                     .ImageIndex = CInt(tmpRuleGeometry)
-                    .EnsureVisible()
                     lvRules.Items.Add(lvItem)
+                    .EnsureVisible()
                 End With ' lvItem
 
             Next

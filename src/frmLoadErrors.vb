@@ -392,9 +392,10 @@ Public Class frmLoadErrors
     End Sub
 
     Private Sub frmLoadError_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Load runs when the form is first shown. If SetMessage ran before that, this disables
-        ' View even when the first selected item had enabled it.
+        ' Load runs when the form is first shown. View is disabled, then enabled again when the
+        ' item SetMessage selected supports viewing.
         btnView.Enabled = False
+        lvErrors_SelectedIndexChanged(lvErrors, EventArgs.Empty)
     End Sub
 
     Private Sub btnView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnView.Click

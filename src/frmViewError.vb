@@ -41,8 +41,7 @@ Public Class frmViewError
             ' The scratch folder may not exist yet (nothing else creates it).
             Directory.CreateDirectory(TmpFile.Substring(0, TmpFile.LastIndexOf("\")))
             Dim fsFile As New FileStream(TmpFile, FileMode.Create)
-            Dim swFile As New StreamWriter(fsFile)
-            Using sr As StreamReader = New StreamReader(FileName)
+            Using sr As StreamReader = New StreamReader(FileName), swFile As New StreamWriter(fsFile)
                 Application.DoEvents()
 
                 Do While Not sr.EndOfStream
@@ -50,7 +49,7 @@ Public Class frmViewError
 
                     If lLineCount >= lFirst And lLineCount <= lLast Then
                         ' Printed numbers are one-based, one more than lLineCount.
-                        swFile.WriteLine(CDbl(lLineCount.ToString.PadLeft(8)) + 1 & ">  " & tmpStr)
+                        swFile.WriteLine((lLineCount + 1).ToString.PadLeft(8) & ">  " & tmpStr)
 
                     End If
                     ' Reading stops once past the window. Reaching end of file also counts as

@@ -282,12 +282,18 @@ Public Class JobsFilesTests
     Public Sub A9_ClosingAChangedBoardAsksToSaveAndCancelKeepsIt()
         OnBoard("close", Sub(frm, file)
             frm.OpenECADFile(Board("other"))
-            Moved(frm)
+            Dim r1 = Child(frm).GetobjRevisions.objECAD.Boards(0).Components(0).Instances(0)
+            r1.Xpos = 1 : ClickItem(frm, "btnSave")           ' saved with R1 at x = 1...
+            r1.Xpos = 1.5                                      ' ...then moved: the number differs in its high bytes alone
             Dim w = Child(frm)
             Answer(Press("Cancel"))
             w.Close()
             Application.DoEvents()
             Assert.Equal(2, frm.MdiChildren.Length)
+            Answer(Press("Yes"), Press("Cancel"))              ' Yes to saving, then the save dialog cancelled
+            w.Close()
+            Application.DoEvents()
+            Assert.Equal((0, 2), (PendingAnswers(), frm.MdiChildren.Length))
             frm.MdiChildren.First(Function(c) c IsNot w).Activate() ' the changed board's window is the inactive one now
             Application.DoEvents()
             Answer(Say("No"))

@@ -530,21 +530,31 @@ Public Class JobsViewTests
         End Try
     End Sub
 
-    ' F2: a component with a library model is let go of (frmDelete, Yes).
+    ' F2: a component with a library model is let go of (frmDelete, Yes), its model file deleted too; with
+    ' DotWorks the dialog names the file alone.
     <Fact>
     Public Sub DisassociateRemovesTheLibraryEntry()
-        Dim model = Path.Combine(folder, "r.sldprt")
+        Dim model = Path.Combine(folder, "r.sldprt"), opts = cwOPTDEF.clsOptions.Instance
         File.WriteAllText(model, "")
         clsLibrary.Instance.AddComponent(New clsComponent With {.Name = "R0805", .PartNumber = "RES 10K", .CADPath = model}, "")
         Run(Sub(frm, child)
                 Dim c = child.GetobjRevisions.objECAD.Boards(0).Components(0)
                 Assert.Equal(clsBaseComponent.enmBuildStatus.CAD, c.Buildstatus)
                 Pick(child, "R0805 (RES 10K)")
-                Answer(Press("Yes"))
-                Command(child, "Remove Association")
+                Answer(Sub(d)
+                           DirectCast(Member(d, "chkDeleteParts"), CheckBox).Checked = True
+                           Press("Yes")(d)
+                       End Sub)
+                opts.IsSwXDotWorks = True
+                Try
+                    Command(child, "Remove Association")
+                Finally
+                    opts.IsSwXDotWorks = False
+                End Try
                 Assert.Equal((clsBaseComponent.enmBuildStatus.Database, ""), (c.Buildstatus, c.CADPath))
             End Sub)
         Assert.False(clsLibrary.Instance.IsComponentInLibrary(New clsComponent With {.Name = "R0805", .PartNumber = "RES 10K"}, False, True, False, False))
+        Assert.False(File.Exists(model))
     End Sub
 
     ' F4: a decision in the revision tree changes the board, redraws it (F6, major change) and sets the ribbon;

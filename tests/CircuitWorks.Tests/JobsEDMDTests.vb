@@ -313,6 +313,34 @@ Public Class JobsEDMDTests
         End Try
     End Sub
 
+    ' J1 answering two changes at once: R2 unticked under the first is held back from that revision alone.
+    <Fact>
+    Public Sub SyncHoldsBackTheInstancesUntickedUnderEachRevision()
+        Dim baseline = EcadBaseline()
+        Dim frm = NewMain()
+        Try
+            Assert.True(frm.OpenECADFile(baseline))
+            Dim revs = Child(frm).objRevisions
+            Assert.True(frm.OpenECADFile(EcadChange(baseline, "ECAD_Change_1.idx")))
+            Assert.True(frm.OpenECADFile(EcadChange(baseline, "ECAD_Change_2.idx", {25.0, 15.0})))
+            Dim tv = Child(frm).ctlUDTTree2.Controls.OfType(Of TreeView)().Single()
+            For Each rev In {"Revision 1", "Revision 2"}
+                tv.SelectedNode = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text.StartsWith(rev))
+                tv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(m) m.Text = "Accept Change").PerformClick()
+            Next
+            Answer(Sub(d)
+                       AllControls(d).OfType(Of AdvTree)().Single().Nodes(0).Nodes.Cast(Of Node)().Single(Function(n) n.Cells(0).Text = "R2").Cells(0).Checked = False
+                       Press("OK")(d)
+                   End Sub)
+            ClickItem(frm, "btnSync")
+            Dim held = revs.Revisions(3)                       ' the first change's R2, held back as a revision of its own
+            Assert.Equal(("ECAD_Change_1.idx", 40.0), (held.EDMDChangeFile, Inst(held.objECAD.Boards(0), "R2").Xpos))
+            Assert.Equal(25.0, Inst(revs.Revisions(2).objECAD.Boards(0), "R2").Xpos)
+        Finally
+            Done(frm)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub InboxListsOpensShowsTheCurrentBoardsAndDeletesMessages()
         Dim pcb1 = EcadBaseline(), pcb2 = EcadBaseline("PCB2")

@@ -1317,7 +1317,6 @@ Public Class frmCWChild
     ''' </summary>
     Private Function GetUniqueID(ByRef objECADin As cwUDTDEF.clsUDTDEF) As String
         Dim sha1 As New System.Security.Cryptography.SHA1CryptoServiceProvider
-        Dim ascii As New System.Text.ASCIIEncoding
         Dim bytes() As Byte
         Dim hash As String
         Try
@@ -1326,11 +1325,9 @@ Public Class frmCWChild
             Dim bf As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter = _
             New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
             bf.Serialize(ms, objECADin)
-            ms.Position = 0
-            Dim sr As New StreamReader(ms)
             bytes = DirectCast(ms, MemoryStream).ToArray()
             hash = Convert.ToBase64String(sha1.ComputeHash(bytes))
-            sr.Close()
+            ms.Close()
             Return hash
         Catch ex As Exception
             Return ""

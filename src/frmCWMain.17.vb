@@ -135,11 +135,12 @@ Partial Public Class frmCWMain
                 End If
             ' PK is saved as a test-point keepout, SK as a silk keepout.
             Case "PK", "SK" 'Board Keepout Areas
+                Dim keepoutType = If(myNodeType = "PK", clsBaseComponent.ComponentType.TestPKeepOut, clsBaseComponent.ComponentType.kSilkKeepout)
                 If ctlOutline.Visible = True Then
                     If myRevisionID < 2 Then
-                        ctlOutline.SaveUDT(objRevisions.latest, If(myNodeType = "PK", clsBaseComponent.ComponentType.TestPKeepOut, clsBaseComponent.ComponentType.kSilkKeepout), myCptID - 1, 0)
+                        ctlOutline.SaveUDT(objRevisions.latest, keepoutType, myCptID - 1, 0)
                     Else
-                        ctlOutline.SaveUDT(objRevisions.Revisions(myRevisionID - 2), If(myNodeType = "PK", clsBaseComponent.ComponentType.TestPKeepOut, clsBaseComponent.ComponentType.kSilkKeepout), myCptID - 1, 1)
+                        ctlOutline.SaveUDT(objRevisions.Revisions(myRevisionID - 2), keepoutType, myCptID - 1, 1)
                     End If
                 End If
             Case "CI" 'Board Keepin Areas

@@ -96,6 +96,21 @@ Public Class JobsEDMDTests
         Return DirectCast(frm.MdiChildren(i), frmCWChild)
     End Function
 
+    ' Runs the revision tree's command cmd on the revision whose caption starts with rev.
+    Private Shared Sub Decide(ByVal frm As frmCWMain, ByVal rev As String, ByVal cmd As String)
+        Dim tv = Child(frm).ctlUDTTree2.Controls.OfType(Of TreeView)().Single()
+        tv.SelectedNode = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text.StartsWith(rev))
+        tv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(m) m.Text = cmd).PerformClick()
+    End Sub
+
+    ' Answers the Sync dialog with R2 unticked under the first revision.
+    Private Shared Sub AnswerWithR2Unticked()
+        Answer(Sub(d)
+                   AllControls(d).OfType(Of AdvTree)().Single().Nodes(0).Nodes.Cast(Of Node)().Single(Function(n) n.Cells(0).Text = "R2").Cells(0).Checked = False
+                   Press("OK")(d)
+               End Sub)
+    End Sub
+
     Private Shared Function MailList(ByVal frm As frmCWMain) As AdvTree
         Return DirectCast(Member(frm, "tvProgress"), AdvTree)
     End Function
@@ -250,27 +265,19 @@ Public Class JobsEDMDTests
             Assert.Equal(3, revs.nRevisions)
 
             ' the user accepts it in the revision tree and answers with R2 unticked: R1 is accepted, R2 held back
-            Dim tv = Child(frm).ctlUDTTree2.Controls.OfType(Of TreeView)().Single()
-            Dim decide = Sub(rev As String, cmd As String)
-                             tv.SelectedNode = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text.StartsWith(rev))
-                             tv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(m) m.Text = cmd).PerformClick()
-                         End Sub
-            decide("Revision 2", "Accept Change")
-            Answer(Sub(d)
-                       AllControls(d).OfType(Of AdvTree)().Single().Nodes(0).Nodes.Cast(Of Node)().Single(Function(n) n.Cells(0).Text = "R2").Cells(0).Checked = False
-                       Press("OK")(d)
-                   End Sub)
+            Decide(frm, "Revision 2", "Accept Change")
+            AnswerWithR2Unticked()
             ClickItem(frm, "btnSync")
             Dim response = Assert.Single(written().Where(Function(f) f.Contains("MCAD_Response_")))
             Assert.Contains("IsAccepted>true<", File.ReadAllText(response))
             Assert.Equal(2, Directory.GetFiles(mOutbox, "*.eml").Length)
             ' rejecting the held-back R2 puts it back where it was; that answer is sent, and the build agrees
-            decide("Revision 3", "Reject Change")
+            Decide(frm, "Revision 3", "Reject Change")
             Dim xOf = Function(d As clsUDTDEF) d.Boards(0).Components(0).Instances.ToDictionary(Function(i) i.RefDes, Function(i) Math.Round(i.Xpos, 2))
             Assert.Equal(20.0, xOf(revs.objECAD)("R2"))
-            decide("Revision 3", "Undo Decision")                ' undone: R2 is moved again, to be decided anew
+            Decide(frm, "Revision 3", "Undo Decision")           ' undone: R2 is moved again, to be decided anew
             Assert.Equal(40.0, xOf(revs.objECAD)("R2"))
-            decide("Revision 3", "Reject Change")
+            Decide(frm, "Revision 3", "Reject Change")
             Assert.Equal(20.0, xOf(revs.objECAD)("R2"))
             Answer(Press("OK"))
             ClickItem(frm, "btnSync")
@@ -283,7 +290,7 @@ Public Class JobsEDMDTests
             Assert.Equal(clsRevision.RevisionStatus.REV_CURRENT, revs.Revisions(2).Status)
             ' a further change moves R2 to (25, 15): the update of the built board applies it with no question of a board change
             Assert.True(frm.OpenECADFile(EcadChange(baseline, "ECAD_Change_2.idx", {25.0, 15.0})))
-            decide("Revision 4", "Accept Change")
+            Decide(frm, "Revision 4", "Accept Change")
             Dim said = ""
             Answer(Sub(d)
                        said = TextOf(d)
@@ -323,15 +330,9 @@ Public Class JobsEDMDTests
             Dim revs = Child(frm).objRevisions
             Assert.True(frm.OpenECADFile(EcadChange(baseline, "ECAD_Change_1.idx")))
             Assert.True(frm.OpenECADFile(EcadChange(baseline, "ECAD_Change_2.idx", {25.0, 15.0})))
-            Dim tv = Child(frm).ctlUDTTree2.Controls.OfType(Of TreeView)().Single()
-            For Each rev In {"Revision 1", "Revision 2"}
-                tv.SelectedNode = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text.StartsWith(rev))
-                tv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(m) m.Text = "Accept Change").PerformClick()
-            Next
-            Answer(Sub(d)
-                       AllControls(d).OfType(Of AdvTree)().Single().Nodes(0).Nodes.Cast(Of Node)().Single(Function(n) n.Cells(0).Text = "R2").Cells(0).Checked = False
-                       Press("OK")(d)
-                   End Sub)
+            Decide(frm, "Revision 1", "Accept Change")
+            Decide(frm, "Revision 2", "Accept Change")
+            AnswerWithR2Unticked()
             ClickItem(frm, "btnSync")
             Dim held = revs.Revisions(3)                       ' the first change's R2, held back as a revision of its own
             Assert.Equal(("ECAD_Change_1.idx", 40.0), (held.EDMDChangeFile, Inst(held.objECAD.Boards(0), "R2").Xpos))

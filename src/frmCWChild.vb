@@ -442,7 +442,7 @@ Public Class frmCWChild
         Dim LibraryOut As String
         Dim DialogResult As DialogResult
         Dim vbResult As DialogResult
-        Dim BoardName As String
+        Dim FormatName As String
         Dim SaveResult As Boolean
         Dim SourceFormat As eSourceFormat
 
@@ -465,8 +465,7 @@ Public Class frmCWChild
         ' A board loaded from PADS needs this confirmation before any save, including a silent
         ' save to its existing path.
         If objRevisions.SourceFormat = eSourceFormat.PADS Then
-            Dim Result As MsgBoxResult = DevComponents.DotNetBar.MessageBoxEx.Show(langStr(1550) & vbCrLf & langStr(1551), Appname, MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2)
-            If Result <> DialogResult.Yes Then Return False
+            If DevComponents.DotNetBar.MessageBoxEx.Show(langStr(1550) & vbCrLf & langStr(1551), Appname, MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) <> DialogResult.Yes Then Return False
         End If
 
 
@@ -543,14 +542,14 @@ Public Class frmCWChild
                     LibraryOut = BoardFileIn & "pro"
                     BoardFileIn = BoardFileIn & "brd"
                     SourceFormat = eSourceFormat.IDF20
-                    BoardName = "IDF 2.0"
+                    FormatName = "IDF 2.0"
 
                 Case 3  'bdf/ldf
 
                     LibraryOut = BoardFileIn & "ldf"
                     BoardFileIn = BoardFileIn & "bdf"
                     SourceFormat = eSourceFormat.IDF20
-                    BoardName = "IDF 2.0"
+                    FormatName = "IDF 2.0"
 
 
                 Case 4  'idb/idl
@@ -558,7 +557,7 @@ Public Class frmCWChild
                     LibraryOut = BoardFileIn & "idl"
                     BoardFileIn = BoardFileIn & "idb"
                     SourceFormat = eSourceFormat.IDF20
-                    BoardName = "IDF 2.0"
+                    FormatName = "IDF 2.0"
 
 
                 Case 5  'brd/lib
@@ -566,102 +565,102 @@ Public Class frmCWChild
                     LibraryOut = BoardFileIn & "lib"
                     BoardFileIn = BoardFileIn & "brd"
                     SourceFormat = eSourceFormat.IDF20
-                    BoardName = "IDF 2.0"
+                    FormatName = "IDF 2.0"
 
                 Case 6  'emn/emp
 
                     LibraryOut = BoardFileIn & "emp"
                     BoardFileIn = BoardFileIn & "emn"
                     SourceFormat = eSourceFormat.IDF30
-                    BoardName = "IDF 3.0"
+                    FormatName = "IDF 3.0"
 
                 Case 7 'brd/pro
 
                     LibraryOut = BoardFileIn & "pro"
                     BoardFileIn = BoardFileIn & "brd"
                     SourceFormat = eSourceFormat.IDF30
-                    BoardName = "IDF 3.0"
+                    FormatName = "IDF 3.0"
 
                 Case 8 ' bdf/ldf
 
                     LibraryOut = BoardFileIn & "ldf"
                     BoardFileIn = BoardFileIn & "bdf"
                     SourceFormat = eSourceFormat.IDF30
-                    BoardName = "IDF 3.0"
+                    FormatName = "IDF 3.0"
 
                 Case 9 'idb/idl
 
                     LibraryOut = BoardFileIn & "idl"
                     BoardFileIn = BoardFileIn & "idb"
                     SourceFormat = eSourceFormat.IDF30
-                    BoardName = "IDF 3.0"
+                    FormatName = "IDF 3.0"
                 Case 10 'brd/lib
 
                     LibraryOut = BoardFileIn & "lib"
                     BoardFileIn = BoardFileIn & "brd"
                     SourceFormat = eSourceFormat.IDF30
-                    BoardName = "IDF 3.0"
+                    FormatName = "IDF 3.0"
                 Case 11 'idf
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "idf"
                     SourceFormat = eSourceFormat.IDF40
-                    BoardName = "IDF 4.0"
+                    FormatName = "IDF 4.0"
                 Case 12 'udt
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "cwx"
                     SourceFormat = eSourceFormat.UDT
-                    BoardName = ShortAppname & " Data File"
+                    FormatName = ShortAppname & " Data File"
 
                 Case 13 'PADS
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "asc"
                     SourceFormat = eSourceFormat.PADS
-                    BoardName = "PowerPCB 2007"
+                    FormatName = "PowerPCB 2007"
 
                 Case 14 'EDMD 1.2 Baseline
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "idx"
                     SourceFormat = eSourceFormat.EDMD120
-                    BoardName = "ProStep EDMD"
+                    FormatName = "ProStep EDMD"
 
                 Case 15 'EDMD 2.0 Baseline
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "idx"
                     SourceFormat = eSourceFormat.EDMD200
-                    BoardName = "ProStep EDMD"
+                    FormatName = "ProStep EDMD"
 
                 Case 16 'EDMD 3.0 Baseline
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "idx"
                     SourceFormat = eSourceFormat.EDMD300
-                    BoardName = "ProStep EDMD"
+                    FormatName = "ProStep EDMD"
 
                 Case 17 'EDMD 1.2 Archive
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "idz"
                     SourceFormat = eSourceFormat.EDMD120
-                    BoardName = "ProStep EDMD"
+                    FormatName = "ProStep EDMD"
 
                 Case 18 'EDMD 2.0 Archive
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "idz"
                     SourceFormat = eSourceFormat.EDMD200
-                    BoardName = "ProStep EDMD"
+                    FormatName = "ProStep EDMD"
 
                 Case 19 'EDMD 3.0 Archive
 
                     LibraryOut = ""
                     BoardFileIn = BoardFileIn & "idz"
                     SourceFormat = eSourceFormat.EDMD300
-                    BoardName = "ProStep EDMD"
+                    FormatName = "ProStep EDMD"
 
                 ' FilterIndex 1 lands here, meaning IDF 2.0 with .emn/.emp.
                 Case Else
@@ -669,7 +668,7 @@ Public Class frmCWChild
                     LibraryOut = BoardFileIn & "emp"
                     BoardFileIn = BoardFileIn & "emn"
                     SourceFormat = eSourceFormat.IDF20
-                    BoardName = "IDF 2.0"
+                    FormatName = "IDF 2.0"
 
             End Select
 
@@ -725,11 +724,10 @@ Public Class frmCWChild
             End If
 
             If SaveResult = True Then
-                DevComponents.DotNetBar.MessageBoxEx.Show(langStr(22, BoardName, BoardFileIn), Appname, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                DevComponents.DotNetBar.MessageBoxEx.Show(langStr(22, FormatName, BoardFileIn), Appname, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
-                ' vbResult holds a DialogResult but is compared with MsgBoxResult.Cancel. Both
-                ' enums give Cancel the value 2, so a cancelled dialog shows no failure message.
-                If vbResult <> MsgBoxResult.Cancel Then DevComponents.DotNetBar.MessageBoxEx.Show(langStr(23, BoardName), Appname, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                ' A cancelled dialog shows no failure message.
+                If vbResult <> System.Windows.Forms.DialogResult.Cancel Then DevComponents.DotNetBar.MessageBoxEx.Show(langStr(23, FormatName), Appname, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
 
         Else
@@ -767,15 +765,15 @@ Public Class frmCWChild
     ''' </summary>
     Private Sub AssociateDotWorksComponent(ByVal cpt As Integer)
         Dim Component As cwUDTDEF.clsComponent
-        Dim BoardFile As String = ""
+        Dim CADFile As String = ""
         Dim swDocID As String = ""
         Dim Ret As Boolean = False
 
         Component = objRevisions.latest.objECAD.Boards(0).Components(cpt - 1)
 
-        Ret = swCADFunc.clsSWFunc.Instance.GetFileNameAndDocID("", BoardFile, swDocID)
-        If Ret = True And BoardFile <> "" Then
-            Component.CADPath = BoardFile
+        Ret = swCADFunc.clsSWFunc.Instance.GetFileNameAndDocID("", CADFile, swDocID)
+        If Ret = True And CADFile <> "" Then
+            Component.CADPath = CADFile
             Component.swDocID = swDocID
             If Me.objDatabase.IsComponentInLibrary(Component, False, True, False, False) Then
                 Ret = Me.objDatabase.UpdateComponent(Component.ID, Component, "")
@@ -793,9 +791,9 @@ Public Class frmCWChild
             RaiseEvent ShowProperties(1, False)
 
             If Ret Then
-                MsgBox(langStr(1665, IO.Path.GetFileName(BoardFile), Component.Name), MsgBoxStyle.Information, Appname)
+                MsgBox(langStr(1665, IO.Path.GetFileName(CADFile), Component.Name), MsgBoxStyle.Information, Appname)
             Else
-                MsgBox(langStr(1666, IO.Path.GetFileName(BoardFile), Component.Name), MsgBoxStyle.Critical, Appname)
+                MsgBox(langStr(1666, IO.Path.GetFileName(CADFile), Component.Name), MsgBoxStyle.Critical, Appname)
             End If
 
         End If
@@ -805,7 +803,7 @@ Public Class frmCWChild
     Private Sub ctlUDTTree_Associate(ByVal cpt As Integer) Handles ctlUDTTree.Associate
         Dim Component As cwUDTDEF.clsComponent
         Dim dlgOpenFile As New OpenFileDialog()
-        Dim BoardFile As String = ""
+        Dim CADFile As String = ""
         Dim Ret As Boolean
 
         If cwOPTDEF.clsOptions.Instance().IsSwXDotWorks Then
@@ -825,8 +823,8 @@ Public Class frmCWChild
             End With
             If dlgOpenFile.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 
-                BoardFile = dlgOpenFile.FileName
-                cwOPTDEF.clsOptions.Instance.LastLibraryFolder = IO.Path.GetDirectoryName(BoardFile)
+                CADFile = dlgOpenFile.FileName
+                cwOPTDEF.clsOptions.Instance.LastLibraryFolder = IO.Path.GetDirectoryName(CADFile)
 
                 ' Options are persisted right away, so LastLibraryFolder is kept even if the
                 ' database step fails.
@@ -835,7 +833,7 @@ Public Class frmCWChild
                 ' The library lookup runs before CADPath is replaced, so it sees the component as
                 ' it was.
                 Dim InLibrary As Boolean = Me.objDatabase.IsComponentInLibrary(Component, False, True, False, False)
-                Component.CADPath = BoardFile
+                Component.CADPath = CADFile
 
                 If InLibrary Then
                     Ret = Me.objDatabase.UpdateComponent(Component.ID, Component, "")
@@ -852,9 +850,9 @@ Public Class frmCWChild
                 RaiseEvent ShowProperties(1, False)
 
                 If Ret Then
-                    MsgBox(langStr(1665, BoardFile, Component.Name), MsgBoxStyle.Information, Appname)
+                    MsgBox(langStr(1665, CADFile, Component.Name), MsgBoxStyle.Information, Appname)
                 Else
-                    MsgBox(langStr(1666, BoardFile, Component.Name), MsgBoxStyle.Critical, Appname)
+                    MsgBox(langStr(1666, CADFile, Component.Name), MsgBoxStyle.Critical, Appname)
                 End If
 
             End If
@@ -873,7 +871,7 @@ Public Class frmCWChild
         Dim i As Integer
         Dim Component As cwUDTDEF.clsComponent
         Dim frmDeleteComponent As New frmDelete
-        Dim BoardFile As String = ""
+        Dim CADFile As String = ""
 
 
         Try
@@ -882,9 +880,9 @@ Public Class frmCWChild
                 Component = objRevisions.latest.objECAD.Boards(0).Components(objRevisions.selectedItems(i).cptID - 1)
 
                 If Component.Buildstatus = enmBuildStatus.CAD Then
-                    BoardFile = Component.CADPath
+                    CADFile = Component.CADPath
                     ' With DotWorks the dialog shows only the file name.
-                    frmDeleteComponent.SetCaption(Component.Name, If(cwOPTDEF.clsOptions.Instance().IsSwXDotWorks, System.IO.Path.GetFileName(BoardFile), BoardFile))
+                    frmDeleteComponent.SetCaption(Component.Name, If(cwOPTDEF.clsOptions.Instance().IsSwXDotWorks, System.IO.Path.GetFileName(CADFile), CADFile))
                     frmDeleteComponent.ShowDialog()
 
                     ' Only DeleteStatus 2 proceeds. It is reset to 0 after each item so the reused
@@ -901,8 +899,8 @@ Public Class frmCWChild
                             DevComponents.DotNetBar.MessageBoxEx.Show(cwLanguage.clsLanguage.langStr(341, Component.Name), Appname, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
                         End If
-                        If frmDeleteComponent.DeleteParts = True AndAlso System.IO.File.Exists(BoardFile) Then
-                            System.IO.File.Delete(BoardFile)
+                        If frmDeleteComponent.DeleteParts = True AndAlso System.IO.File.Exists(CADFile) Then
+                            System.IO.File.Delete(CADFile)
                         End If
 
                         frmDeleteComponent.DeleteStatus = 0
@@ -912,7 +910,7 @@ Public Class frmCWChild
             Next
         Catch ex As Exception
 
-            DevComponents.DotNetBar.MessageBoxEx.Show(cwLanguage.clsLanguage.langStr(341, BoardFile) & " " & cwLanguage.clsLanguage.langStr(342), Appname, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            DevComponents.DotNetBar.MessageBoxEx.Show(cwLanguage.clsLanguage.langStr(341, CADFile) & " " & cwLanguage.clsLanguage.langStr(342), Appname, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             Me.Cursor = Cursors.Default
         End Try
@@ -1203,7 +1201,6 @@ Public Class frmCWChild
                 SaveData = (New cwUDTIDF4.clsUDTIDF4).UDTtoIDF4file(objRevisions, BoardFile)
 
             Case eSourceFormat.PADS
-                Dim ser As New cwUDTDEF.clsSerializer
                 ' Convert to PADS.
                 Dim padsData As cwPADSUDT.clsPADS = cwPADSUDT.clsPADS.FromUDT(objRevisions, CType(cwOPTDEF.clsOptions.Instance.PADSExportUnits, cwPADSUDT.clsPADS.UnitsEnum), cwOPTDEF.clsOptions.Instance.PADSSwapNameExport)
                 SaveData = padsData.ToFile(BoardFile)
@@ -1540,7 +1537,7 @@ Public Class frmCWChild
     Private Sub frmCWChild_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         Dim vbResult As MsgBoxResult
-        Dim data As Boolean
+        Dim HasChanges As Boolean
         Dim DialogResult As DialogResult
 
 
@@ -1562,31 +1559,28 @@ Public Class frmCWChild
         End If
 
 
-        Dim CW_Text As String
-
         Cursor.Current = Cursors.WaitCursor
 
         ' Any difference from the baseline counts as unsaved changes, including the "0" stored by
         ' SetDirtyFlag. Serializing and hashing the whole board can take a moment, hence the wait
         ' cursor.
         If GetUniqueID(objRevisions.objECAD) <> DirtyFlag Then
-            data = True
+            HasChanges = True
 
         Else
-            data = False
+            HasChanges = False
         End If
 
 
         Cursor.Current = Cursors.Default
 
-        If data = True Then
+        If HasChanges = True Then
 
 
             ' Revisions still in Changed status need a Yes to continue; No and Cancel keep the
             ' form open.
             If objRevisions.AnyChangesOfType(clsRevision.RevisionStatus.Changed) Then
-                CW_Text = langStr(1339, Me.Text)
-                DialogResult = DevComponents.DotNetBar.MessageBoxEx.Show(CW_Text, cwOPTDEF.clsOptions.Instance.ShortAppName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning)
+                DialogResult = DevComponents.DotNetBar.MessageBoxEx.Show(langStr(1339, Me.Text), cwOPTDEF.clsOptions.Instance.ShortAppName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning)
                 If DialogResult <> DialogResult.Yes Then
                     e.Cancel = True
                     Exit Sub
@@ -1597,8 +1591,7 @@ Public Class frmCWChild
             ' close without asking.
             If objRevisions.nRevisions = 1 Then
                 If Not IsAPICall Then
-                    CW_Text = langStr(152, Me.Text)
-                    DialogResult = DevComponents.DotNetBar.MessageBoxEx.Show(CW_Text, cwOPTDEF.clsOptions.Instance.ShortAppName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+                    DialogResult = DevComponents.DotNetBar.MessageBoxEx.Show(langStr(152, Me.Text), cwOPTDEF.clsOptions.Instance.ShortAppName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
                 Else
                     DialogResult = System.Windows.Forms.DialogResult.No
                 End If

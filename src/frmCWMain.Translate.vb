@@ -444,11 +444,9 @@ Partial Public Class frmCWMain
         ' the group is narrower than 182, and a group already 200 wide is left alone. A zero
         ' height leaves the height unconstrained, and this step only ever raises the minimum
         ' width.
-        Dim size1 As Size = TextRenderer.MeasureText(rbSolidWorks.Text, Me.Font)
-        Dim textwith As Integer = size1.Width
-        If rbSolidWorks.Width < textwith + 32 Then
-            Dim spacer As New Size(textwith + 32, 0)
-            rbSolidWorks.MinimumSize = spacer
+        Dim textWidth As Integer = TextRenderer.MeasureText(rbSolidWorks.Text, Me.Font).Width
+        If rbSolidWorks.Width < textWidth + 32 Then
+            rbSolidWorks.MinimumSize = New Size(textWidth + 32, 0)
         End If
 
         ' preview tab:

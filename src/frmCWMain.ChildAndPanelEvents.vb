@@ -503,7 +503,7 @@ Partial Public Class frmCWMain
             For lPtr As Integer = 0 To .ctlPreview.SelectedInstances.Count - 1
                 ' Only non-null keys are checked. A parentComponent that is neither Nothing nor a
                 ' clsComponent makes the CType throw.
-                Dim lInst As cwUDTDEF.clsInstance = CType(.ctlPreview.SelectedInstances.Keys(lPtr), cwUDTDEF.clsInstance)
+                Dim lInst As cwUDTDEF.clsInstance = .ctlPreview.SelectedInstances.Keys(lPtr)
                 If Not IsNothing(lInst) Then
                     If Not IsNothing(CType(lInst.parentComponent, cwUDTDEF.clsComponent)) Then
                         lFlushSelectedSet = True

@@ -199,8 +199,7 @@ Partial Public Class frmCWMain
                 If GetChildWindowFromFileName(InComponent) Is Nothing Then OpenECADFile(InComponent)
 
                 ' Looked up again after opening. This is still Nothing if the file did not open.
-                Dim frmECADChild As frmCWChild = GetChildWindowFromFileName(InComponent)
-                Return frmECADChild
+                Return GetChildWindowFromFileName(InComponent)
             End If
         End If
 
@@ -294,7 +293,7 @@ Partial Public Class frmCWMain
                                             objRevisionsCW.BoardName, True, clsOptions.Instance.IgnoreFilteredCpts, False, FileOut, True, True, clsOptions.Instance.UseNewIDX3Project)
 
 
-                Dim phase2Ccompare As New clsCWCompare
+                Dim phase2Compare As New clsCWCompare
 
                 'check for changes to pending changes first
                 If objRevisionsCW.nRevisions > 1 Then
@@ -303,7 +302,7 @@ Partial Public Class frmCWMain
                     ' against the first-pass results.
                     If clsOptions.Instance.EDMDCheckChangeInSW And objCompare.objResults.objECAD.nBoards > 0 Then
 
-                        Success = phase2Ccompare.Compare(objRevisionsCW.Revisions(objRevisionsCW.nRevisions - 1),
+                        Success = phase2Compare.Compare(objRevisionsCW.Revisions(objRevisionsCW.nRevisions - 1),
                                                         objRevisionsCW.SourceAppVersion,
                                                         objCompare.objResults,
                                                         objRevisionsCW.SourceAppVersion,
@@ -314,7 +313,7 @@ Partial Public Class frmCWMain
                     End If
                 Else
                     ' With a single revision, the second pass is the first-pass compare itself.
-                    phase2Ccompare = objCompare
+                    phase2Compare = objCompare
 
                 End If
 
@@ -323,11 +322,11 @@ Partial Public Class frmCWMain
 
                     ' If the second pass never ran, it holds no results. In that case the
                     ' first-pass results are applied directly.
-                    If phase2Ccompare.objResults IsNot Nothing Then
+                    If phase2Compare.objResults IsNot Nothing Then
 
-                        If phase2Ccompare.objResults.objECAD.nBoards > 0 Then
+                        If phase2Compare.objResults.objECAD.nBoards > 0 Then
 
-                            DisplayCompareResults(phase2Ccompare)
+                            DisplayCompareResults(phase2Compare)
                             Cursor = Cursors.Default
 
 
@@ -349,7 +348,7 @@ Partial Public Class frmCWMain
 
                                     ' The slot AddRevision just created is replaced by the
                                     ' second-pass results.
-                                    objRevisions.Revisions(objRevisions.nRevisions - 1) = phase2Ccompare.objResults.CopyOf
+                                    objRevisions.Revisions(objRevisions.nRevisions - 1) = phase2Compare.objResults.CopyOf
 
                                     objRevisions.AcceptRejectRevision(objRevisions.nRevisions - 1, True, True, False, True, False)
 
@@ -459,8 +458,7 @@ Partial Public Class frmCWMain
                         ' "PCB" match.
                         Dim msg As String = langStr(2401, AssyName, objRevisionsCW.BoardName)
                         Dim msg2 As String = langStr(2402)
-                        Dim mes As String = (msg & vbCrLf & msg2)
-                        UpdateConfirm = ShowMessage(mes.ToCharArray, MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2)
+                        UpdateConfirm = ShowMessage(msg & vbCrLf & msg2, MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2)
 
                         ' Declining the mismatch returns True with nothing transferred.
                         If UpdateConfirm <> Windows.Forms.DialogResult.Yes Then Return True
@@ -602,7 +600,7 @@ Partial Public Class frmCWMain
                 'delete the EDMD board component
                 'Change New Board File Name
 
-                If clsOptions.Instance.ModelCopperFeaturesAs <> 2 Then
+                If clsOptions.Instance.ModelCopperFeaturesAs <> clsOptions.eModelCopperFeaturesAs.PADS Then
                     Dim Pads As Integer = objRevisions.objECAD.Boards(0).nPads - objRevisions.objECAD.Boards(0).nFilteredPads
                     Dim PadLimit As Integer = clsOptions.Instance.PadWarning
 

@@ -32,7 +32,7 @@ Partial Public Class frmCWMain
       Dim nVias As Integer
       Dim nComps As Integer
       Dim n As Integer
-      Dim boardBuildStage As Byte
+      Dim boardOrientation As Byte
       Dim BuildStage As Byte
       Dim modelTracesAndPads As Boolean
       Dim vias() As clsVia
@@ -61,10 +61,10 @@ Partial Public Class frmCWMain
       '-- orientation is initially set to the option setting
       With objRevisions.objECAD.Boards(0)
         ' The option orientation overwrites whatever orientation board 0 already had.
-        ' boardBuildStage holds this orientation value and is passed to every modelling call and
+        ' boardOrientation holds this orientation value and is passed to every modelling call and
         ' to the final alignment.
         .Orientation = clsOptions.Instance.Orientation
-        boardBuildStage = .Orientation
+        boardOrientation = .Orientation
       End With
 
       '****************************************
@@ -103,7 +103,7 @@ Partial Public Class frmCWMain
 
       ' The board body is built before the first cancel check, so a cancel always leaves at least
       ' the board.
-      Call objCADInterface.ModelGeometry(objRevisions.objECAD.Boards(0), 2, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.BOARD), red, green, blue, saturation, False, "", "")
+      Call objCADInterface.ModelGeometry(objRevisions.objECAD.Boards(0), 2, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.BOARD), red, green, blue, saturation, False, "", "")
 
       ' Lets pending window messages, such as a cancel click, be handled before
       ' objRevisions.BuildStage is read on the next line.
@@ -112,7 +112,7 @@ Partial Public Class frmCWMain
       BuildStage = objRevisions.BuildStage
 
       ' Stage 3 ends the build here, before any copper, holes or keep-outs are modelled.
-      If BuildStage = 3 Then
+      If BuildStage = eBuildStage.Cancelling Then
 
         ShowFeedback(langStr(39, False), 0)
         Return True
@@ -158,7 +158,7 @@ Partial Public Class frmCWMain
           vias = objRevisions.objECAD.Boards(0).GetViaHoles(True)
 
           If vias Is Nothing = False Then
-            BuildStage = ModelBaseComponent(vias, 1, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.WIRE), red, green, blue, saturation, True, False, True)
+            BuildStage = ModelBaseComponent(vias, 1, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.WIRE), red, green, blue, saturation, True, False, True)
 
             ' Result codes used by every step below: 0 success, 1 failure of this step, 2 switch
             ' objRevisions to DoBoardOnly and carry on with the next steps, 3 stop and return
@@ -196,7 +196,7 @@ Partial Public Class frmCWMain
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.filledArea, red, green, blue, saturation)
 
             'Note: Transform pads to Absolute coordinate system (0:No action parameter required)
-            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).FilledAreas, 0, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.filledArea), red, green, blue, saturation, True, False)
+            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).FilledAreas, 0, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.filledArea), red, green, blue, saturation, True, False)
 
             Select Case BuildStage
               Case 0
@@ -220,7 +220,7 @@ Partial Public Class frmCWMain
             ShowFeedback(langStr(1539, CStr(nVias), False), 0)
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.WIRE, red, green, blue, saturation)
 
-            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).Vias, 0, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.WIRE), red, green, blue, saturation, True, False)
+            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).Vias, 0, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.WIRE), red, green, blue, saturation, True, False)
 
             Select Case BuildStage
               Case 0
@@ -247,7 +247,7 @@ Partial Public Class frmCWMain
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.CWPAD, red, green, blue, saturation)
 
             'Note: Transform pads to Absolute coordinate system (0:No action parameter required)
-            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).Pads, 0, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.CWPAD), red, green, blue, saturation, True, False)
+            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).Pads, 0, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.CWPAD), red, green, blue, saturation, True, False)
 
             Select Case BuildStage
               Case 0
@@ -273,7 +273,7 @@ Partial Public Class frmCWMain
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.COPPER_TRACE, red, green, blue, saturation)
 
             'Note: Transform traces to Absolute coordinate system
-            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).Traces, 2, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.COPPER_TRACE), red, green, blue, saturation, True, False)
+            BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).Traces, 2, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.COPPER_TRACE), red, green, blue, saturation, True, False)
 
             Select Case BuildStage
               Case 0
@@ -307,7 +307,7 @@ Partial Public Class frmCWMain
 
         ' Holes are built with action 1. Filled areas, pads and FILLED-branch vias use 0, and
         ' traces use 2.
-        BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).NonPlatedHoles, 1, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.NON_PLATED_HOLE), red, green, blue, saturation, True, False)
+        BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).NonPlatedHoles, 1, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.NON_PLATED_HOLE), red, green, blue, saturation, True, False)
 
         Select Case BuildStage
           Case 0
@@ -333,7 +333,7 @@ Partial Public Class frmCWMain
 
         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.PLATED_HOLE, red, green, blue, saturation)
 
-        BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).PlatedHoles, 1, boardBuildStage, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.PLATED_HOLE), red, green, blue, saturation, True, False)
+        BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).PlatedHoles, 1, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.PLATED_HOLE), red, green, blue, saturation, True, False)
 
         Select Case BuildStage
           Case 0
@@ -368,7 +368,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nRouteKeepIns - 1
 
             'Note: do not transform keepins to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).RouteKeepIns(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).RouteKeepIns(n), boardOrientation, n) = False Then
               ' A False result stops the loop and reports failure with code 1.
               BuildStage = 1
               Exit For
@@ -415,7 +415,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nCompKeepIns - 1
 
             'Note: do not transform keepins to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).CompKeepIns(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).CompKeepIns(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -454,7 +454,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nRouteKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).RouteKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).RouteKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -494,7 +494,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nCompKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).CompKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).CompKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -533,7 +533,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nViaKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).ViaKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).ViaKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -573,7 +573,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nTraceKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).TraceKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).TraceKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -613,7 +613,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nTestPKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).TestPKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).TestPKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -653,7 +653,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nSilkKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).SilkKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).SilkKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -693,7 +693,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nHoleKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).HoleKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).HoleKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -733,7 +733,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nSoldermaskKeepOuts - 1
 
             'Note: do not transform keepouts to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).SoldermaskKeepOuts(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).SoldermaskKeepOuts(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -774,7 +774,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nCompGroups - 1
 
             'Note: do not transform Component Groups to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).CompGroups(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).CompGroups(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -811,7 +811,7 @@ Partial Public Class frmCWMain
           For n = 0 To objRevisions.objECAD.Boards(0).nOtherOutlines - 1
 
             'Note: do not transform Other Outlines to absolute
-            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).OtherOutlines(n), boardBuildStage, n) = False Then
+            If ModelKeepoutFeature(objRevisions.objECAD.Boards(0).OtherOutlines(n), boardOrientation, n) = False Then
               BuildStage = 1
               Exit For
             Else
@@ -860,7 +860,7 @@ Partial Public Class frmCWMain
 
       ' Alignment uses the orientation stored at the start of this method and runs last, after all
       ' geometry and properties have been added.
-      Call objCADInterface.SetCurrentAssyAlignment(boardBuildStage)
+      Call objCADInterface.SetCurrentAssyAlignment(boardOrientation)
 
       Return True
     Catch ex As Exception

@@ -81,7 +81,7 @@ Partial Public Class frmCWMain
 
                                     ' API calls never show the dialog and always rebuild the
                                     ' board.
-                                    lastButtonVal = 1
+                                    lastButtonVal = clsOptions.enumBuildModels.RebuildModel
 
                                 Else
                                     ' In SwXDotWorks mode the user sees only the file name, not
@@ -120,14 +120,14 @@ Partial Public Class frmCWMain
                                 ' (rebuild), so the board is not silently skipped. Other stored
                                 ' values are used as they are.
                                 If clsOptions.Instance.LastOverwriteStatusForBoard = 0 Then
-                                    lastButtonVal = 1
+                                    lastButtonVal = clsOptions.enumBuildModels.RebuildModel
                                 End If
                             End If
 
                         Else
 
                             ' No existing board file, so the board is always built.
-                            lastButtonVal = 1
+                            lastButtonVal = clsOptions.enumBuildModels.RebuildModel
 
                         End If
 
@@ -141,7 +141,7 @@ Partial Public Class frmCWMain
 
                                 Return False
 
-                            Case 1
+                            Case clsOptions.enumBuildModels.RebuildModel
 
                                 Call ShowFeedback(LangStr(44, False), 4)
 
@@ -158,14 +158,14 @@ Partial Public Class frmCWMain
                                         My.Computer.FileSystem.CreateDirectory(clsLocalOptions.Instance.BoardPath)
                                     End If
 
-                                    Call ShowFeedback(LangStr(45, False), 0)
+                                    Call ShowFeedback(LangStr(45, False), NORMAL)
 
                                 Else
-                                    Call ShowFeedback(LangStr(54, False), 7)
+                                    Call ShowFeedback(LangStr(54, False), ERR)
 
                                 End If
 
-                            Case 2
+                            Case clsOptions.enumBuildModels.UseExistingModel
                                 'save copy at different location
 
                                 'Added 1/16/2020 for SWXDotWorks Integration
@@ -174,14 +174,13 @@ Partial Public Class frmCWMain
                                     ' The copy needs the board file on disk, so it is downloaded
                                     ' first when the generated path does not exist locally.
                                     If Not My.Computer.FileSystem.FileExists(ModelIn.CADPath) Then
-                                        Dim swFunc As swCADFunc.clsSWFunc = swCADFunc.clsSWFunc.Instance
-                                        iReturn = swFunc.DownloadFileFromPlatform(sPLMID, swpath)
+                                        iReturn = swCADFunc.clsSWFunc.Instance.DownloadFileFromPlatform(sPLMID, swpath)
                                         ModelIn.CADPath = swpath
                                     End If
 
                                 End If
 
-                                Call ShowFeedback(LangStr(65, False), 0)
+                                Call ShowFeedback(LangStr(65, False), NORMAL)
 
                                 ' False skips the save below and sends flow to the close at the
                                 ' end of the outer If. The copy is not saved here.
@@ -242,7 +241,7 @@ Partial Public Class frmCWMain
 
                                     ' API calls get status 2, which is below 3, so the component
                                     ' is always rebuilt without a prompt.
-                                    objOverwriteForm.OverwriteStatus = 2
+                                    objOverwriteForm.OverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.YesToAll
 
                                 End If
 
@@ -256,21 +255,21 @@ Partial Public Class frmCWMain
 
                             ' Statuses below 3 rebuild the part. Status 3 or higher keeps the
                             ' existing file, and iReturn is set False so nothing is saved.
-                            If objOverwriteForm.OverwriteStatus < 3 Then
+                            If objOverwriteForm.OverwriteStatus < cwConstants.iOVERWRITE_GEOMETRY.No Then
 
                                 Call ShowFeedback(LangStr(66, ModelIn.Name, False), 3)
 
                                 iReturn = ModelComponent(ModelIn)
 
                                 If iReturn Then
-                                    Call ShowFeedback(LangStr(32, ModelIn.Name, False), 0)
+                                    Call ShowFeedback(LangStr(32, ModelIn.Name, False), NORMAL)
                                 Else
-                                    Call ShowFeedback(LangStr(34, ModelIn.Name, False), 7)
+                                    Call ShowFeedback(LangStr(34, ModelIn.Name, False), ERR)
                                 End If
 
                             Else
 
-                                Call ShowFeedback(LangStr(67, False), 0)
+                                Call ShowFeedback(LangStr(67, False), NORMAL)
 
                                 iReturn = False
 
@@ -291,9 +290,9 @@ Partial Public Class frmCWMain
                             End If
 
                             If iReturn Then
-                                Call ShowFeedback(LangStr(32, ModelIn.Name, False), 0)
+                                Call ShowFeedback(LangStr(32, ModelIn.Name, False), NORMAL)
                             Else
-                                Call ShowFeedback(LangStr(34, ModelIn.Name, False), 7)
+                                Call ShowFeedback(LangStr(34, ModelIn.Name, False), ERR)
                             End If
 
                         End If
@@ -316,9 +315,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(70, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(70, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(71, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(71, ModelIn.Name, False), ERR)
                         End If
 
                     Case clsBaseComponent.ComponentType.COMP_ROUTE_KEEPOUT
@@ -331,9 +330,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(73, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(73, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(74, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(74, ModelIn.Name, False), ERR)
                         End If
 
                     Case clsBaseComponent.ComponentType.COMP_COMPONENT_COLLISION_OUTLINE
@@ -346,9 +345,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(76, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(76, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(77, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(77, ModelIn.Name, False), ERR)
                         End If
 
                     Case clsBaseComponent.ComponentType.COMP_COMPONENT_PLACEMENT_DEAD
@@ -361,9 +360,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(79, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(79, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(80, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(80, ModelIn.Name, False), ERR)
                         End If
                     Case clsBaseComponent.ComponentType.COMP_ROUTE_PLACEMENT_OUTLINE
 
@@ -375,9 +374,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(82, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(82, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(83, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(83, ModelIn.Name, False), ERR)
                         End If
                     Case clsBaseComponent.ComponentType.COMP_VIA_PLACEMENT_OUTLINE
 
@@ -389,9 +388,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(85, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(85, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(86, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(86, ModelIn.Name, False), ERR)
                         End If
                     Case clsBaseComponent.ComponentType.COMP_SPECIAL_ZONE_OUTLINE
 
@@ -403,9 +402,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(88, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(88, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(89, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(89, ModelIn.Name, False), ERR)
                         End If
 
                     Case clsBaseComponent.ComponentType.COMP_BOARD_CENTERLINE
@@ -417,9 +416,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(2705, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(2705, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(2706, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(2706, ModelIn.Name, False), ERR)
                         End If
                     Case clsBaseComponent.ComponentType.COMP_VIA
 
@@ -431,9 +430,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(91, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(91, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(92, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(92, ModelIn.Name, False), ERR)
                         End If
 
                     Case clsBaseComponent.ComponentType.COMP_KEEPOUT_POLYLINE
@@ -446,9 +445,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(94, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(94, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(95, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(95, ModelIn.Name, False), ERR)
                         End If
 
 
@@ -463,9 +462,9 @@ Partial Public Class frmCWMain
                             If Dir$(clsOptions.Instance.OutlinePath, vbDirectory) = "" Then
                                 My.Computer.FileSystem.CreateDirectory(clsOptions.Instance.OutlinePath)
                             End If
-                            Call ShowFeedback(LangStr(97, ModelIn.Name, False), 0)
+                            Call ShowFeedback(LangStr(97, ModelIn.Name, False), NORMAL)
                         Else
-                            Call ShowFeedback(LangStr(98, ModelIn.Name, False), 7)
+                            Call ShowFeedback(LangStr(98, ModelIn.Name, False), ERR)
                         End If
 
                 End Select
@@ -518,14 +517,14 @@ Partial Public Class frmCWMain
                             ' Check-in happens only after a successful save.
                             objDatabase.CheckInToPDM(ModelIn.CADPath, True, False)
                         Else
-                            Call ShowFeedback(LangStr(28, pathString, False), 7)
+                            Call ShowFeedback(LangStr(28, pathString, False), ERR)
 
                         End If
 
                     Else
                         ' Only board and component types get a message naming their configured
                         ' folder. RetVal 4 tells the caller the save failed.
-                        If ModelIn.Type = clsBaseComponent.ComponentType.COMP_BOARD Then Call ShowFeedback(LangStr(2716, clsOptions.Instance.BoardPath, False), 7) Else If ModelIn.Type = clsBaseComponent.ComponentType.COMP_PCB_PART Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_CMOS_CHIP Then Call ShowFeedback(LangStr(2717, clsOptions.Instance.ComponentPath, False), 7)
+                        If ModelIn.Type = clsBaseComponent.ComponentType.COMP_BOARD Then Call ShowFeedback(LangStr(2716, clsOptions.Instance.BoardPath, False), ERR) Else If ModelIn.Type = clsBaseComponent.ComponentType.COMP_PCB_PART Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_CMOS_CHIP Then Call ShowFeedback(LangStr(2717, clsOptions.Instance.ComponentPath, False), ERR)
 
                         RetVal = 4
                         Return False
@@ -537,7 +536,7 @@ Partial Public Class frmCWMain
                 End If
 
             Else
-                Call ShowFeedback(LangStr(29, CADSystemName, False), 7)
+                Call ShowFeedback(LangStr(29, CADSystemName, False), ERR)
 
                 objCADInterface.CloseActiveDoc(True)
 
@@ -549,7 +548,7 @@ Partial Public Class frmCWMain
 
         Catch ex As Exception
 
-            Call ShowFeedback(LangStr(30, False), 7)
+            Call ShowFeedback(LangStr(30, False), ERR)
             ' Unlike cancel, an error resets the stage to "no build started". The open part is
             ' closed so it is not left behind.
             objRevisions.BuildStage = clsECADRevisions.eBuildStage.bsNoBuildStarted

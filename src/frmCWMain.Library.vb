@@ -40,7 +40,7 @@ Partial Public Class frmCWMain
     ''' is loaded. Every component is checked again without overwriting 2D components, then the
     ''' views and an already open properties panel are refreshed.
     ''' </summary>
-    Private Sub objLibrary_LibraryClosed() Handles objLibrary.LibraryInfoChanged
+    Private Sub objLibrary_LibraryInfoChanged() Handles objLibrary.LibraryInfoChanged
         If Me.Visible Then
             If Not objRevisions Is Nothing Then
                 Cursor.Current = Cursors.WaitCursor

@@ -50,7 +50,7 @@ Partial Public Class frmCWMain
         Dim dlgResponse As DialogResult = Windows.Forms.DialogResult.OK
 
         Dim ErrorsFound As Boolean = False
-        Dim infoPath As String
+        Dim fileExtension As String
 
         Dim Success As Boolean = True
         Dim objChildWindow As frmCWChild = Nothing
@@ -106,9 +106,9 @@ Partial Public Class frmCWMain
             If (strFile <> "") Then
                 objWait = New frmWait
 
-                infoPath = System.IO.Path.GetExtension(strFile).ToLower
+                fileExtension = System.IO.Path.GetExtension(strFile).ToLower
 
-                Select Case infoPath
+                Select Case fileExtension
                     Case ".asc" 'PADS
 
                         ' DoEvents lets the wait form paint before the import blocks the UI
@@ -681,16 +681,16 @@ Partial Public Class frmCWMain
                         ' ShowProperties.
                         Succeeded = objDatabase.IsComponentInLibrary(objRevisions.objECAD.Boards(0).Components(Cpt - 1), True, True, False, False)
                         If Not Succeeded Then _
-                                ShowFeedback(langStr(33, objRevisions.objECAD.Boards(0).Components(Cpt - 1).Name, False), 7)
+                                ShowFeedback(langStr(33, objRevisions.objECAD.Boards(0).Components(Cpt - 1).Name, False), ERR)
                     Else
-                        ShowFeedback(langStr(55, False), 7)
+                        ShowFeedback(langStr(55, False), ERR)
                     End If
                     ShowFeedback(langStr(1115, False), 8)
                 End If
             Case "CK"
                 If Cpt > 0 Then
                     Succeeded = BuildCADModel(objRevisions.objECAD.Boards(0).CompKeepOuts(Cpt - 1), False, Curstep)
-                    If Not Succeeded Then ShowFeedback(langStr(56, False), 7)
+                    If Not Succeeded Then ShowFeedback(langStr(56, False), ERR)
                     ShowFeedback(langStr(1115, False), 8)
                 End If
         End Select
@@ -698,7 +698,7 @@ Partial Public Class frmCWMain
         If Succeeded Then ShowProperties(False)
 
         ' BuildStage is reset whatever the outcome.
-        objRevisions.BuildStage = 0
+        objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
         clsOptions.Instance.ShowCreation = saveCreationOption
     End Sub
 

@@ -42,7 +42,7 @@ Partial Public Class frmCWMain
     strProductObjBName = objCompare.GetobjBName
 
     'DISPLAY ON-SURFACE CHANGE DETAILS
-    If (tmpKeepout.Instances(0).Changed And 1) = 1 Then
+    If (tmpKeepout.Instances(0).Changed And clsInstance.InstanceChanged.Moved) = clsInstance.InstanceChanged.Moved Then
       Dim Result As Windows.Forms.ListViewItem
       Result = New Windows.Forms.ListViewItem
       Result.Text = tmpKeepout.Name
@@ -87,7 +87,7 @@ Partial Public Class frmCWMain
     End If
 
     'DISPLAY CHANGED DESIGN BASE INFO
-    If (tmpKeepout.Instances(0).Changed And 4) = 4 Then
+    If (tmpKeepout.Instances(0).Changed And clsInstance.InstanceChanged.Removed) = clsInstance.InstanceChanged.Removed Then
       Dim Result As Windows.Forms.ListViewItem
       Result = New Windows.Forms.ListViewItem
       Result.Text = tmpKeepout.Name
@@ -109,7 +109,7 @@ Partial Public Class frmCWMain
     End If
 
     'DISPLAY CHANGED ASSY BASE INFO
-    If (tmpKeepout.Instances(0).Changed And 2) = 2 Then
+    If (tmpKeepout.Instances(0).Changed And clsInstance.InstanceChanged.Added) = clsInstance.InstanceChanged.Added Then
       Dim Result As Windows.Forms.ListViewItem
       Result = New Windows.Forms.ListViewItem
       Result.Text = tmpKeepout.Name
@@ -129,7 +129,7 @@ Partial Public Class frmCWMain
     End If
 
     'DISPLAY EDMDATTRIB CHANGES
-    If (tmpKeepout.Instances(0).Changed And 8) = 8 Then
+    If (tmpKeepout.Instances(0).Changed And clsInstance.InstanceChanged.FLAGGED) = clsInstance.InstanceChanged.FLAGGED Then
       Dim Result As Windows.Forms.ListViewItem
             Result = New Windows.Forms.ListViewItem
             Result.Text = tmpKeepout.Name
@@ -143,7 +143,7 @@ Partial Public Class frmCWMain
         End If
 
         'DISPLAY HEIGHT CHANGES
-        If (tmpKeepout.Instances(0).Changed And 16) = 16 Then
+        If (tmpKeepout.Instances(0).Changed And clsInstance.InstanceChanged.HeightChanged) = clsInstance.InstanceChanged.HeightChanged Then
             Dim Result As Windows.Forms.ListViewItem
             Result = New Windows.Forms.ListViewItem
             Result.Text = tmpKeepout.Name
@@ -329,10 +329,10 @@ Partial Public Class frmCWMain
             Case Else
               parentNode.ImageIndex = 32 'Exclam
           End Select
-          ' tmp is the folder with the shared folder path removed. It is compared with the current
+          ' relativeFolder is the folder with the shared folder path removed. It is compared with the current
           ' board name below.
-          Dim tmp As String = IO.Path.GetDirectoryName(m.Filename).Replace(clsOptions.Instance.EDMDSharedFolder, "")
-          newCell = New Cell(tmp)
+          Dim relativeFolder As String = IO.Path.GetDirectoryName(m.Filename).Replace(clsOptions.Instance.EDMDSharedFolder, "")
+          newCell = New Cell(relativeFolder)
 
           parentNode.Cells.Add(newCell)
           If m.Description <> "" Then
@@ -358,7 +358,7 @@ Partial Public Class frmCWMain
           parentNode.Cells.Add(newCell)
           Dim dt As New DateTime
                     ' Timestamp is taken as a tick count from DateTime's zero value.
-                    dt = dt.AddTicks(CLng(m.Timestamp))
+                    dt = dt.AddTicks(m.Timestamp)
           newCell = New Cell(dt.ToString())
           parentNode.Cells.Add(newCell)
           parentNode.Tag = msgs
@@ -368,11 +368,11 @@ Partial Public Class frmCWMain
             parentNode.Style.TextColor = Color.Gray
             ' A read message for the current board is greyed and shaded pink. An unread one for
             ' the current board is shown red. Both only apply when not filtering to current files.
-            If Not objRevisions Is Nothing AndAlso (tmp = objRevisions.BoardName And Not clsOptions.Instance.EDMDShowCurrentFilesOnly) Then
+            If Not objRevisions Is Nothing AndAlso (relativeFolder = objRevisions.BoardName And Not clsOptions.Instance.EDMDShowCurrentFilesOnly) Then
               parentNode.Style.BackColor = Color.LightPink
             End If
           Else
-            If Not objRevisions Is Nothing AndAlso (tmp = objRevisions.BoardName And Not clsOptions.Instance.EDMDShowCurrentFilesOnly) Then
+            If Not objRevisions Is Nothing AndAlso (relativeFolder = objRevisions.BoardName And Not clsOptions.Instance.EDMDShowCurrentFilesOnly) Then
               parentNode.Style = New ElementStyle
               parentNode.Style.BackColor = Color.Red
             End If
@@ -380,7 +380,7 @@ Partial Public Class frmCWMain
           ' A folder that is filtered out still goes into hash, so its later messages are grouped
           ' but not shown.
           If clsOptions.Instance.EDMDShowCurrentFilesOnly Then
-            If Not objRevisions Is Nothing AndAlso tmp = objRevisions.BoardName Then
+            If Not objRevisions Is Nothing AndAlso relativeFolder = objRevisions.BoardName Then
               tvProgress.Nodes.Add(parentNode)
             End If
           Else
@@ -416,7 +416,6 @@ Partial Public Class frmCWMain
   Private Sub EDMDMessageCreated(ByVal sender As Object, ByVal msg As clsDatabase.Message)
     ' RENEW
     ' Occurs when sync message is created
-    Dim tmpEDMDStatus As EDMDMain
     Dim args(0) As Object
 
     ' The event can be raised off the UI thread, so the call is marshalled with Invoke. Option
@@ -426,8 +425,7 @@ Partial Public Class frmCWMain
       Invoke(New ProcessMessageDelegate(AddressOf EDMDReloadFile), args)
     Else
       If Not sender Is Nothing Then
-        tmpEDMDStatus = CType(sender, EDMDMain)
-        EDMDReloadFile(tmpEDMDStatus)
+        EDMDReloadFile(CType(sender, EDMDMain))
       End If
     End If
 
@@ -579,7 +577,7 @@ Partial Public Class frmCWMain
 
   Private Sub barProgress_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles barProgress.Click
     'Cancel the current task
-    If Not objRevisions.objECAD.Boards(0) Is Nothing AndAlso CInt(objRevisions.BuildStage) <> 0 AndAlso ShowMessage(langStr(240), _
+    If Not objRevisions.objECAD.Boards(0) Is Nothing AndAlso objRevisions.BuildStage <> clsECADRevisions.eBuildStage.Idle AndAlso ShowMessage(langStr(240), _
       MessageBoxButtons.YesNo, MessageBoxIcon.Question, Windows.Forms.MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
       ' This only changes BuildStage. Nothing here stops the work directly.
       objRevisions.BuildStage = clsECADRevisions.eBuildStage.Cancelling
@@ -643,7 +641,7 @@ Partial Public Class frmCWMain
   Private Sub barCompare_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles barCompare.Click
     'Cancel the compare
 
-    If CInt(objRevisions.BuildStage) <> 0 AndAlso ShowMessage(langStr(1091), _
+    If objRevisions.BuildStage <> clsECADRevisions.eBuildStage.Idle AndAlso ShowMessage(langStr(1091), _
       MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
       objRevisions.BuildStage = clsECADRevisions.eBuildStage.Cancelling
 

@@ -371,8 +371,8 @@ Partial Public Class frmCWMain
     Private Sub btnImportFilters_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnImportFilters.Click
         Dim blnOK As Boolean
         Dim blnCanceled As Boolean
-        Dim sErrorMessage As String = ""
-        Dim objRules As clsRules = OpenFilterRulesFile(sErrorMessage, blnOK, blnCanceled)
+        Dim sFilterPath As String = ""
+        Dim objRules As clsRules = OpenFilterRulesFile(sFilterPath, blnOK, blnCanceled)
         ' On success the rules are stored in the child form, applied to the board data and then
         ' shown.
         If blnOK And Not blnCanceled Then
@@ -490,7 +490,7 @@ Partial Public Class frmCWMain
 
     Private Sub btnToBuildModelAsPart_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnToBMPart.Click
         'copy the .emn and .emp files to temp names and try to create a part from it in Build Model As Part mode in CircuitWorks:
-        Dim err As Integer = 0
+        Dim iResult As Integer = 0
         Try
             Dim sPath As String = Path.GetDirectoryName(objRevisions.ECADFilePath)
             ' The temporary copies are named after the board with "_temp$" appended.
@@ -522,12 +522,12 @@ Partial Public Class frmCWMain
             sTemp = sPath + "\\" + sTemp
             sProject = sPath + "\\" + sProject
             If Not IsNothing(objChildForm) Then
-                err = objChildForm.SaveECADFileForCWlite(sTemp, sProject, objRevisions.SourceFormat)
+                iResult = objChildForm.SaveECADFileForCWlite(sTemp, sProject, objRevisions.SourceFormat)
             End If
 
-            If err = True Then
+            If iResult = True Then
                 ' The part is built only when saving the temporary copies reports success.
-                err = objCADInterface.BuildModelAsPart(sTemp)
+                iResult = objCADInterface.BuildModelAsPart(sTemp)
             End If
             ' Both temporary files are deleted whether or not the part was built.
             System.IO.File.Delete(sTemp)

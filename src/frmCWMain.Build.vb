@@ -150,7 +150,7 @@ Partial Public Class frmCWMain
                 'now add components and sub assemblies to parent assembly; since all CAD files should be saved at this point, and none should be open, don't pass in an error message; otherwise it will stop the build
 
                 If AddComponentsToAssembly() Then
-                    ShowFeedback(clsLanguage.langStr(60, False), 0)
+                    ShowFeedback(clsLanguage.langStr(60, False), NORMAL)
 
                     'now add notes to assembly, if any
                     If objRevisions.objECAD.Boards(0).nNotes > 0 Then
@@ -214,8 +214,7 @@ Partial Public Class frmCWMain
             ' False.
             Select Case objCADInterface.CurrentlyOpenDocument2()
                 Case 2
-                    Dim ok As Boolean = UpdateAssembly(objRevisions)
-                    If Not ok Then Return False
+                    If Not UpdateAssembly(objRevisions) Then Return False
 
                 Case 0
                     Dim CADAssyRebuilt As Boolean = False
@@ -286,9 +285,7 @@ Partial Public Class frmCWMain
                 Case Else
                     Dim CWTitleMsg As String = clsLanguage.langStr(2405, Appname, CADSystemName)
                     Dim strPart1 As String = clsLanguage.langStr(2406, CADSystemName)
-                    Dim strTmp As String
-                    strTmp = CWTitleMsg & vbCrLf & strPart1
-                    Dim MsgTitle As New String(CType(strTmp, Char()))
+                    Dim MsgTitle As String = CWTitleMsg & vbCrLf & strPart1
 
                     ShowMessage(MsgTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
 
@@ -378,7 +375,7 @@ Partial Public Class frmCWMain
         Dim nComponentsToBuild As Integer = 0
 
         Dim nComponentsOfTypeKeepIn As Integer = 0
-        Dim nComponentsToSkip As Integer = 0
+        Dim nComponentsAttempted As Integer = 0
 
         Dim statusmsg As String = ""
 
@@ -401,7 +398,7 @@ StartModel:
             ''3dxchange;check for train of images [bug 1597344]
             If thisComponent.Buildstatus = enmBuildStatus.CanBuild And Not thisComponent.IsFilteredOut Then
                 statusmsg = clsLanguage.langStr(2409, (i + 1).ToString(), nComponentsOfType.ToString())
-                ShowFeedback(statusmsg, 0)
+                ShowFeedback(statusmsg, NORMAL)
 
                 ' check for zero height model; don't upload if height = 0
                 If (thisComponent.Height = 0 And clsOptions.Instance.ZeroHeightComponents = False) Then GoTo NextModel
@@ -453,19 +450,19 @@ StartModel:
                         If status = True Then
                             ShowFeedback(clsLanguage.langStr(32, fullname, False), 3)
                         Else
-                            ShowFeedback(clsLanguage.langStr(33, fullname, False), 7)
+                            ShowFeedback(clsLanguage.langStr(33, fullname, False), CWBuildOps.CWError)
                         End If
 
                     End If
 
                 Else
-                    ShowFeedback(clsLanguage.langStr(34, fullname, False), 7)
+                    ShowFeedback(clsLanguage.langStr(34, fullname, False), CWBuildOps.CWError)
                 End If
 
 
                 ' This counts every component that went through a build attempt, successful or
                 ' not. It feeds the progress value.
-                nComponentsToSkip += 1
+                nComponentsAttempted += 1
 
             ElseIf thisComponent.Buildstatus = enmBuildStatus.CanRebuild And Not thisComponent.IsFilteredOut Then
 
@@ -475,7 +472,7 @@ StartModel:
                 End If
 
                 statusmsg = clsLanguage.langStr(2410, (i + 1).ToString(), nComponentsOfType.ToString())
-                ShowFeedback(statusmsg, 0)
+                ShowFeedback(statusmsg, NORMAL)
                 objCADInterface.CheckAndAddComponentConfigurations(thisComponent)
 
             End If
@@ -485,14 +482,14 @@ NextModel:
             ' bar shows the loop position against the full total. For example, with 10 of a type
             ' including 2 keep-ins, after 3 attempts the form shows 4 of 8 and the CAD bar shows i
             ' + 1 of 10.
-            ProgressBarValue(nComponentsToSkip + 1, nComponentsToBuild)
+            ProgressBarValue(nComponentsAttempted + 1, nComponentsToBuild)
             objCADInterface.UpdateSWProgressBar(i + 1)
         Next i
 
         objCADInterface.EndSWProgressBar()
 
         ' This is reached whenever the loop completes, even if individual models failed.
-        Return 1
+        Return enumBuildStatus.BuildSuccess
 
     End Function
 

@@ -39,61 +39,61 @@ Partial Public Class frmCWMain
             ' Reset for every run so no geometry-overwrite choice carries over from an earlier
             ' build.
             objOverwriteForm.OverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.None
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.Models
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD
 
             'Add the board
             If objRevisions.objECAD.nBoards > 0 Then
-                If BuildCADModelsFromAPI(objRevisions.objECAD.Boards) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                If BuildCADModelsFromAPI(objRevisions.objECAD.Boards) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
             End If
 
             If objRevisions.objECAD.Boards(0).nComponents > 0 Then
-                If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).Components) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).Components) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
             End If
 
             ' With keep-outs as features, no separate keep-out or outline parts are built here.
             If Not cwOPTDEF.clsOptions.Instance.KeepoutsAsFeatures Then
                 If objRevisions.objECAD.Boards(0).nCompKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).CompKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).CompKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nRouteKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).RouteKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).RouteKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nViaKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).ViaKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).ViaKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nTraceKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).TraceKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).TraceKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nTestPKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).TestPKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).TestPKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nSilkKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).SilkKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).SilkKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nHoleKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).HoleKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).HoleKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nSoldermaskKeepOuts > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).SoldermaskKeepOuts) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).SoldermaskKeepOuts) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nCompKeepIns > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).CompKeepIns) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).CompKeepIns) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nRouteKeepIns > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).RouteKeepIns) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).RouteKeepIns) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
 
                 If objRevisions.objECAD.Boards(0).nOtherOutlines > 0 Then
-                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).OtherOutlines) = cwConstants.enmModelStatus.Cancelled Then GoTo Cancelled
+                    If BuildCADModelsFromAPI(objRevisions.objECAD.Boards(0).OtherOutlines) = enumBuildStatus.BuildCancelledByUser Then GoTo Cancelled
                 End If
             End If
 
@@ -123,7 +123,7 @@ Partial Public Class frmCWMain
 Cancelled:
 
             If Not objRevisions Is Nothing Then
-                objRevisions.BuildStage = clsECADRevisions.eBuildStage.NothingInProgress
+                objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
                 objRevisions.Revisions(0).SetRevisionStatus(clsRevision.RevisionStatus.REV_CURRENT, True)
             End If
 
@@ -166,41 +166,39 @@ Cancelled:
             ModelIn = ComponentsIn(iCADLoop)
 
             Do
-                If ModelIn.Buildstatus = clsBaseComponent.enmBuildStatus.BuildIt And Not ModelIn.IsFilteredOut() Then
+                If ModelIn.Buildstatus = clsBaseComponent.enmBuildStatus.CanBuild And Not ModelIn.IsFilteredOut() Then
                     ' With the zero-height option off, zero-height entries are skipped without
                     ' building and without being counted.
                     If ModelIn.Height = 0 And Not cwOPTDEF.clsOptions.Instance.ZeroHeightComponents Then
                         Continue For
                     End If
 
-                    ' BuildCADModelFromAPI sets the stage to NothingInProgress when it throws. The
+                    ' BuildCADModelFromAPI sets the stage to NoBuildStage when it throws. The
                     ' next entry to build then stops here, and the stage value itself is returned
                     ' as the status.
-                    If objRevisions.BuildStage <> clsECADRevisions.eBuildStage.Models Then Return objRevisions.BuildStage
-
-                    Dim strModel As String = ModelIn.Name
+                    If objRevisions.BuildStage <> clsECADRevisions.eBuildStage.BuildCAD Then Return objRevisions.BuildStage
 
                     bResults = BuildCADModelFromAPI(ModelIn, True)
 
                     ' Checked after every build: a cleared objRevisions or a Cancelling stage
                     ' stops the whole array as Cancelled.
                     If objRevisions Is Nothing Then
-                        Return cwConstants.enmModelStatus.Cancelled
+                        Return enumBuildStatus.BuildCancelledByUser
                     ElseIf objRevisions.BuildStage = clsECADRevisions.eBuildStage.Cancelling Then
-                        Return cwConstants.enmModelStatus.Cancelled
+                        Return enumBuildStatus.BuildCancelledByUser
                     End If
 
                     ' Only successfully built components, not boards or keep-outs, are looked up
                     ' in the library after saving.
-                    If bResults = True AndAlso (ModelIn.Type = clsBaseComponent.ComponentType.SOIC Or ModelIn.Type = clsBaseComponent.ComponentType.VertComponent) Then
+                    If bResults = True AndAlso (ModelIn.Type = clsBaseComponent.ComponentType.ActiveComponent Or ModelIn.Type = clsBaseComponent.ComponentType.PassiveComponent) Then
                         bResults = objDatabase.IsComponentInLibrary(ModelIn, True, False, False, False)
                     End If
                     iCountCAD = iCountCAD + 1
 
                     Continue For
-                ElseIf ModelIn.Buildstatus = clsBaseComponent.enmBuildStatus.UpdateIt And Not ModelIn.IsFilteredOut() Then
+                ElseIf ModelIn.Buildstatus = clsBaseComponent.enmBuildStatus.CanRebuild And Not ModelIn.IsFilteredOut() Then
                     If Not objDatabase.IsComponentInLibrary(ModelIn, True, True, False, False) Then
-                        ModelIn.Buildstatus = clsBaseComponent.enmBuildStatus.BuildIt
+                        ModelIn.Buildstatus = clsBaseComponent.enmBuildStatus.CanBuild
                     Else
                         Exit Do
                     End If
@@ -208,12 +206,12 @@ Cancelled:
                     Continue For
                 End If
             Loop
-            ' Reached only through Exit Do, which happens for an UpdateIt entry already in the
+            ' Reached only through Exit Do, which happens for a CanRebuild entry already in the
             ' library. Entries built in this pass leave by Continue For and skip this
             ' configuration step.
             objCADInterface.CheckAndAddComponentConfigurations(ModelIn)
         Next
-        Return cwConstants.enmModelStatus.Success
+        Return enumBuildStatus.BuildSuccess
     End Function
 
     '=================================================
@@ -232,17 +230,17 @@ Cancelled:
 
         Try
 
-            ' Forced back to Models for every part, so each call starts in the model stage
+            ' Forced back to BuildCAD for every part, so each call starts in the model stage
             ' whatever the previous part left.
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.Models
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD
 
             bGeneratedModel = objCADInterface.CreateCADPart()
 
             If bGeneratedModel = True Then
-                ' NoRotation is replaced by the default orientation from the options. The new
+                ' An undetermined orientation is replaced by the default from the options. The new
                 ' value stays on the component for later steps, including the coordinate system
                 ' below.
-                If ModelIn.Orientation = cwConstants.enmOrientation.NoRotation Then ModelIn.Orientation = cwOPTDEF.clsOptions.Instance.Orientation
+                If ModelIn.Orientation = clsBaseComponent.ePCBOrientation.COMP_ORIENT_NOT_DETERMINED Then ModelIn.Orientation = cwOPTDEF.clsOptions.Instance.Orientation
 
                 ' Board entries may still get a numbered name further down before saving.
                 ModelIn.CADPath = GenerateCADName(ModelIn, objRevisions.objECAD.Boards(0).Name)
@@ -258,7 +256,7 @@ Cancelled:
                             My.Computer.FileSystem.CreateDirectory(cwOPTDEF.clsOptions.Instance.BoardPath)
                         End If
 
-                    Case clsBaseComponent.ComponentType.SOIC, clsBaseComponent.ComponentType.VertComponent
+                    Case clsBaseComponent.ComponentType.ActiveComponent, clsBaseComponent.ComponentType.PassiveComponent
 
                         ' An object that is not a clsComponent throws InvalidCastException here,
                         ' and the Catch below reports it as a failure.
@@ -274,7 +272,7 @@ Cancelled:
                             My.Computer.FileSystem.CreateDirectory(cwOPTDEF.clsLocalOptions.Instance.ComponentPath)
                         End If
 
-                    Case clsBaseComponent.ComponentType.CIRCluster
+                    Case clsBaseComponent.ComponentType.kCompGroup
                         Dim ModelX As clsKeepout = ModelIn
                         bGeneratedModel = Me.ModelKeepoutPart(ModelX)
                         ModelIn = ModelX
@@ -283,7 +281,7 @@ Cancelled:
                             My.Computer.FileSystem.CreateDirectory(cwOPTDEF.clsOptions.Instance.OutlinePath)
                         End If
 
-                    Case clsBaseComponent.ComponentType.POSCluster
+                    Case clsBaseComponent.ComponentType.kPlacementKeepin
                         Dim ModelX As clsKeepout = ModelIn
                         bGeneratedModel = Me.ModelKeepoutPart(ModelX)
                         ModelIn = ModelX
@@ -382,7 +380,7 @@ Cancelled:
 
                     ' The coordinate system is only added to components, and only when
                     ' AddCWXtoComponent is on.
-                    If cwOPTDEF.clsOptions.Instance.AddCWXtoComponent And (ModelIn.Type = clsBaseComponent.ComponentType.SOIC Or ModelIn.Type = clsBaseComponent.ComponentType.VertComponent) Then
+                    If cwOPTDEF.clsOptions.Instance.AddCWXtoComponent And (ModelIn.Type = clsBaseComponent.ComponentType.ActiveComponent Or ModelIn.Type = clsBaseComponent.ComponentType.PassiveComponent) Then
 
                         objCADInterface.CreateCoOrdinateSystem(ModelIn.Orientation, cwOPTDEF.clsOptions.Instance.UCSName)
 
@@ -390,11 +388,11 @@ Cancelled:
 
                     If ModelIn.Type = clsBaseComponent.ComponentType.BOARD Then
                         Dim basefname As String = ModelIn.CADPath
-                        Dim Comma As Char = CChar(".")
+                        Dim Dot As Char = "."c
 
                         ' A path with no dot gives -1 here, so Substring throws and the Catch
                         ' returns False.
-                        Dim position As Integer = basefname.LastIndexOf(Comma)
+                        Dim position As Integer = basefname.LastIndexOf(Dot)
                         Dim strLeft As String = basefname.Substring(0, position)
                         Dim found As Boolean = True
                         Dim itest As Integer = 1
@@ -441,9 +439,9 @@ Cancelled:
             Return bGeneratedModel
 
         Catch ex As Exception
-            ' Leaving the Models stage here is what stops BuildCADModelsFromAPI before its next
+            ' Leaving the BuildCAD stage here is what stops BuildCADModelsFromAPI before its next
             ' build.
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.NothingInProgress
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
             objCADInterface.CloseActiveDoc(True)
             Return False
 

@@ -384,8 +384,6 @@ Partial Public Class frmCWMain
     ''' </summary>
     Private Function ModelKeepoutFeature(ByRef KeepoutIn As clsKeepout, ByVal Orientation As Byte, ByVal ArrayNo As Integer) As Boolean
 
-        Dim AddFeature As Boolean
-
         Dim KeepoutName As String
         Dim r As Byte
         Dim g As Byte
@@ -420,10 +418,7 @@ Partial Public Class frmCWMain
         End If
 
         'model component keepout
-        AddFeature = objCADInterface.ModelGeometry(KeepoutIn, 1, Orientation, KeepoutName, r, g, b, t, False, "", "")
-
-        'Return the model results
-        ModelKeepoutFeature = AddFeature
+        ModelKeepoutFeature = objCADInterface.ModelGeometry(KeepoutIn, 1, Orientation, KeepoutName, r, g, b, t, False, "", "")
 
     End Function
 

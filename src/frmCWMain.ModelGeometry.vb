@@ -83,8 +83,8 @@ Partial Public Class frmCWMain
                 ' check below.
                 Application.DoEvents()
                 Select Case CByte(objRevisions.BuildStage)
-                    Case cwEDMDUDT.clsECADBoard.buildStages.BOARD_FINISHED, _
-                    cwEDMDUDT.clsECADBoard.buildStages.BUILD_ABORTED
+                    Case clsECADRevisions.eBuildStage.DoBoardOnly, _
+                    clsECADRevisions.eBuildStage.Cancelling
                         ' The stage byte is returned at once, after the progress bar is ended.
                         objCADInterface.EndSWProgressBar()
                         ModelBaseComponent = CByte(objRevisions.BuildStage)
@@ -109,10 +109,9 @@ Partial Public Class frmCWMain
                     For x = 0 To BaseComponentsIn.Length - 1
                         For z = 0 To BaseComponentsIn(x).Shape.nExtrusions - 1
                             If BaseComponentsIn(x).Shape.Extrusions(z).ExtrudeType = clsExtrusion.enmExtrudeType.CUT Then
-                                ' The Z position comes from the first component, and its Shape
-                                ' must be a clsLocation or CType throws.
+                                ' The Z position comes from the first component's Shape.
                                 objCADInterface.ExtrudeAndColour(NameIn, BaseComponentsIn(x).Shape.Extrusions(z), Rval, Gval, Bval, Tval, _
-                                    CType(BaseComponentsIn(0).Shape, cwUDTDEF.clsLocation).Zpos, _
+                                    BaseComponentsIn(0).Shape.Zpos, _
                                     False)
                                 cutFound = True
                                 Exit For
@@ -122,7 +121,7 @@ Partial Public Class frmCWMain
                     Next
                 Else
                     ' The first component's first extrusion sets the extrude for the whole sketch.
-                    objCADInterface.ExtrudeAndColour(NameIn, BaseComponentsIn(0).Shape.Extrusions(0), Rval, Gval, Bval, Tval, CType(BaseComponentsIn(0).Shape, cwUDTDEF.clsLocation).Zpos, False)
+                    objCADInterface.ExtrudeAndColour(NameIn, BaseComponentsIn(0).Shape.Extrusions(0), Rval, Gval, Bval, Tval, BaseComponentsIn(0).Shape.Zpos, False)
                 End If
 
                 ' Both ID strings start empty and are passed to every ModelGeometry call before
@@ -178,8 +177,8 @@ Partial Public Class frmCWMain
                 If retval Then AtLeastOneFeature = True
                 Application.DoEvents()
                 Select Case CByte(objRevisions.BuildStage)
-                    Case cwEDMDUDT.clsECADBoard.buildStages.BOARD_FINISHED, _
-                    cwEDMDUDT.clsECADBoard.buildStages.BUILD_ABORTED
+                    Case clsECADRevisions.eBuildStage.DoBoardOnly, _
+                    clsECADRevisions.eBuildStage.Cancelling
                         CreateSplitLines = CByte(objRevisions.BuildStage)
                         Exit Function
                 End Select

@@ -248,7 +248,7 @@ Partial Public Class frmCWMain
                         Case "BO"
                             ' Only the first board, Boards(0), is checked. A height of exactly 0
                             ' counts as missing and gives a warning.
-                            If CType(objRevisions.latest.objECAD.Boards(0), clsBaseComponent).Height = 0 Then
+                            If objRevisions.latest.objECAD.Boards(0).Height = 0 Then
                                 StatusMessage(cwLanguage.clsLanguage.langStr(407), LVL.warning)
                             Else
                                 StatusMessage("", LVL.normal)
@@ -258,7 +258,7 @@ Partial Public Class frmCWMain
                                 ' A cptID of 0 or less has no component to check, so the message
                                 ' is cleared.
                                 If myCptID > 0 Then
-                                    If CType(objRevisions.latest.objECAD.Boards(0).Components(myCptID - 1), clsBaseComponent).Height = 0 Then
+                                    If objRevisions.latest.objECAD.Boards(0).Components(myCptID - 1).Height = 0 Then
                                         StatusMessage(cwLanguage.clsLanguage.langStr(1238), LVL.warning)
                                     Else
                                         StatusMessage("", LVL.normal)
@@ -273,7 +273,7 @@ Partial Public Class frmCWMain
                                 If myInstID > 0 Then
                                     ' An instance with an empty reference name gets a warning. A
                                     ' Nothing RefDes also compares equal to "" in Visual Basic.
-                                    If CType(objRevisions.latest.objECAD.Boards(0).Components(myCptID - 1), clsBaseComponent).Instances(myInstID - 1).RefDes = "" Then
+                                    If objRevisions.latest.objECAD.Boards(0).Components(myCptID - 1).Instances(myInstID - 1).RefDes = "" Then
                                         StatusMessage(cwLanguage.clsLanguage.langStr(476), LVL.warning)
                                     Else
                                         StatusMessage("", LVL.normal)
@@ -293,7 +293,7 @@ Partial Public Class frmCWMain
                             Case "BO" 'Board Data
                                 ' Any extrusion on the revision's board is reported at error
                                 ' level. No extrusions clears the message.
-                                If CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0), clsBaseComponent).Shape.nExtrusions > 0 Then
+                                If objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).Shape.nExtrusions > 0 Then
                                     StatusMessage(cwLanguage.clsLanguage.langStr(1412), LVL.error)
                                 Else
                                     StatusMessage("", LVL.normal)
@@ -305,7 +305,7 @@ Partial Public Class frmCWMain
                                     ' Changed() gives the difference state for this revision.
                                     ' ADDED, DELETED, FLAGGED and CHANGED each have their own
                                     ' text, and anything else clears the message.
-                                    Select Case CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).Components(myCptID - 1), clsBaseComponent).Instances(myInstID - 1).Changed()
+                                    Select Case objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).Components(myCptID - 1).Instances(myInstID - 1).Changed()
                                         Case clsInstance.InstanceChanged.ADDED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(474), LVL.error)
                                         Case clsInstance.InstanceChanged.DELETED
@@ -326,9 +326,9 @@ Partial Public Class frmCWMain
                                     ' Any node type other than NH in this branch reads
                                     ' PlatedHoles.
                                     If myNodeType = "NH" Then
-                                        instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).NonPlatedHoles(myCptID - 1), clsBaseComponent).Instances(0)
+                                        instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).NonPlatedHoles(myCptID - 1).Instances(0)
                                     Else
-                                        instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).PlatedHoles(myCptID - 1), clsBaseComponent).Instances(0)
+                                        instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).PlatedHoles(myCptID - 1).Instances(0)
                                     End If
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED
@@ -350,23 +350,23 @@ Partial Public Class frmCWMain
                                 If myCptID > 0 Then
                                     Select Case myNodeType
                                         Case "RK"
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).RouteKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).RouteKeepOuts(myCptID - 1).Instances(0)
                                         Case "VK"
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).ViaKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).ViaKeepOuts(myCptID - 1).Instances(0)
                                         Case "TK"
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).TraceKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).TraceKeepOuts(myCptID - 1).Instances(0)
                                         Case "PK"
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).TestPKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).TestPKeepOuts(myCptID - 1).Instances(0)
                                         Case "SK"
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).SilkKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).SilkKeepOuts(myCptID - 1).Instances(0)
                                         Case "HK"
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).HoleKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).HoleKeepOuts(myCptID - 1).Instances(0)
                                         Case "SM"
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).SoldermaskKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).SoldermaskKeepOuts(myCptID - 1).Instances(0)
                                         ' CK, and any other code that reaches this Case, reads
                                         ' CompKeepOuts.
                                         Case Else
-                                            instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).CompKeepOuts(myCptID - 1), clsBaseComponent).Instances(0)
+                                            instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).CompKeepOuts(myCptID - 1).Instances(0)
                                     End Select
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED
@@ -386,9 +386,9 @@ Partial Public Class frmCWMain
                                     ' Any node type other than CI in this branch reads
                                     ' RouteKeepIns.
                                     If myNodeType = "CI" Then
-                                        instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).CompKeepIns(myCptID - 1), clsBaseComponent).Instances(0)
+                                        instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).CompKeepIns(myCptID - 1).Instances(0)
                                     Else
-                                        instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).RouteKeepIns(myCptID - 1), clsBaseComponent).Instances(0)
+                                        instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).RouteKeepIns(myCptID - 1).Instances(0)
                                     End If
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED
@@ -408,9 +408,9 @@ Partial Public Class frmCWMain
                                     ' Any node type other than CG in this branch reads
                                     ' OtherOutlines.
                                     If myNodeType = "CG" Then
-                                        instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).CompGroups(myCptID - 1), clsBaseComponent).Instances(0)
+                                        instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).CompGroups(myCptID - 1).Instances(0)
                                     Else
-                                        instance = CType(objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).OtherOutlines(myCptID - 1), clsBaseComponent).Instances(0)
+                                        instance = objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).OtherOutlines(myCptID - 1).Instances(0)
                                     End If
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED

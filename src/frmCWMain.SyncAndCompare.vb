@@ -14,7 +14,7 @@ Partial Public Class frmCWMain
 #Region "Synchronizing with eCAD"
     Public Sub SyncToECAD(ByVal checkAuto As Boolean)
         Dim BrowseDialog As FolderBrowserDialog
-        Dim boardFilter As String = cwOPTDEF.clsOptions.Instance.EDMDSharedFolder
+        Dim sharedFolder As String = cwOPTDEF.clsOptions.Instance.EDMDSharedFolder
         Dim Folder As String = ""
         Dim boards1() As EDMD.EDMDMain = Nothing   'from EDMD.dll
         Dim boards3() As EDMD3X.EDMDMain = Nothing 'from EDMD.3X.dll
@@ -29,18 +29,18 @@ Partial Public Class frmCWMain
         If checkAuto AndAlso (Not cwOPTDEF.clsOptions.Instance.UseEDMD Or Not cwOPTDEF.clsOptions.Instance.EDMDAutoSync Or objRevisions.Revisions.Count <= 1) Then
             Exit Sub
         End If
-        If boardFilter = "" Then
+        If sharedFolder = "" Then
             BrowseDialog = New FolderBrowserDialog
             BrowseDialog.Description = langStr(1351)
             If BrowseDialog.ShowDialog = DialogResult.OK Then
-                boardFilter = BrowseDialog.SelectedPath
+                sharedFolder = BrowseDialog.SelectedPath
                 ' The chosen folder is saved to the options so later calls do not prompt again. If
-                ' the dialog is cancelled, boardFilter stays empty and the check below exits.
-                cwOPTDEF.clsOptions.Instance.EDMDSharedFolder = boardFilter
+                ' the dialog is cancelled, sharedFolder stays empty and the check below exits.
+                cwOPTDEF.clsOptions.Instance.EDMDSharedFolder = sharedFolder
                 cwOPTDEF.clsOptions.Instance.Save()
             End If
         End If
-        If boardFilter = "" Then
+        If sharedFolder = "" Then
             'no shared directory is defined
             Exit Sub
         End If
@@ -52,9 +52,9 @@ Partial Public Class frmCWMain
         ' or boards1) is what the changes dialog receives below, so the two branches must stay
         ' paired.
         If objRevisions.SourceFormat = clsECADRevisions.eSourceFormat.align_3x_idx Then
-            revisions = EDMD3X.EDMDMain.GetRevisionsToBeSaved(boardFilter, ".idx", objRevisions, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD3X.EDMDBase.AngularUnitsEnum.angunit_degree, cwOPTDEF.clsOptions.Instance.EDMDExportVersion, cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, boards3)
+            revisions = EDMD3X.EDMDMain.GetRevisionsToBeSaved(sharedFolder, ".idx", objRevisions, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD3X.EDMDBase.AngularUnitsEnum.angunit_degree, cwOPTDEF.clsOptions.Instance.EDMDExportVersion, cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, boards3)
         Else
-            revisions = EDMD.EDMDMain.GetRevisionsToBeSaved(boardFilter, ".idx", objRevisions, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD.EDMDBase.AngularUnitsEnum.angunit_degree, cwOPTDEF.clsOptions.Instance.EDMDExportVersion, cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, boards1)
+            revisions = EDMD.EDMDMain.GetRevisionsToBeSaved(sharedFolder, ".idx", objRevisions, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD.EDMDBase.AngularUnitsEnum.angunit_degree, cwOPTDEF.clsOptions.Instance.EDMDExportVersion, cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, boards1)
         End If
         If revisions Is Nothing OrElse revisions.Count = 0 Then
             Exit Sub
@@ -229,16 +229,16 @@ Partial Public Class frmCWMain
                 ShowProgressBar(True)
                 ProgressBarMessage(langStr(1084)) 'BUILDING ASSEMBLY...
                 intResult = lvResults.SelectedItems.Count
-                ' BuildStage stays 1 during the loop. If anything resets it, the remaining rows
+                ' BuildStage stays BuildCAD during the loop. If anything resets it, the remaining rows
                 ' are skipped.
-                objRevisions.BuildStage = 1
+                objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD
                 For Each lvItem In lvResults.SelectedItems
                     ListItemUpdate(objCompare.objResults, lvItem)
                     ProgressBarValue(i, intResult)
                     i += 1
-                    If objRevisions.BuildStage <> 1 Then Exit For
+                    If objRevisions.BuildStage <> clsECADRevisions.eBuildStage.BuildCAD Then Exit For
                 Next
-                objRevisions.BuildStage = 0
+                objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
                 Me.Cursor = Cursors.Default
                 ShowFeedback(langStr(1115), 8) 'update completed
             End If
@@ -260,13 +260,12 @@ Partial Public Class frmCWMain
         End If
         ' The assembly is rebuilt on every path, even when no row was selected.
         objCADInterface.RebuildAssembly()
-        objRevisions.BuildStage = 0
+        objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
         ProgressBarMessage("")
         Me.Cursor = Cursors.Default
     End Sub
     Private Sub mnuUpdate2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUpdate2.Click
-        Dim blnResult As Boolean
-        blnResult = UpdateAll(False)
+        UpdateAll(False)
     End Sub
     ''' <summary>
     ''' Returns False only when an exception occurred. UserCancelled is True when
@@ -298,7 +297,7 @@ Partial Public Class frmCWMain
                 End If
             ElseIf mnuUpdate2.Tag = "SW" Then
                 If lvResults.Items.Count > 0 Then
-                    objRevisions.BuildStage = 1
+                    objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD
                     If UpdateAllComponents(objCompare.objResults) Then
                         ShowFeedback(langStr(1115), 8) 'update completed
                         ' On success all rows are removed, so the placeholder row below is added.
@@ -321,12 +320,12 @@ Partial Public Class frmCWMain
                 lvResults.Columns(2).Width = lvResults.Width - 190
             End If
             objCADInterface.RebuildAssembly()
-            objRevisions.BuildStage = 0
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
             ProgressBarMessage("")
             Me.Cursor = Cursors.Default
             UpdateAll = True
         Catch ex As Exception
-            objRevisions.BuildStage = 0
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
             ProgressBarMessage("")
             Me.Cursor = Cursors.Default
             UpdateAll = False

@@ -182,7 +182,6 @@ Partial Public Class frmCWMain
   ''' </summary>
   Private Sub SetToolbars(ByRef objRevisions As cwUDTDEF.clsECADRevisions)
 
-    Dim bToolbarsOn As Boolean
     Dim bHaveDocument As Boolean
     Dim bAnyChanges As Boolean = False
 
@@ -466,7 +465,7 @@ Partial Public Class frmCWMain
       SetEDMDMailIcons()
 
       ' Any status message is cleared each time the toolbars are refreshed.
-      StatusMessage("", 0)
+      StatusMessage("", cwFilterControl.ctlFilter.LVL.normal)
 
       'Override the options setting, based on the current application
       Select Case clsOptions.Instance.AppType

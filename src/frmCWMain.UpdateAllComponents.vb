@@ -26,7 +26,7 @@ Partial Public Class frmCWMain
 #Region "- ' --- UPDATE ASSEMBLY WITH ALL CHANGES FROM PROSTEP ---"
     Private Function UpdateAllComponents(ByRef objResultsIn As cwUDTDEF.clsRevision) As Boolean
         Dim blnSimulationComps As Boolean = False
-        Dim byThread As Byte = 1
+        Dim byReturnStatus As Byte = 1
 
         Me.Cursor = Cursors.WaitCursor
 
@@ -88,7 +88,7 @@ Partial Public Class frmCWMain
                                     ' before its model is rebuilt.
                                     objResultsIn.objECAD.Boards(0).Components(X).Orientation = cwOPTDEF.clsOptions.Instance.Orientation
 
-                                    Call BuildCADModel(objResultsIn.objECAD.Boards(0).Components(X), True, byThread)
+                                    Call BuildCADModel(objResultsIn.objECAD.Boards(0).Components(X), True, byReturnStatus)
 
                                     ' Called again after the build with the second flag True; its
                                     ' result is not used.
@@ -100,10 +100,10 @@ Partial Public Class frmCWMain
 
                         Call ProgressBarValue(X + 1, objResultsIn.objECAD.Boards(0).nComponents)
 
-                        ' Checked after each component. Once the stage leaves BUILDING, this
+                        ' Checked after each component. Once the stage leaves BuildCAD, this
                         ' returns True without adding components, marking library parts or
                         ' refreshing views.
-                        If objRevisions.BuildStage <> cwUDTDEF.clsECADRevisions.eBuildStage.BUILDING Then
+                        If objRevisions.BuildStage <> cwUDTDEF.clsECADRevisions.eBuildStage.BuildCAD Then
                             Me.Cursor = Cursors.Default
                             Return True
                         End If

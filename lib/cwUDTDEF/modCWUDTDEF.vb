@@ -16,13 +16,6 @@ Public Module modCWUDTDEF
 End Module
 
 Public NotInheritable Class cwConstants
-    Public Enum enmModelStatus As Byte
-        Success = 1
-        Cancelled = 3
-    End Enum
-    Public Enum enmOrientation As Byte
-        NoRotation = 0
-    End Enum
     Public Enum iOVERWRITE_GEOMETRY As Byte
         None = 0
         Yes = 1

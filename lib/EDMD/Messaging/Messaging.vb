@@ -217,12 +217,4 @@ Namespace cwEDMDUDT
             Return If(messages Is Nothing OrElse messages.Length = 0, Nothing, New clsMailBox(messages))
         End Operator
     End Class
-
-    Public Class clsECADBoard
-        ''' <summary>The build stages a model build stops at, as clsECADRevisions.eBuildStage numbers.</summary>
-        Public Enum buildStages As Byte
-            BOARD_FINISHED = clsECADRevisions.eBuildStage.DoBoardOnly
-            BUILD_ABORTED = clsECADRevisions.eBuildStage.Cancelling
-        End Enum
-    End Class
 End Namespace

@@ -405,11 +405,11 @@ Public Class frmEDMDChanges
             ' which starts as Nothing.
             NewUDTRev = udtRev.CopyOf(False) ' False so we don't copy the instances.
             NewUDTRev.objECAD.Boards(0).ID = ""
-            For Each tickedInstance In untickedInstances
+            For Each untickedInstance In untickedInstances
                 ' Each unticked instance is added to the new revision and then removed from the
                 ' original board. The original revision keeps only the ticked instances.
-                NewUDTRev.objECAD.Boards(0).AddInstance(tickedInstance, True)
-                udtRev.objECAD.Boards(0).RemoveInstanceFromBoard(tickedInstance)
+                NewUDTRev.objECAD.Boards(0).AddInstance(untickedInstance, True)
+                udtRev.objECAD.Boards(0).RemoveInstanceFromBoard(untickedInstance)
             Next
             ' The new revision starts with no status and no file paths, so it is not tied to the
             ' files of the revision it was split from.
@@ -591,8 +591,8 @@ Public Class frmEDMDChanges
         ' disables their notes. A change node instead recomputes its parent from all its siblings.
         If e.Cell.Parent.HasChildNodes Then
             For Each nod As Node In e.Cell.Parent.Nodes
-                nod.CellS(0).Checked = e.Cell.Checked
-                nod.CellS(1).Enabled = e.Cell.Checked
+                nod.Cells(0).Checked = e.Cell.Checked
+                nod.Cells(1).Enabled = e.Cell.Checked
             Next
         Else
             If Not e.Cell.Parent.Parent Is Nothing Then

@@ -57,7 +57,7 @@ Private Sub frmOrientation_Load(ByVal eventSender As System.Object, ByVal eventA
 
     ' Nothing was detected, so the warning shows and Continue stays disabled until the user checks
     ' a radio button.
-    If lOrientation = 0 Then
+    If lOrientation = clsBaseComponent.ePCBOrientation.COMP_ORIENT_NOT_DETERMINED Then
 
         Me.Text = clsLanguage.langStr(237)
 
@@ -81,19 +81,19 @@ Private Sub frmOrientation_Load(ByVal eventSender As System.Object, ByVal eventA
         rbFrontZpos.Enabled = False
 
         Select Case lOrientation
-            Case 4
+            Case clsBaseComponent.ePCBOrientation.FrontZMinus
                 rbFrontZneg.Enabled = True
                 rbFrontZneg.Checked = True
-            Case 2
+            Case clsBaseComponent.ePCBOrientation.TopZPlus
                 rbTopZpos.Enabled = True
                 rbTopZpos.Checked = True
-            Case 5
+            Case clsBaseComponent.ePCBOrientation.TopZMinus
                 rbTopZneg.Enabled = True
                 rbTopZneg.Checked = True
-            Case 3
+            Case clsBaseComponent.ePCBOrientation.RightZPlus
                 rbRightZpos.Enabled = True
                 rbRightZpos.Checked = True
-            Case 6
+            Case clsBaseComponent.ePCBOrientation.RightZMinus
                 rbRightZneg.Enabled = True
                 rbRightZneg.Checked = True
             ' Any other nonzero code, e.g. 1 or 7, selects front positive.
@@ -133,17 +133,17 @@ End Sub
 Public Sub SetCurrentOrientation()
 
     If rbFrontZneg.Checked = True Then
-        lOrientation = 4
+        lOrientation = clsBaseComponent.ePCBOrientation.FrontZMinus
     ElseIf rbTopZpos.Checked = True Then
-        lOrientation = 2
+        lOrientation = clsBaseComponent.ePCBOrientation.TopZPlus
     ElseIf rbTopZneg.Checked = True Then
-        lOrientation = 5
+        lOrientation = clsBaseComponent.ePCBOrientation.TopZMinus
     ElseIf rbRightZpos.Checked = True Then
-        lOrientation = 3
+        lOrientation = clsBaseComponent.ePCBOrientation.RightZPlus
     ElseIf rbRightZneg.Checked = True Then
-        lOrientation = 6
+        lOrientation = clsBaseComponent.ePCBOrientation.RightZMinus
     Else
-        lOrientation = 1
+        lOrientation = clsBaseComponent.ePCBOrientation.FrontZPlus
     End If
 
 End Sub

@@ -36,40 +36,40 @@ Public Class frmOverwrite
         ' remembered choice; the other three buttons do the same with codes 2, 3 and 4.
         If chkDontRemind.Checked Then
             Instance.PromptComponentSave = False
-            Instance.LastOverwriteStatusForComponents = 1
+            Instance.LastOverwriteStatusForComponents = cwConstants.iOVERWRITE_GEOMETRY.Yes
             Instance.Save()
         End If
-        lOverwriteStatus = 1
+        lOverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.Yes
         Me.Close()
     End Sub
 
     Private Sub cmdYesAll_Click(sender As Object, e As EventArgs) Handles btnYesAll.Click
         If chkDontRemind.Checked Then
             Instance.PromptComponentSave = False
-            Instance.LastOverwriteStatusForComponents = 2
+            Instance.LastOverwriteStatusForComponents = cwConstants.iOVERWRITE_GEOMETRY.YesToAll
             Instance.Save()
         End If
-        lOverwriteStatus = 2
+        lOverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.YesToAll
         Me.Close()
     End Sub
 
     Private Sub cmdNo_Click(sender As Object, e As EventArgs) Handles btnNo.Click
         If chkDontRemind.Checked Then
             Instance.PromptComponentSave = False
-            Instance.LastOverwriteStatusForComponents = 3
+            Instance.LastOverwriteStatusForComponents = cwConstants.iOVERWRITE_GEOMETRY.No
             Instance.Save()
         End If
-        lOverwriteStatus = 3
+        lOverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.No
         Me.Close()
     End Sub
 
     Private Sub cmdNoAll_Click(sender As Object, e As EventArgs) Handles btnNoAll.Click
         If chkDontRemind.Checked Then
             Instance.PromptComponentSave = False
-            Instance.LastOverwriteStatusForComponents = 4
+            Instance.LastOverwriteStatusForComponents = cwConstants.iOVERWRITE_GEOMETRY.NoToAll
             Instance.Save()
         End If
-        lOverwriteStatus = 4
+        lOverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.NoToAll
         Me.Close()
     End Sub
 
@@ -77,12 +77,12 @@ Public Class frmOverwrite
         chkDontRemind.Checked = False
         ' Load runs each time the dialog is shown, so the remembered answer is cleared and saved
         ' before any button is clicked.
-        Instance.LastOverwriteStatusForComponents = 0
+        Instance.LastOverwriteStatusForComponents = cwConstants.iOVERWRITE_GEOMETRY.None
         Instance.Save()
 
         ' This also replaces a status set through OverwriteStatus before showing; closing by the
         ' title bar runs no button handler, so the status stays 0.
-        lOverwriteStatus = 0
+        lOverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.None
     End Sub
 
     Public Function SetCaption(ByVal CaptionIn As String) As Boolean
@@ -111,8 +111,8 @@ Public Class frmOverwrite
         Get
             OverwriteStatus = lOverwriteStatus
         End Get
-        Set(assignArg As Byte)
-            lOverwriteStatus = assignArg
+        Set(value As Byte)
+            lOverwriteStatus = value
         End Set
     End Property
 End Class

@@ -148,7 +148,7 @@ Public Class frmSummary
             bIssues = True
         End If
         'Padstacks
-        If clsOptions.Instance.ModelCopperFeaturesAs <> 2 Then
+        If clsOptions.Instance.ModelCopperFeaturesAs <> clsOptions.eModelCopperFeaturesAs.PADS Then
             i = objECAD.Boards(0).nPads - objECAD.Boards(0).nFilteredPads()
             If i > clsOptions.Instance.PadWarning Then
                 AddListItem(clsLanguage.langStr(252, ShortAppName, i.ToString), "PD", 0)

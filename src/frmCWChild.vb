@@ -1223,12 +1223,12 @@ Public Class frmCWChild
             ' GetEDMDVersionFromSourceFormat.
             Case eSourceFormat.EDMD120, eSourceFormat.EDMD200, eSourceFormat.EDMD300
                 If FileType = eSourceFormat.EDMD300 Then
-                    SaveData = EDMD3X.EDMDMain.FromUDT(objRevisions.BoardName, objRevisions, -1, EDMD3X.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD3X.EDMDBase.AngularUnitsEnum.Degrees, "MCADSYSTEM", GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, "").Save(BoardFile, True, False, GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, True)
+                    SaveData = EDMD3X.EDMDMain.FromUDT(objRevisions.BoardName, objRevisions, -1, EDMD3X.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD3X.EDMDBase.AngularUnitsEnum.angunit_degree, "MCADSYSTEM", GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, "").Save(BoardFile, True, False, GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, True)
                     ' Runs on the file after it has been written, so the rewrite sees the final
                     ' text.
                     If cwOPTDEF.clsOptions.Instance.UseNewIDX3Project Then AlterIDXFileToIDX3Format(BoardFile)
                 Else
-                    SaveData = EDMD.EDMDMain.FromUDT(objRevisions.BoardName, objRevisions, -1, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD.EDMDBase.AngularUnitsEnum.Degrees, "MCADSYSTEM", GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate).Save(BoardFile, True, False, GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, True)
+                    SaveData = EDMD.EDMDMain.FromUDT(objRevisions.BoardName, objRevisions, -1, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD.EDMDBase.AngularUnitsEnum.angunit_degree, "MCADSYSTEM", GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate).Save(BoardFile, True, False, GetEDMDVersionFromSourceFormat(FileType), cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, True)
                 End If
         End Select
 
@@ -1543,7 +1543,7 @@ Public Class frmCWChild
 
         ' A pending CAD build must be confirmed. Yes marks it Saved and continues; any other
         ' answer cancels the close.
-        If objRevisions.BuildStage > clsECADRevisions.eBuildStage.None Then
+        If objRevisions.BuildStage > clsECADRevisions.eBuildStage.Idle Then
 
             vbResult = DevComponents.DotNetBar.MessageBoxEx.Show(langStr(240), Appname, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
 

@@ -389,7 +389,7 @@ Partial Public Class frmCWMain
             Return objCADInterface.AddComponentsToAssembly(boardComponentList, objRevisions.SourceAppName, True, objRevisions.ECADFilePath, False, False)
 
         Else
-            ShowFeedback(langStr(43, False), USERERR) 'nothing has come in.  The only time this should get hit is there is just two board outlines
+            ShowFeedback(langStr(43, False), ERR) 'nothing has come in.  The only time this should get hit is there is just two board outlines
             Return True
         End If
 

@@ -142,7 +142,7 @@ Partial Public Class frmCWMain
 
             If Not CADAssyCreated Then
 
-                ShowFeedback(clsLanguage.langStr(3, False), CWBuildOps.CWError)
+                ShowFeedback(clsLanguage.langStr(3, False), ERR)
                 Return False
 
             Else
@@ -156,9 +156,9 @@ Partial Public Class frmCWMain
                     If objRevisions.objECAD.Boards(0).nNotes > 0 Then
 
                         If AddNotesToAssembly() Then
-                            ShowFeedback(clsLanguage.langStr(61, False), CWBuildOps.BuildNotesToAssy)
+                            ShowFeedback(clsLanguage.langStr(61, False), NORMAL)
                         Else
-                            ShowFeedback(clsLanguage.langStr(62, False), CWBuildOps.CWError)
+                            ShowFeedback(clsLanguage.langStr(62, False), ERR)
                         End If
 
                     End If
@@ -169,11 +169,11 @@ Partial Public Class frmCWMain
         Catch ex As Exception
             ' The error is shown as a feedback line. The Finally block still runs after this
             ' return, so the build stage, revision status and menu are always restored.
-            ShowFeedback(ex.Message, CWBuildOps.CWError)
+            ShowFeedback(ex.Message, ERR)
             Return False
         Finally
             If Not objRevisions Is Nothing Then
-                objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
+                objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
                 objRevisions.Revisions(0).SetRevisionStatus(clsRevision.RevisionStatus.Pending, True)
 
                 ' returnstatus holds the result of the last group built, so only a filter cancel
@@ -427,7 +427,7 @@ StartModel:
 
                 WriteTimerData("Time required to upload " & fullname & " is " & timetaken.TotalMilliseconds.ToString)
 
-                If thisComponent.Type = ComponentType.ActiveComponent Or thisComponent.Type = ComponentType.PassiveComponent Or thisComponent.Type = ComponentType.ConnectorComponent Then
+                If thisComponent.Type = ComponentType.COMP_CMOS_CHIP Or thisComponent.Type = ComponentType.COMP_PCB_PART Or thisComponent.Type = ComponentType.ConnectorComponent Then
                     'mark inhouse component so correct color is applied
                     thisComponent.InHouseComponent = True
 
@@ -443,20 +443,20 @@ StartModel:
                 If status = True Then
                     ' Only active and passive parts are checked against the library here.
                     ' Connectors are skipped even though they are marked in-house above.
-                    If thisComponent.Type = ComponentType.ActiveComponent Or thisComponent.Type = ComponentType.PassiveComponent Then
+                    If thisComponent.Type = ComponentType.COMP_CMOS_CHIP Or thisComponent.Type = ComponentType.COMP_PCB_PART Then
 
                         'check if part is in CircuitWorks library; part will be added if option is enabled
                         status = objDatabase.IsComponentInLibrary(thisComponent, True, False, False, False)
                         If status = True Then
                             ShowFeedback(clsLanguage.langStr(32, fullname, False), 3)
                         Else
-                            ShowFeedback(clsLanguage.langStr(33, fullname, False), CWBuildOps.CWError)
+                            ShowFeedback(clsLanguage.langStr(33, fullname, False), ERR)
                         End If
 
                     End If
 
                 Else
-                    ShowFeedback(clsLanguage.langStr(34, fullname, False), CWBuildOps.CWError)
+                    ShowFeedback(clsLanguage.langStr(34, fullname, False), ERR)
                 End If
 
 

@@ -123,7 +123,7 @@ Partial Public Class frmCWMain
 Cancelled:
 
             If Not objRevisions Is Nothing Then
-                objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
+                objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
                 objRevisions.Revisions(0).SetRevisionStatus(clsRevision.RevisionStatus.REV_CURRENT, True)
             End If
 
@@ -173,7 +173,7 @@ Cancelled:
                         Continue For
                     End If
 
-                    ' BuildCADModelFromAPI sets the stage to NoBuildStage when it throws. The
+                    ' BuildCADModelFromAPI sets the stage to Idle when it throws. The
                     ' next entry to build then stops here, and the stage value itself is returned
                     ' as the status.
                     If objRevisions.BuildStage <> clsECADRevisions.eBuildStage.BuildCAD Then Return objRevisions.BuildStage
@@ -190,7 +190,7 @@ Cancelled:
 
                     ' Only successfully built components, not boards or keep-outs, are looked up
                     ' in the library after saving.
-                    If bResults = True AndAlso (ModelIn.Type = clsBaseComponent.ComponentType.ActiveComponent Or ModelIn.Type = clsBaseComponent.ComponentType.PassiveComponent) Then
+                    If bResults = True AndAlso (ModelIn.Type = clsBaseComponent.ComponentType.COMP_CMOS_CHIP Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_PCB_PART) Then
                         bResults = objDatabase.IsComponentInLibrary(ModelIn, True, False, False, False)
                     End If
                     iCountCAD = iCountCAD + 1
@@ -247,7 +247,7 @@ Cancelled:
 
                 Select Case ModelIn.Type
 
-                    Case clsBaseComponent.ComponentType.BOARD
+                    Case clsBaseComponent.ComponentType.COMP_BOARD
 
                         bGeneratedModel = Me.ModelBoard
                         ' The target folder is created only after the geometry succeeded, so a
@@ -256,7 +256,7 @@ Cancelled:
                             My.Computer.FileSystem.CreateDirectory(cwOPTDEF.clsOptions.Instance.BoardPath)
                         End If
 
-                    Case clsBaseComponent.ComponentType.ActiveComponent, clsBaseComponent.ComponentType.PassiveComponent
+                    Case clsBaseComponent.ComponentType.COMP_CMOS_CHIP, clsBaseComponent.ComponentType.COMP_PCB_PART
 
                         ' An object that is not a clsComponent throws InvalidCastException here,
                         ' and the Catch below reports it as a failure.
@@ -290,7 +290,7 @@ Cancelled:
                             My.Computer.FileSystem.CreateDirectory(cwOPTDEF.clsOptions.Instance.OutlinePath)
                         End If
 
-                    Case clsBaseComponent.ComponentType.RouteKeepOut
+                    Case clsBaseComponent.ComponentType.kRouteKeepout
                         Dim ModelX As clsKeepout = ModelIn
                         bGeneratedModel = Me.ModelKeepoutPart(ModelX)
                         ModelIn = ModelX
@@ -299,7 +299,7 @@ Cancelled:
                             My.Computer.FileSystem.CreateDirectory(cwOPTDEF.clsOptions.Instance.OutlinePath)
                         End If
 
-                    Case clsBaseComponent.ComponentType.ViaKeepOut
+                    Case clsBaseComponent.ComponentType.kViaKeepout
                         Dim ModelX As clsKeepout = ModelIn
                         bGeneratedModel = Me.ModelKeepoutPart(ModelX)
                         ModelIn = ModelX
@@ -317,7 +317,7 @@ Cancelled:
                             My.Computer.FileSystem.CreateDirectory(cwOPTDEF.clsOptions.Instance.OutlinePath)
                         End If
 
-                    Case clsBaseComponent.ComponentType.SilkKeepOut
+                    Case clsBaseComponent.ComponentType.kSilkKeepout
                         Dim ModelX As clsKeepout = ModelIn
                         bGeneratedModel = Me.ModelKeepoutPart(ModelX)
                         ModelIn = ModelX
@@ -380,13 +380,13 @@ Cancelled:
 
                     ' The coordinate system is only added to components, and only when
                     ' AddCWXtoComponent is on.
-                    If cwOPTDEF.clsOptions.Instance.AddCWXtoComponent And (ModelIn.Type = clsBaseComponent.ComponentType.ActiveComponent Or ModelIn.Type = clsBaseComponent.ComponentType.PassiveComponent) Then
+                    If cwOPTDEF.clsOptions.Instance.AddCWXtoComponent And (ModelIn.Type = clsBaseComponent.ComponentType.COMP_CMOS_CHIP Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_PCB_PART) Then
 
                         objCADInterface.CreateCoOrdinateSystem(ModelIn.Orientation, cwOPTDEF.clsOptions.Instance.UCSName)
 
                     End If
 
-                    If ModelIn.Type = clsBaseComponent.ComponentType.BOARD Then
+                    If ModelIn.Type = clsBaseComponent.ComponentType.COMP_BOARD Then
                         Dim basefname As String = ModelIn.CADPath
                         Dim Dot As Char = "."c
 
@@ -441,7 +441,7 @@ Cancelled:
         Catch ex As Exception
             ' Leaving the BuildCAD stage here is what stops BuildCADModelsFromAPI before its next
             ' build.
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
             objCADInterface.CloseActiveDoc(True)
             Return False
 

@@ -20,7 +20,7 @@ Partial Public Class frmCWMain
             ' RetVal stays 1 unless the save fails, which sets it to 4.
             RetVal = 1
 
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.bsCreatingModels
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD
 
             ' Pending window messages are handled so the feedback window can paint before the CAD
             ' work starts.
@@ -32,7 +32,7 @@ Partial Public Class frmCWMain
             If iReturn Then
 
                 ' An undetermined or zero orientation takes the default from the options.
-                If ModelIn.Orientation = clsBaseComponent.ePCBOrientation.COMP_ORIENT_NOT_DETERMINED Or ModelIn.Orientation = clsBaseComponent.ePCBOrientation.COMP_ORIENT_ZERO Then
+                If ModelIn.Orientation = clsBaseComponent.ePCBOrientation.COMP_ORIENT_NOT_DETERMINED Or ModelIn.Orientation = clsBaseComponent.ePCBOrientation.COMP_ORIENT_NOT_DETERMINED Then
                     ModelIn.Orientation = clsOptions.Instance.Orientation
                 End If
 
@@ -136,7 +136,7 @@ Partial Public Class frmCWMain
                             ' the caller gets False with RetVal still 1.
                             Case 0
 
-                                objRevisions.BuildStage = clsECADRevisions.eBuildStage.bsComplete
+                                objRevisions.BuildStage = clsECADRevisions.eBuildStage.Cancelling
                                 objCADInterface.CloseActiveDoc(True)
 
                                 Return False
@@ -305,7 +305,7 @@ Partial Public Class frmCWMain
 
                     ' All outline and keepout types follow the same pattern: ModelKeepoutPart,
                     ' then the shared OutlinePath folder. Only the message numbers differ.
-                    Case clsBaseComponent.ComponentType.COMP_OUTLINE
+                    Case clsBaseComponent.ComponentType.kOtherOutline
 
                         Call ShowFeedback(LangStr(68, ModelIn.Name, False), 3)
 
@@ -320,7 +320,7 @@ Partial Public Class frmCWMain
                             Call ShowFeedback(LangStr(71, ModelIn.Name, False), ERR)
                         End If
 
-                    Case clsBaseComponent.ComponentType.COMP_ROUTE_KEEPOUT
+                    Case clsBaseComponent.ComponentType.kRouteKeepout
 
                         Call ShowFeedback(LangStr(72, ModelIn.Name, False), 3)
 
@@ -335,7 +335,7 @@ Partial Public Class frmCWMain
                             Call ShowFeedback(LangStr(74, ModelIn.Name, False), ERR)
                         End If
 
-                    Case clsBaseComponent.ComponentType.COMP_COMPONENT_COLLISION_OUTLINE
+                    Case clsBaseComponent.ComponentType.kCompGroup
 
                         Call ShowFeedback(LangStr(75, ModelIn.Name, False), 3)
 
@@ -350,7 +350,7 @@ Partial Public Class frmCWMain
                             Call ShowFeedback(LangStr(77, ModelIn.Name, False), ERR)
                         End If
 
-                    Case clsBaseComponent.ComponentType.COMP_COMPONENT_PLACEMENT_DEAD
+                    Case clsBaseComponent.ComponentType.kPlacementKeepout
 
                         Call ShowFeedback(LangStr(78, ModelIn.Name, False), 3)
 
@@ -364,7 +364,7 @@ Partial Public Class frmCWMain
                         Else
                             Call ShowFeedback(LangStr(80, ModelIn.Name, False), ERR)
                         End If
-                    Case clsBaseComponent.ComponentType.COMP_ROUTE_PLACEMENT_OUTLINE
+                    Case clsBaseComponent.ComponentType.kRouteKeepin
 
                         Call ShowFeedback(LangStr(81, ModelIn.Name, False), 3)
 
@@ -378,7 +378,7 @@ Partial Public Class frmCWMain
                         Else
                             Call ShowFeedback(LangStr(83, ModelIn.Name, False), ERR)
                         End If
-                    Case clsBaseComponent.ComponentType.COMP_VIA_PLACEMENT_OUTLINE
+                    Case clsBaseComponent.ComponentType.kViaKeepout
 
                         Call ShowFeedback(LangStr(84, ModelIn.Name, False), 3)
 
@@ -392,7 +392,7 @@ Partial Public Class frmCWMain
                         Else
                             Call ShowFeedback(LangStr(86, ModelIn.Name, False), ERR)
                         End If
-                    Case clsBaseComponent.ComponentType.COMP_SPECIAL_ZONE_OUTLINE
+                    Case clsBaseComponent.ComponentType.kPlacementKeepin
 
                         Call ShowFeedback(LangStr(87, ModelIn.Name, False), 3)
 
@@ -435,7 +435,7 @@ Partial Public Class frmCWMain
                             Call ShowFeedback(LangStr(92, ModelIn.Name, False), ERR)
                         End If
 
-                    Case clsBaseComponent.ComponentType.COMP_KEEPOUT_POLYLINE
+                    Case clsBaseComponent.ComponentType.kTraceKeepout
 
                         Call ShowFeedback(LangStr(93, ModelIn.Name, False), 3)
 
@@ -481,7 +481,7 @@ Partial Public Class frmCWMain
                     ' These types are saved with blnDontRecord set. The board, and these outlines
                     ' when keepouts are not features, are recorded through
                     ' AddModelTo3DXBOARDSTable instead.
-                    If ModelIn.Type = clsBaseComponent.ComponentType.COMP_BOARD Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_OUTLINE Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_ROUTE_KEEPOUT Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_KEEPOUT_POLYLINE Then
+                    If ModelIn.Type = clsBaseComponent.ComponentType.COMP_BOARD Or ModelIn.Type = clsBaseComponent.ComponentType.kOtherOutline Or ModelIn.Type = clsBaseComponent.ComponentType.kRouteKeepout Or ModelIn.Type = clsBaseComponent.ComponentType.kTraceKeepout Then
                         blnDontRecord = True
                     End If
 
@@ -494,7 +494,7 @@ Partial Public Class frmCWMain
 
                         If ModelIn.Type = clsBaseComponent.ComponentType.COMP_BOARD Then AddModelTo3DXBOARDSTable(ModelIn, strIDN)
 
-                        If clsOptions.Instance.KeepoutsAsFeatures = False AndAlso (ModelIn.Type = clsBaseComponent.ComponentType.COMP_OUTLINE Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_ROUTE_KEEPOUT Or ModelIn.Type = clsBaseComponent.ComponentType.COMP_KEEPOUT_POLYLINE) Then
+                        If clsOptions.Instance.KeepoutsAsFeatures = False AndAlso (ModelIn.Type = clsBaseComponent.ComponentType.kOtherOutline Or ModelIn.Type = clsBaseComponent.ComponentType.kRouteKeepout Or ModelIn.Type = clsBaseComponent.ComponentType.kTraceKeepout) Then
                             AddModelTo3DXBOARDSTable(ModelIn, strIDN)
                         End If
 
@@ -551,7 +551,7 @@ Partial Public Class frmCWMain
             Call ShowFeedback(LangStr(30, False), ERR)
             ' Unlike cancel, an error resets the stage to "no build started". The open part is
             ' closed so it is not left behind.
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.bsNoBuildStarted
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
             objCADInterface.CloseActiveDoc(True)
 
             Return False

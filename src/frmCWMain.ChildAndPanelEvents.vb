@@ -47,64 +47,59 @@ Partial Public Class frmCWMain
         ' objChildForm must be set here, because its rules are read for LoadFilterData.
         With objChildForm
             Select Case BaseComponentType
-                Case clsBaseComponent.ComponentType.clsCPTTypePlatedHole
+                Case clsBaseComponent.ComponentType.PLATED_HOLE
                     ' HelpID is the topic that F1 opens through frmCWMain_HelpRequested.
                     Me.HelpID = 330
                     Me.ctlPlatedFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(175)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(175)
 
-                Case clsBaseComponent.ComponentType.clsCPTTypeNonPlatedHole
+                Case clsBaseComponent.ComponentType.NON_PLATED_HOLE
                     Me.HelpID = 330
                     Me.ctlNonPlatedFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(176)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(176)
 
                 ' Boards and components share the advanced component filter.
-                Case clsBaseComponent.ComponentType.clsCPTTypeBoard, clsBaseComponent.ComponentType.clsCPTTypeComponent
+                Case clsBaseComponent.ComponentType.COMP_BOARD, clsBaseComponent.ComponentType.COMP_CMOS_CHIP
                     Me.HelpID = 350
                     Me.ctlAdvComponentFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(177)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(177)
 
                 ' Packages, hardware, outlines and connectors all share the outline filter.
-                Case clsBaseComponent.ComponentType.clsCPTTypeGenericComponent, clsBaseComponent.ComponentType.clsCPTTypeICPackage, _
-                        clsBaseComponent.ComponentType.clsCPTTypeHDWROD, clsBaseComponent.ComponentType.clsCPTTypeHDWScrew, _
-                        clsBaseComponent.ComponentType.clsCPTTypeMicroHDWROD, clsBaseComponent.ComponentType.clsCPTTypeMicroHDWSHO, _
-                        clsBaseComponent.ComponentType.clsCPTTypeMicroHDWSCR, clsBaseComponent.ComponentType.clsCPTTypeMicroHDWSCO, _
-                        clsBaseComponent.ComponentType.clsCPTTypeMicroHDWSCV, clsBaseComponent.ComponentType.clsCPTTypeMicroHDWSCA, _
-                        clsBaseComponent.ComponentType.clsCPTTypeBoardOutline, clsBaseComponent.ComponentType.clsCPTTypeConnector
+                Case clsBaseComponent.ComponentType.clsCPTTypeBoardOutline, clsBaseComponent.ComponentType.ConnectorComponent
 
                     Me.HelpID = 327
                     Me.ctlOutlineFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(178)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(178)
 
-                Case clsBaseComponent.ComponentType.clsCPTTypeTrace
+                Case clsBaseComponent.ComponentType.COPPER_TRACE
                     Me.HelpID = 324
                     Me.ctlTraceFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(179)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(179)
 
-                Case clsBaseComponent.ComponentType.clsCPTTypePad
+                Case clsBaseComponent.ComponentType.CWPAD
                     Me.HelpID = 325
                     Me.ctlPadFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(180)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(180)
 
-                Case clsBaseComponent.ComponentType.clsCPTTypeFilledArea
+                Case clsBaseComponent.ComponentType.filledArea
                     Me.HelpID = 326
                     Me.ctlFilledAreaFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(181)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(181)
 
-                Case clsBaseComponent.ComponentType.clsCPTTypeNote
+                Case clsBaseComponent.ComponentType.Annotation
                     Me.HelpID = 328
                     Me.ctlTextFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(182)
                     Me.DockContainerItemFilters.Text = clsLanguage.langStr(182)
 
-                Case clsBaseComponent.ComponentType.clsCPTTypeVia
+                Case clsBaseComponent.ComponentType.WIRE
                     Me.HelpID = 321
                     Me.ctlViaFilter.Visible = True
                     barFilters.Text = clsLanguage.langStr(1554)
@@ -555,7 +550,7 @@ Partial Public Class frmCWMain
 
         ' Only components whose build status is OK are written to the library. Anything else just
         ' closes the panel.
-        If lcptGeneric.buildStatus = clsBaseComponent.enmBuildStatus.BuildStatusOK Then
+        If lcptGeneric.buildStatus = clsBaseComponent.enmBuildStatus.CAD Then
 
             ' An existing library entry gets its custom properties updated and is then replaced by
             ' ID. A new one is added.
@@ -566,7 +561,7 @@ Partial Public Class frmCWMain
 
             Else
                 clsLibrary.Instance().AddComponent(lcptGeneric, "")
-                lcptGeneric.buildStatus = clsBaseComponent.enmBuildStatus.BuildStatusOK
+                lcptGeneric.buildStatus = clsBaseComponent.enmBuildStatus.CAD
 
             End If
 

@@ -165,7 +165,7 @@ Partial Public Class frmCWMain
             If objCompareIn.objResults.objECAD.Boards(0).nInstances > 0 Then
                 ' This is a bit test, not equality, so a board whose Changed has both the location
                 ' and height flags gets two rows.
-                If (objCompareIn.objResults.objECAD.Boards(0).Instances(0).Changed And cwUDTDEF.clsInstance.InstanceChanged.LocationChanged) = cwUDTDEF.clsInstance.InstanceChanged.LocationChanged Then
+                If (objCompareIn.objResults.objECAD.Boards(0).Instances(0).Changed And cwUDTDEF.clsInstance.InstanceChanged.Changed) = cwUDTDEF.clsInstance.InstanceChanged.Changed Then
                     NewItem = New ListViewItem
                     NewItem.Text = langStr(508) '"Board"
                     NewItem.SubItems.Add(langStr(1222))   '" Location: 

@@ -93,11 +93,11 @@ Partial Public Class frmCWMain
 
                                 'Ensure only one revision has been started
 
-                                If objRevisionsBase.Revisions(objRevisionsBase.nRevisions - 1).GetRevisionStatus = clsRevision.RevisionStatus.rsNone And objRevisionsBase.Revisions(objRevisionsBase.nRevisions - 1).Owner = clsRevision.RevisionOwner.roSldWks And
+                                If objRevisionsBase.Revisions(objRevisionsBase.nRevisions - 1).GetRevisionStatus = clsRevision.RevisionStatus.None And objRevisionsBase.Revisions(objRevisionsBase.nRevisions - 1).Owner = clsRevision.RevisionOwner.roSldWks And
                            Not (objRevisionsBase.Revisions(objRevisionsBase.nRevisions - 1).synchronised) And objRevisionsBase.nRevisions > 1 Then
 
 
-                                    ' Reached only when the last revision is unresolved (rsNone),
+                                    ' Reached only when the last revision is unresolved (None),
                                     ' owned by the CAD side, not synchronised, and not the first
                                     ' revision. Yes overwrites that revision's data with the new
                                     ' results. No or Cancel abandon the import.
@@ -748,7 +748,7 @@ Partial Public Class frmCWMain
         Dim result As Boolean
 
 
-        If ComponentIn.Instances(InstanceNo).Changed = clsInstance.InstanceChanged.ctNew Then
+        If ComponentIn.Instances(InstanceNo).Changed = clsInstance.InstanceChanged.Added Then
 
 
             ' A model is built only when the component is not already in the library. The library
@@ -774,7 +774,7 @@ Partial Public Class frmCWMain
                 RefreshChildForms(True, True, "CO", False, False)
             End If
 
-        ElseIf ComponentIn.Instances(InstanceNo).Changed = clsInstance.InstanceChanged.ctHeight Then
+        ElseIf ComponentIn.Instances(InstanceNo).Changed = clsInstance.InstanceChanged.HeightChanged Then
 
             'could potentially be more than one configuration contained in the SolidWorks part
 
@@ -787,7 +787,7 @@ Partial Public Class frmCWMain
 
         ' This check is separate from the one above, so new and height-changed instances also get
         ' their position updated. Deleted instances are removed by RefDes.
-        If ComponentIn.Instances(InstanceNo).Changed = clsInstance.InstanceChanged.ctDeleted Then
+        If ComponentIn.Instances(InstanceNo).Changed = clsInstance.InstanceChanged.Removed Then
 
             Return objCADInterface.DeleteComponentByRefDes(ComponentIn.Instances(InstanceNo).RefDes)
 

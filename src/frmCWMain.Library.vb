@@ -67,7 +67,7 @@ Partial Public Class frmCWMain
                 For j As Integer = 0 To objECADRevisionsIn.Revisions(i).objECAD.Boards(0).nComponents - 1
                     ' With OnlyLibraryComponents set, only components already marked Library are
                     ' checked again.
-                    If OnlyLibraryComponents = True And objECADRevisionsIn.Revisions(i).objECAD.Boards(0).Components(j).Buildstatus <> clsBaseComponent.enmBuildStatus.BuildStatusLibrary Then
+                    If OnlyLibraryComponents = True And objECADRevisionsIn.Revisions(i).objECAD.Boards(0).Components(j).Buildstatus <> clsBaseComponent.enmBuildStatus.CAD Then
                         Continue For
                     End If
 
@@ -77,7 +77,7 @@ Partial Public Class frmCWMain
                             ' A library match whose CAD file is not on disk is set back to
                             ' Unknown, so it is not treated as built.
                             If Not My.Computer.FileSystem.FileExists(objECADRevisionsIn.Revisions(i).objECAD.Boards(0).Components(j).CADPath) Then
-                                objECADRevisionsIn.Revisions(i).objECAD.Boards(0).Components(j).Buildstatus = clsBaseComponent.enmBuildStatus.BuildStatusUnknown
+                                objECADRevisionsIn.Revisions(i).objECAD.Boards(0).Components(j).Buildstatus = clsBaseComponent.enmBuildStatus.CanBuild
                             End If
                         End If
                     End If
@@ -87,14 +87,14 @@ Partial Public Class frmCWMain
             ' latest may be Nothing, and it is checked apart from the Revisions list.
             If Not objECADRevisionsIn.latest Is Nothing Then
                 For j As Integer = 0 To objECADRevisionsIn.latest.objECAD.Boards(0).nComponents - 1
-                    If OnlyLibraryComponents = True And objECADRevisionsIn.latest.objECAD.Boards(0).Components(j).Buildstatus <> clsBaseComponent.enmBuildStatus.BuildStatusLibrary Then
+                    If OnlyLibraryComponents = True And objECADRevisionsIn.latest.objECAD.Boards(0).Components(j).Buildstatus <> clsBaseComponent.enmBuildStatus.CAD Then
                         Continue For
                     End If
                     Dim isComponentInLibrary As Boolean = objDatabase.IsComponentInLibrary(objECADRevisionsIn.latest.objECAD.Boards(0).Components(j), False, True, Overwrite2DCpts, updateDB)
                     If (cwOPTDEF.clsOptions.Instance.IsSwXDotWorks = False) Then
                         If isComponentInLibrary = True Then
                             If Not My.Computer.FileSystem.FileExists(objECADRevisionsIn.latest.objECAD.Boards(0).Components(j).CADPath) Then
-                                objECADRevisionsIn.latest.objECAD.Boards(0).Components(j).Buildstatus = clsBaseComponent.enmBuildStatus.BuildStatusUnknown
+                                objECADRevisionsIn.latest.objECAD.Boards(0).Components(j).Buildstatus = clsBaseComponent.enmBuildStatus.CanBuild
                             End If
                         End If
                     End If
@@ -441,9 +441,9 @@ Partial Public Class frmCWMain
 
         Try
             Select Case ComponentIn.Type
-                Case clsBaseComponent.ComponentType.ComponentType_Package
+                Case clsBaseComponent.ComponentType.COMP_BOARD
                     CADName = cwOPTDEF.clsLocalOptions.Instance.BoardPath & RemoveInvalidChars(ComponentIn.Name) & cwOPTDEF.clsOptions.Instance.CADPartExt
-                Case clsBaseComponent.ComponentType.ComponentType_Part_Board, clsBaseComponent.ComponentType.ComponentType_Label
+                Case clsBaseComponent.ComponentType.COMP_CMOS_CHIP, clsBaseComponent.ComponentType.COMP_PCB_PART
                     Select Case cwOPTDEF.clsOptions.Instance.PrimaryName
                         Case 0
                             BaseName = RemoveInvalidChars(ComponentIn.Name)

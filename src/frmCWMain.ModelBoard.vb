@@ -99,11 +99,11 @@ Partial Public Class frmCWMain
       Next
 
       ' Create the board
-      clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.BOARD, red, green, blue, saturation)
+      clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.COMP_BOARD, red, green, blue, saturation)
 
       ' The board body is built before the first cancel check, so a cancel always leaves at least
       ' the board.
-      Call objCADInterface.ModelGeometry(objRevisions.objECAD.Boards(0), 2, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.BOARD), red, green, blue, saturation, False, "", "")
+      Call objCADInterface.ModelGeometry(objRevisions.objECAD.Boards(0), 2, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.COMP_BOARD), red, green, blue, saturation, False, "", "")
 
       ' Lets pending window messages, such as a cancel click, be handled before
       ' objRevisions.BuildStage is read on the next line.
@@ -114,7 +114,7 @@ Partial Public Class frmCWMain
       ' Stage 3 ends the build here, before any copper, holes or keep-outs are modelled.
       If BuildStage = eBuildStage.Cancelling Then
 
-        ShowFeedback(langStr(39, False), 0)
+        ShowFeedback(langStr(39, False), NORMAL)
         Return True
 
       ElseIf modelTracesAndPads = True And _
@@ -140,7 +140,7 @@ Partial Public Class frmCWMain
             clsOptions.Instance.PADSOnlyTopAndBottomLayers)
 
         If BuildStage = 3 Then
-          ShowFeedback(langStr(39, False), 0)
+          ShowFeedback(langStr(39, False), NORMAL)
           Return True
         End If
 
@@ -150,7 +150,7 @@ Partial Public Class frmCWMain
         ' branch they are modelled whenever vias remain after filtering.
         If nVias > 0 And clsOptions.Instance.PADSCreateViaHoles Then
 
-          ShowFeedback(langStr(1539, CStr(nVias), False), 0)
+          ShowFeedback(langStr(1539, CStr(nVias), False), NORMAL)
           clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.WIRE, red, green, blue, saturation)
 
           ' GetViaHoles can return Nothing, and then this step is skipped without any result
@@ -167,12 +167,12 @@ Partial Public Class frmCWMain
               Case 0
                 ShowFeedback(langStr(1540, CStr(nVias), False), 36)
               Case 1
-                ShowFeedback(langStr(1541, False), 7)
+                ShowFeedback(langStr(1541, False), ERR)
               Case 2
-                ShowFeedback(langStr(1542, False), 0)
+                ShowFeedback(langStr(1542, False), NORMAL)
                 objRevisions.BuildStage = eBuildStage.DoBoardOnly
               Case 3
-                ShowFeedback(langStr(39, False), 0)
+                ShowFeedback(langStr(39, False), NORMAL)
                 Return True
             End Select
           End If
@@ -191,7 +191,7 @@ Partial Public Class frmCWMain
           ' Each copper step below is skipped silently when every item of its kind is filtered.
           If nPads > 0 Then
 
-            ShowFeedback(langStr(35, CStr(nPads), False), 0)
+            ShowFeedback(langStr(35, CStr(nPads), False), NORMAL)
 
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.filledArea, red, green, blue, saturation)
 
@@ -202,12 +202,12 @@ Partial Public Class frmCWMain
               Case 0
                 ShowFeedback(langStr(36, CStr(nPads), False), 21)
               Case 1
-                ShowFeedback(langStr(37, False), 7)
+                ShowFeedback(langStr(37, False), ERR)
               Case 2
-                ShowFeedback(langStr(38, False), 0)
+                ShowFeedback(langStr(38, False), NORMAL)
                 objRevisions.BuildStage = eBuildStage.DoBoardOnly
               Case 3
-                ShowFeedback(langStr(39, False), 0)
+                ShowFeedback(langStr(39, False), NORMAL)
                 Return True
             End Select
 
@@ -217,7 +217,7 @@ Partial Public Class frmCWMain
 
           If nVias > 0 Then
 
-            ShowFeedback(langStr(1539, CStr(nVias), False), 0)
+            ShowFeedback(langStr(1539, CStr(nVias), False), NORMAL)
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.WIRE, red, green, blue, saturation)
 
             BuildStage = ModelBaseComponent(objRevisions.objECAD.Boards(0).Vias, 0, boardOrientation, clsOptions.Instance.GetCADFeatureName(clsBaseComponent.ComponentType.WIRE), red, green, blue, saturation, True, False)
@@ -226,12 +226,12 @@ Partial Public Class frmCWMain
               Case 0
                 ShowFeedback(langStr(1540, CStr(nVias), False), 36)
               Case 1
-                ShowFeedback(langStr(1541, False), 7)
+                ShowFeedback(langStr(1541, False), ERR)
               Case 2
-                ShowFeedback(langStr(1542, False), 0)
+                ShowFeedback(langStr(1542, False), NORMAL)
                 objRevisions.BuildStage = eBuildStage.DoBoardOnly
               Case 3
-                ShowFeedback(langStr(39, False), 0)
+                ShowFeedback(langStr(39, False), NORMAL)
                 Return True
             End Select
 
@@ -242,7 +242,7 @@ Partial Public Class frmCWMain
 
           If nPads > 0 Then
 
-            ShowFeedback(langStr(4, CStr(nPads), False), 0)
+            ShowFeedback(langStr(4, CStr(nPads), False), NORMAL)
 
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.CWPAD, red, green, blue, saturation)
 
@@ -253,12 +253,12 @@ Partial Public Class frmCWMain
               Case 0
                 ShowFeedback(langStr(49, CStr(nPads), False), 20)
               Case 1
-                ShowFeedback(langStr(5, False), 7)
+                ShowFeedback(langStr(5, False), ERR)
               Case 2
-                ShowFeedback(langStr(53, False), 0)
+                ShowFeedback(langStr(53, False), NORMAL)
                 objRevisions.BuildStage = eBuildStage.DoBoardOnly
               Case 3
-                ShowFeedback(langStr(39, False), 0)
+                ShowFeedback(langStr(39, False), NORMAL)
                 Return True
             End Select
 
@@ -268,7 +268,7 @@ Partial Public Class frmCWMain
 
           If nTraces > 0 Then
 
-            ShowFeedback(langStr(10, nTraces, False), 0)
+            ShowFeedback(langStr(10, nTraces, False), NORMAL)
 
             clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.COPPER_TRACE, red, green, blue, saturation)
 
@@ -279,13 +279,13 @@ Partial Public Class frmCWMain
               Case 0
                 ShowFeedback(langStr(11, nTraces, False), 22)
               Case 1
-                ShowFeedback(langStr(12, nTraces, False), 7)
+                ShowFeedback(langStr(12, nTraces, False), ERR)
               Case 2
-                ShowFeedback(langStr(13, False), 0)
+                ShowFeedback(langStr(13, False), NORMAL)
                 clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.COPPER_TRACE, red, green, blue, saturation)
                 objRevisions.BuildStage = eBuildStage.DoBoardOnly
               Case 3
-                ShowFeedback(langStr(39, False), 0)
+                ShowFeedback(langStr(39, False), NORMAL)
                 Return True
             End Select
 
@@ -301,7 +301,7 @@ Partial Public Class frmCWMain
 
       If nComps > 0 Then
 
-        ShowFeedback(langStr(46, CStr(nComps), False), 0)
+        ShowFeedback(langStr(46, CStr(nComps), False), NORMAL)
 
         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.NON_PLATED_HOLE, red, green, blue, saturation)
 
@@ -313,12 +313,12 @@ Partial Public Class frmCWMain
           Case 0
             ShowFeedback(langStr(47, CStr(nComps), False), 6)
           Case 1
-            ShowFeedback(langStr(48, False), 7)
+            ShowFeedback(langStr(48, False), ERR)
           Case 2
-            ShowFeedback(langStr(7, False), 0)
+            ShowFeedback(langStr(7, False), NORMAL)
             objRevisions.BuildStage = eBuildStage.DoBoardOnly
           Case 3
-            ShowFeedback(langStr(39, False), 0)
+            ShowFeedback(langStr(39, False), NORMAL)
             Return True
         End Select
 
@@ -329,7 +329,7 @@ Partial Public Class frmCWMain
 
       If nComps > 0 Then
 
-        ShowFeedback(langStr(50, CStr(nComps), False), 0)
+        ShowFeedback(langStr(50, CStr(nComps), False), NORMAL)
 
         clsOptions.Instance.GetGeometryColour(False, clsBaseComponent.ComponentType.PLATED_HOLE, red, green, blue, saturation)
 
@@ -339,12 +339,12 @@ Partial Public Class frmCWMain
           Case 0
             ShowFeedback(langStr(51, CStr(nComps), False), 18)
           Case 1
-            ShowFeedback(langStr(52, False), 7)
+            ShowFeedback(langStr(52, False), ERR)
           Case 2
-            ShowFeedback(langStr(8, False), 0)
+            ShowFeedback(langStr(8, False), NORMAL)
             objRevisions.BuildStage = eBuildStage.DoBoardOnly
           Case 3
-            ShowFeedback(langStr(39, False), 0)
+            ShowFeedback(langStr(39, False), NORMAL)
             Return True
         End Select
 
@@ -359,7 +359,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(9, nComps, False), 0)
+          ShowFeedback(langStr(9, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -393,12 +393,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(99, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(100, False), 7)
+              ShowFeedback(langStr(100, False), ERR)
             Case 2
-              ShowFeedback(langStr(101, False), 0)
+              ShowFeedback(langStr(101, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -408,7 +408,7 @@ Partial Public Class frmCWMain
         nComps = objRevisions.objECAD.Boards(0).nCompKeepIns - objRevisions.objECAD.Boards(0).nFilteredCompKeepIns()
         If nComps > 0 Then
 
-          ShowFeedback(langStr(102, nComps, False), 0)
+          ShowFeedback(langStr(102, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -432,12 +432,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(103, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(104, False), 7)
+              ShowFeedback(langStr(104, False), ERR)
             Case 2
-              ShowFeedback(langStr(105, False), 0)
+              ShowFeedback(langStr(105, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
         End If
@@ -447,7 +447,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(106, nComps, False), 0)
+          ShowFeedback(langStr(106, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -471,12 +471,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(107, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(108, False), 7)
+              ShowFeedback(langStr(108, False), ERR)
             Case 2
-              ShowFeedback(langStr(109, False), 0)
+              ShowFeedback(langStr(109, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -487,7 +487,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(110, nComps, False), 0)
+          ShowFeedback(langStr(110, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -511,12 +511,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(111, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(112, False), 7)
+              ShowFeedback(langStr(112, False), ERR)
             Case 2
-              ShowFeedback(langStr(113, False), 0)
+              ShowFeedback(langStr(113, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
         End If
@@ -526,7 +526,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(114, nComps, False), 0)
+          ShowFeedback(langStr(114, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -550,12 +550,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(115, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(116, False), 7)
+              ShowFeedback(langStr(116, False), ERR)
             Case 2
-              ShowFeedback(langStr(117, False), 0)
+              ShowFeedback(langStr(117, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -566,7 +566,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(118, nComps, False), 0)
+          ShowFeedback(langStr(118, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -590,12 +590,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(119, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(120, nComps, False), 7)
+              ShowFeedback(langStr(120, nComps, False), ERR)
             Case 2
-              ShowFeedback(langStr(121, nComps, False), 0)
+              ShowFeedback(langStr(121, nComps, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -606,7 +606,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(122, nComps, False), 0)
+          ShowFeedback(langStr(122, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -630,12 +630,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(123, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(124, False), 7)
+              ShowFeedback(langStr(124, False), ERR)
             Case 2
-              ShowFeedback(langStr(125, False), 0)
+              ShowFeedback(langStr(125, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -646,7 +646,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(126, nComps, False), 0)
+          ShowFeedback(langStr(126, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -670,12 +670,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(127, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(128, False), 7)
+              ShowFeedback(langStr(128, False), ERR)
             Case 2
-              ShowFeedback(langStr(129, False), 0)
+              ShowFeedback(langStr(129, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -686,7 +686,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(130, nComps, False), 0)
+          ShowFeedback(langStr(130, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -710,12 +710,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(131, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(132, False), 7)
+              ShowFeedback(langStr(132, False), ERR)
             Case 2
-              ShowFeedback(langStr(133, False), 0)
+              ShowFeedback(langStr(133, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -726,7 +726,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(2707, nComps, False), 0)
+          ShowFeedback(langStr(2707, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -750,12 +750,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(2708, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(2709, False), 7)
+              ShowFeedback(langStr(2709, False), ERR)
             Case 2
-              ShowFeedback(langStr(2710, False), 0)
+              ShowFeedback(langStr(2710, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 
@@ -766,7 +766,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(1146, nComps, False), 0)
+          ShowFeedback(langStr(1146, nComps, False), NORMAL)
 
           BuildStage = 0
           ' Component groups are built with ModelKeepoutFeature, like keep-outs, and are also
@@ -789,12 +789,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(1147, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(1148, False), 7)
+              ShowFeedback(langStr(1148, False), ERR)
             Case 2
-              ShowFeedback(langStr(1149, False), 0)
+              ShowFeedback(langStr(1149, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
         End If
@@ -804,7 +804,7 @@ Partial Public Class frmCWMain
 
         If nComps > 0 Then
 
-          ShowFeedback(langStr(134, nComps, False), 0)
+          ShowFeedback(langStr(134, nComps, False), NORMAL)
 
           BuildStage = 0
 
@@ -828,12 +828,12 @@ Partial Public Class frmCWMain
             Case 0
               ShowFeedback(langStr(135, nComps, False), 19)
             Case 1
-              ShowFeedback(langStr(136, False), 7)
+              ShowFeedback(langStr(136, False), ERR)
             Case 2
-              ShowFeedback(langStr(137, False), 0)
+              ShowFeedback(langStr(137, False), NORMAL)
               objRevisions.BuildStage = eBuildStage.DoBoardOnly
             Case 3
-              ShowFeedback(langStr(39, False), 0)
+              ShowFeedback(langStr(39, False), NORMAL)
               Return True
           End Select
 

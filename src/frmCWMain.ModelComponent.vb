@@ -132,7 +132,7 @@ Partial Public Class frmCWMain
         'connector top level object, but when copying say a thermal property which exists as a symbol
         'attribute or property on the connector, we must add the property/attribute to all instances of 
         'the schematic symbol. 
-        Call cwOPTDEF.clsOptions.Instance.GetThermalPropertyOptions(ComponentIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.connector, _
+        Call cwOPTDEF.clsOptions.Instance.GetThermalPropertyOptions(ComponentIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.ConnectorComponent, _
                                                                     thermalPropNames, _
                                                                     thermalPropTypes, _
                                                                     thermalPropAttributes, _
@@ -402,8 +402,8 @@ Partial Public Class frmCWMain
             ' ArrayNo is zero-based but names are numbered from 1, so ArrayNo 0 gives the feature
             ' name followed by " 1".
             KeepoutName = cwOPTDEF.clsOptions.Instance.GetCADFeatureName(KeepoutIn.Type) + " " + CStr(ArrayNo + 1)
-            If (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.keepin) Or _
-                (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.keepout) Then
+            If (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.kRouteKeepin) Or _
+                (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.kRouteKeepout) Then
                 If KeepoutIn.RoutingLayersAsString <> "" Then
                     'Add the keepout's layer info to ensure it is unique in the name and so we can fix it later in code
                     KeepoutName = KeepoutName + "-" + KeepoutIn.RoutingLayersAsString
@@ -445,8 +445,8 @@ Partial Public Class frmCWMain
             cwOPTDEF.clsOptions.Instance.GetGeometryColour(False, KeepoutIn.Type, r, g, b, t)
 
             'model component keepout        
-            If (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.keepin) Or _
-                (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.keepout) Then
+            If (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.kRouteKeepin) Or _
+                (KeepoutIn.Type = cwUDTDEF.clsBaseComponent.ComponentType.kRouteKeepout) Then
                 'Add the keepout's layer info to ensure it is unique in the name and so we can fix it later in code
                 objCADInterface.ModelGeometry(KeepoutIn, 1, Orientation, cwOPTDEF.clsOptions.Instance.GetCADFeatureName(KeepoutIn.Type) + "-" + KeepoutIn.RoutingLayersAsString, r, g, b, t, False, "", "")
             Else

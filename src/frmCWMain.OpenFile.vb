@@ -119,12 +119,12 @@ Partial Public Class frmCWMain
 
                     Case ".idf" 'IDF 4
                         objWait.Show() : Application.DoEvents()
-                        objRevisions = GetECADObject(strFile, "", clsECADRevisions.eSourceFormat.IDF4, ErrorsFound, objErrors)
+                        objRevisions = GetECADObject(strFile, "", clsECADRevisions.eSourceFormat.IDF40, ErrorsFound, objErrors)
                         objWait.Close()
 
                     Case ".cwx" ' ECADModelWorks
                         objWait.Show() : Application.DoEvents()
-                        objRevisions = GetECADObject(strFile, "", clsECADRevisions.eSourceFormat.CWX, ErrorsFound, objErrors)
+                        objRevisions = GetECADObject(strFile, "", clsECADRevisions.eSourceFormat.UDT, ErrorsFound, objErrors)
                         objWait.Close()
 
                     Case ".idx", ".xml", ".idz" 'ProSTEP or archive.
@@ -132,7 +132,7 @@ Partial Public Class frmCWMain
                         objWait.Show() : Application.DoEvents()
                         ' EDMDMessagesProcessed comes back True when the import merged into the
                         ' data of an already open window.
-                        objRevisions = GetECADObject(strFile, "", clsECADRevisions.eSourceFormat.EDMD, ErrorsFound, objErrors, EDMDMessagesProcessed)
+                        objRevisions = GetECADObject(strFile, "", clsECADRevisions.eSourceFormat.EDMD200, ErrorsFound, objErrors, EDMDMessagesProcessed)
 
                         If Not (objRevisions Is Nothing) Then
                             If EDMDMessagesProcessed Then
@@ -177,7 +177,7 @@ Partial Public Class frmCWMain
                                     Success = False
                                 Else
                                     objWait.Show() : Application.DoEvents()
-                                    objRevisions = GetECADObject(strFile, strLibraryFile, clsECADRevisions.eSourceFormat.IDF3, ErrorsFound, objErrors)
+                                    objRevisions = GetECADObject(strFile, strLibraryFile, clsECADRevisions.eSourceFormat.IDF30, ErrorsFound, objErrors)
                                     objWait.Close()
                                 End If
                             ElseIf dlgAnswer = DialogResult.Cancel Then
@@ -188,7 +188,7 @@ Partial Public Class frmCWMain
                                 If (dlgAnswer = Windows.Forms.DialogResult.Yes) Then
                                     'Yes: open it without one.
                                     objWait.Show() : Application.DoEvents()
-                                    objRevisions = GetECADObject(strFile, strLibraryFile, clsECADRevisions.eSourceFormat.IDF3, ErrorsFound, objErrors)
+                                    objRevisions = GetECADObject(strFile, strLibraryFile, clsECADRevisions.eSourceFormat.IDF30, ErrorsFound, objErrors)
                                     objWait.Close()
                                 Else
                                     Success = False
@@ -198,7 +198,7 @@ Partial Public Class frmCWMain
                             End If
                         Else
                             objWait.Show() : Application.DoEvents()
-                            objRevisions = GetECADObject(strFile, strLibraryFile, clsECADRevisions.eSourceFormat.IDF3, ErrorsFound, objErrors)
+                            objRevisions = GetECADObject(strFile, strLibraryFile, clsECADRevisions.eSourceFormat.IDF30, ErrorsFound, objErrors)
                             objWait.Close()
                         End If
                 End Select
@@ -230,7 +230,7 @@ Partial Public Class frmCWMain
             ' Every format except PADS, and EDMD only when it has no path yet, stores the opened
             ' path on the newest revision. The GetChildWindowFrom... lookups later match windows
             ' against these paths.
-            If (Not (objRevisions.SourceFormat = clsECADRevisions.eSourceFormat.EDMD) Or objRevisions.ECADFilePath = "") _
+            If (Not (objRevisions.SourceFormat = clsECADRevisions.eSourceFormat.EDMD200) Or objRevisions.ECADFilePath = "") _
                         AndAlso objRevisions.SourceFormat <> clsECADRevisions.eSourceFormat.PADS Then
                 If objRevisions.nRevisions = 1 Then
                     objRevisions.Revisions(0).ECADFilePath = strFile
@@ -397,12 +397,12 @@ Partial Public Class frmCWMain
     End Sub
 
     ''' <summary>
-    ''' True for ProStep and both EDMD source formats.
+    ''' True for the three EDMD source formats.
     ''' </summary>
     Private Function IsSourceProstep(ByVal srcFormat As clsECADRevisions.eSourceFormat) As Boolean
-        Return (srcFormat = clsECADRevisions.eSourceFormat.ProStep _
-                    Or srcFormat = clsECADRevisions.eSourceFormat.EDMD _
-                    Or srcFormat = clsECADRevisions.eSourceFormat.EDMD_MODEL)
+        Return (srcFormat = clsECADRevisions.eSourceFormat.EDMD120 _
+                    Or srcFormat = clsECADRevisions.eSourceFormat.EDMD200 _
+                    Or srcFormat = clsECADRevisions.eSourceFormat.EDMD300)
     End Function
 
     ''' <summary>
@@ -535,12 +535,12 @@ Partial Public Class frmCWMain
         'board and component information for every recorded revision of the file.
 
         Select Case FileType
-            Case clsECADRevisions.eSourceFormat.CWX
+            Case clsECADRevisions.eSourceFormat.UDT
 
                 Dim Ser As New clsSerializer
                 objRevisions = Ser.DeserializeFromXML(BoardFile, ErrorsFound, objErrors) 'If you have it then return it
 
-            Case clsECADRevisions.eSourceFormat.IDF4
+            Case clsECADRevisions.eSourceFormat.IDF40
                 Dim objTranslateIDF4UDT As New clsIDF4UDT
                 objRevisions = objTranslateIDF4UDT.IDF4FiletoUDT(BoardFile, ErrorsFound, objErrors)
 
@@ -548,9 +548,9 @@ Partial Public Class frmCWMain
                 objRevisions = clsPADS.PADSFiletoUDT(BoardFile, ErrorsFound, objErrors, Not clsOptions.Instance.PADSSwapName)
 
 
-            Case clsECADRevisions.eSourceFormat.ProStep,
-                 clsECADRevisions.eSourceFormat.EDMD,
-                 clsECADRevisions.eSourceFormat.EDMD_MODEL
+            Case clsECADRevisions.eSourceFormat.EDMD120,
+                 clsECADRevisions.eSourceFormat.EDMD200,
+                 clsECADRevisions.eSourceFormat.EDMD300
 
                 ' A failed load must not hand back the previously opened board.
                 objRevisions = Nothing

@@ -42,7 +42,7 @@ Partial Public Class frmCWMain
     strProductObjBName = objCompare.GetobjBName
 
     'DISPLAY ON-SURFACE CHANGE DETAILS
-    If (tmpKeepout.Instances(0).Changed And clsInstance.InstanceChanged.Moved) = clsInstance.InstanceChanged.Moved Then
+    If (tmpKeepout.Instances(0).Changed And clsInstance.InstanceChanged.Changed) = clsInstance.InstanceChanged.Changed Then
       Dim Result As Windows.Forms.ListViewItem
       Result = New Windows.Forms.ListViewItem
       Result.Text = tmpKeepout.Name
@@ -191,7 +191,7 @@ Partial Public Class frmCWMain
     Dim blnSuccess As Boolean
 
     'Update all components
-    objRevisions.BuildStage = clsECADRevisions.eBuildStage.Comparing
+    objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD
       blnSuccess = UpdateAllComponents(objCompare.objResults)
       ' The external location is recorded only when the newest revision is owned by ECAD.
       If objRevisions.Revisions(objRevisions.Revisions.Length - 1).Owner = clsRevision.RevisionOwner.eECAD Then
@@ -590,8 +590,8 @@ Partial Public Class frmCWMain
       ClearProgress()
       ShowProgressBar(False)
     Else
-      ' The pane cannot be closed while a compare is running.
-      If objRevisions.BuildStage = clsECADRevisions.eBuildStage.Comparing Then
+      ' The pane cannot be closed while the model is being updated.
+      If objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD Then
         e.Cancel = True
       Else
         ClearProgress()
@@ -649,7 +649,7 @@ Partial Public Class frmCWMain
   End Sub
 
   Private Sub barCompare_Closing(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.BarClosingEventArgs) Handles barCompare.Closing
-    If objRevisions.BuildStage = clsECADRevisions.eBuildStage.Comparing Then
+    If objRevisions.BuildStage = clsECADRevisions.eBuildStage.BuildCAD Then
       e.Cancel = True
     Else
       ClearProgress()

@@ -329,23 +329,23 @@ Partial Public Class frmCWMain
     End Sub
 
     Private Sub btnComponents_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnComponents.Click
-        ShowFilters(objRevisions.objECAD, Component)
+        ShowFilters(objRevisions.objECAD, COMP_CMOS_CHIP)
     End Sub
 
     Private Sub btnNonPlated_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNonPlated.Click
-        ShowFilters(objRevisions.objECAD, NonPlatedHole)
+        ShowFilters(objRevisions.objECAD, NON_PLATED_HOLE)
     End Sub
 
     Private Sub btnPlated_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPlated.Click
-        ShowFilters(objRevisions.objECAD, PlatedHole)
+        ShowFilters(objRevisions.objECAD, PLATED_HOLE)
     End Sub
 
     Private Sub btnTraces_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnTraces.Click
-        ShowFilters(objRevisions.objECAD, cwUDTDEF.clsBaseComponent.ComponentType.Trace)
+        ShowFilters(objRevisions.objECAD, cwUDTDEF.clsBaseComponent.ComponentType.COPPER_TRACE)
     End Sub
 
     Private Sub btnPads_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPads.Click
-        ShowFilters(objRevisions.objECAD, cwUDTDEF.clsBaseComponent.ComponentType.Pad)
+        ShowFilters(objRevisions.objECAD, cwUDTDEF.clsBaseComponent.ComponentType.CWPAD)
     End Sub
 
     Private Sub btnFilledAreas_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnFilledAreas.Click
@@ -353,11 +353,11 @@ Partial Public Class frmCWMain
     End Sub
 
     Private Sub btnVias_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnVias.Click
-        ShowFilters(objRevisions.objECAD, cwUDTDEF.clsBaseComponent.ComponentType.Via)
+        ShowFilters(objRevisions.objECAD, cwUDTDEF.clsBaseComponent.ComponentType.WIRE)
     End Sub
 
     Private Sub btnOutlines_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOutlines.Click
-        ShowFilters(objRevisions.objECAD, Kepout)
+        ShowFilters(objRevisions.objECAD, clsCPTTypeBoardOutline)
     End Sub
 
     Private Sub btnNotes_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNotes.Click

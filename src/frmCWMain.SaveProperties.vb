@@ -308,7 +308,7 @@ Partial Public Class frmCWMain
                                     Select Case objRevisions.Revisions(myRevisionID - 1).objECAD.Boards(0).Components(myCptID - 1).Instances(myInstID - 1).Changed()
                                         Case clsInstance.InstanceChanged.ADDED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(474), LVL.error)
-                                        Case clsInstance.InstanceChanged.DELETED
+                                        Case clsInstance.InstanceChanged.Removed
                                             StatusMessage(cwLanguage.clsLanguage.langStr(475), LVL.error)
                                         Case clsInstance.InstanceChanged.FLAGGED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1394), LVL.error)
@@ -333,7 +333,7 @@ Partial Public Class frmCWMain
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1404), LVL.error)
-                                        Case clsInstance.InstanceChanged.DELETED
+                                        Case clsInstance.InstanceChanged.Removed
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1396), LVL.error)
                                         Case clsInstance.InstanceChanged.FLAGGED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1400), LVL.error)
@@ -371,7 +371,7 @@ Partial Public Class frmCWMain
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1405), LVL.error)
-                                        Case clsInstance.InstanceChanged.DELETED
+                                        Case clsInstance.InstanceChanged.Removed
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1397), LVL.error)
                                         Case clsInstance.InstanceChanged.FLAGGED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1401), LVL.error)
@@ -393,7 +393,7 @@ Partial Public Class frmCWMain
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1406), LVL.error)
-                                        Case clsInstance.InstanceChanged.DELETED
+                                        Case clsInstance.InstanceChanged.Removed
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1398), LVL.error)
                                         Case clsInstance.InstanceChanged.FLAGGED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1402), LVL.error)
@@ -415,7 +415,7 @@ Partial Public Class frmCWMain
                                     Select Case instance.Changed()
                                         Case clsInstance.InstanceChanged.ADDED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1407), LVL.error)
-                                        Case clsInstance.InstanceChanged.DELETED
+                                        Case clsInstance.InstanceChanged.Removed
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1399), LVL.error)
                                         Case clsInstance.InstanceChanged.FLAGGED
                                             StatusMessage(cwLanguage.clsLanguage.langStr(1403), LVL.error)

@@ -51,7 +51,7 @@ Partial Public Class frmCWMain
         ' The source format picks the EDMD3X or EDMD library. The matching boards array (boards3
         ' or boards1) is what the changes dialog receives below, so the two branches must stay
         ' paired.
-        If objRevisions.SourceFormat = clsECADRevisions.eSourceFormat.align_3x_idx Then
+        If objRevisions.SourceFormat = clsECADRevisions.eSourceFormat.EDMD300 Then
             revisions = EDMD3X.EDMDMain.GetRevisionsToBeSaved(sharedFolder, ".idx", objRevisions, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD3X.EDMDBase.AngularUnitsEnum.angunit_degree, cwOPTDEF.clsOptions.Instance.EDMDExportVersion, cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, boards3)
         Else
             revisions = EDMD.EDMDMain.GetRevisionsToBeSaved(sharedFolder, ".idx", objRevisions, EDMD.EDMDBase.UnitsEnumFromExportUnits(cwOPTDEF.clsOptions.Instance.EDMDExportUnits), EDMD.EDMDBase.AngularUnitsEnum.angunit_degree, cwOPTDEF.clsOptions.Instance.EDMDExportVersion, cwOPTDEF.clsOptions.Instance.GetEDMDDecimalDelimiter, cwOPTDEF.clsOptions.Instance.EDMDRotate, boards1)
@@ -60,7 +60,7 @@ Partial Public Class frmCWMain
             Exit Sub
         End If
         Dim frmChanges As frmEDMDChanges
-        If objRevisions.SourceFormat = clsECADRevisions.eSourceFormat.align_3x_idx Then
+        If objRevisions.SourceFormat = clsECADRevisions.eSourceFormat.EDMD300 Then
             frmChanges = New frmEDMDChanges(boards3, revisions)
         Else
             frmChanges = New frmEDMDChanges(boards1, revisions)
@@ -238,7 +238,7 @@ Partial Public Class frmCWMain
                     i += 1
                     If objRevisions.BuildStage <> clsECADRevisions.eBuildStage.BuildCAD Then Exit For
                 Next
-                objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
+                objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
                 Me.Cursor = Cursors.Default
                 ShowFeedback(langStr(1115), 8) 'update completed
             End If
@@ -260,7 +260,7 @@ Partial Public Class frmCWMain
         End If
         ' The assembly is rebuilt on every path, even when no row was selected.
         objCADInterface.RebuildAssembly()
-        objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
+        objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
         ProgressBarMessage("")
         Me.Cursor = Cursors.Default
     End Sub
@@ -320,12 +320,12 @@ Partial Public Class frmCWMain
                 lvResults.Columns(2).Width = lvResults.Width - 190
             End If
             objCADInterface.RebuildAssembly()
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
             ProgressBarMessage("")
             Me.Cursor = Cursors.Default
             UpdateAll = True
         Catch ex As Exception
-            objRevisions.BuildStage = clsECADRevisions.eBuildStage.NoBuildStage
+            objRevisions.BuildStage = clsECADRevisions.eBuildStage.Idle
             ProgressBarMessage("")
             Me.Cursor = Cursors.Default
             UpdateAll = False
@@ -386,9 +386,9 @@ Partial Public Class frmCWMain
                     Select Case objResultsIn.objECAD.Boards(0).Components(intCompIndex).Instances(intInstIndex).Changed
                         Case clsInstance.InstanceChanged.Added
                             item.SubItems(2).Text = langStr(1085)
-                        Case clsInstance.InstanceChanged.Moved
+                        Case clsInstance.InstanceChanged.Changed
                             item.SubItems(2).Text = langStr(1086)
-                        Case clsInstance.InstanceChanged.Deleted
+                        Case clsInstance.InstanceChanged.Removed
                             item.SubItems(2).Text = langStr(1087)
                     End Select
                     item.EnsureVisible()

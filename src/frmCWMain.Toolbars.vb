@@ -217,7 +217,7 @@ Partial Public Class frmCWMain
 
 
         'Check the status of the objRevisions.Revisions to determine if anything needs rebuilding
-        bAnyChanges = objRevisions.AnyChangesOfType(RevisionStatus.rvsRebuild, RevisionOwner.rvoECAD)
+        bAnyChanges = objRevisions.AnyChangesOfType(RevisionStatus.rvsRebuild, RevisionOwner.eECAD)
 
         Dim i As Integer
         Dim Ext As String

@@ -49,7 +49,7 @@ Partial Public Class frmCWMain
                         'RUN FUNCTIONS COMMON TO BOTH ProSTEP & MANUALLY KEYED INTO DESIGN
                         'UPDATE COMPONENT POSITIONS BASED ON ProSTEP FILE OR DESIGN INPUT
                         Select Case objResultsIn.objECAD.Boards(0).Components(X).Instances(J).Changed
-                            Case clsInstance.InstanceChanged.Location
+                            Case clsInstance.InstanceChanged.Changed
                                 'UPDATE COMPONENT POSITION
                                 Call objCADInterface.UpdateComponentPosition(objResultsIn.objECAD.Boards(0).Components(X), J, objRevisions.objECAD.Boards(0).Height, True, IsSourceProstep(objRevisions.SourceFormat))
                             Case clsInstance.InstanceChanged.Configuration
@@ -63,7 +63,7 @@ Partial Public Class frmCWMain
                                 Call ApplyComponentUpdate(objResultsIn.objECAD.Boards(0).Components(X), J)
                             Case clsInstance.InstanceChanged.Removed
                                 Call objCADInterface.DeleteComponentByRefDes(objResultsIn.objECAD.Boards(0).Components(X).Instances(J).RefDes)
-                            Case clsInstance.InstanceChanged.Height
+                            Case clsInstance.InstanceChanged.HeightChanged
                                 'CHANGE CONFIGURATION BY THE DIFFERENCE IN INSTANCE HEIGHT
                                 Dim dHeightChange As Double = objResultsIn.objECAD.Boards(0).Components(X).Instances(J).InstanceHeight - objResultsIn.objECAD.Boards(0).Components(X).Instances(J).dLocation.instanceHeight
                                 Call objCADInterface.ChangeConfigurationByRefDes(objResultsIn.objECAD.Boards(0).Components(X), J, dHeightChange)

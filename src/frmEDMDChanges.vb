@@ -173,7 +173,7 @@ Public Class frmEDMDChanges
                             ' other value leaves the node without an icon.
                             If rev.MessageType = "Change" Then
                                 Select Case inst.Changed
-                                    Case cwUDTDEF.clsInstance.InstanceChanged.Moved
+                                    Case cwUDTDEF.clsInstance.InstanceChanged.Changed
                                         tnChangeChild.Image = Me.ImageList1.Images(7)
                                     Case cwUDTDEF.clsInstance.InstanceChanged.Removed
                                         tnChangeChild.Image = Me.ImageList1.Images(9)
@@ -295,7 +295,7 @@ Public Class frmEDMDChanges
                             msg.Selectable = True
                             If rev.MessageType = "Change" Then
                                 Select Case inst.Changed
-                                    Case cwUDTDEF.clsInstance.InstanceChanged.Moved
+                                    Case cwUDTDEF.clsInstance.InstanceChanged.Changed
                                         tnChangeChild.Image = Me.ImageList1.Images(7)
                                     Case cwUDTDEF.clsInstance.InstanceChanged.Removed
                                         tnChangeChild.Image = Me.ImageList1.Images(9)

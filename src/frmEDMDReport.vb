@@ -41,8 +41,8 @@ Public Class frmEDMDReport
     Private Shared Function ChangeText(ByVal changed As clsInstance.InstanceChanged) As String
         Dim words As New List(Of String)
         If (changed And clsInstance.InstanceChanged.Added) <> 0 Then words.Add(langStr(1085))
-        If (changed And clsInstance.InstanceChanged.Moved) <> 0 Then words.Add(langStr(1086))
-        If (changed And clsInstance.InstanceChanged.Deleted) <> 0 Then words.Add(langStr(1087))
+        If (changed And clsInstance.InstanceChanged.Changed) <> 0 Then words.Add(langStr(1086))
+        If (changed And clsInstance.InstanceChanged.Removed) <> 0 Then words.Add(langStr(1087))
         If (changed And clsInstance.InstanceChanged.HeightChanged) <> 0 Then words.Add(langStr(3010))
         Return String.Join(", ", words)
     End Function

@@ -219,7 +219,7 @@ Public Class frmLoadErrors
 
                 ' Severity is checked for every entry, even one whose code matched no case and
                 ' added no item. One session-level entry makes the whole dialog critical.
-                If ErrorsIn(i).ErrorSeverity = clsImportError.enumSeverity.EROSession Then
+                If ErrorsIn(i).ErrorSeverity = clsImportError.enumSeverity.Critical Then
                     CriticalError = True
                 End If
             Next
@@ -391,7 +391,7 @@ Public Class frmLoadErrors
         End Try
     End Sub
 
-    Private Sub frmLoadError_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmLoadErrors_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Load runs when the form is first shown. View is disabled, then enabled again when the
         ' item SetMessage selected supports viewing.
         btnView.Enabled = False

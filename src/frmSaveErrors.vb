@@ -78,38 +78,38 @@ Public Class frmSaveErrors
 
                 ' A code with no Case here adds no row, but its severity is still checked below.
                 Select Case ErrorsIn(I).ErrorCode
-                    Case enumCodes.enumNoSurfaceFound
+                    Case enumCodes.ER1_PROGRAM_ABORTED
                         ' The "ER" tags are matched by string in lvErrors_SelectedIndexChanged and
                         ' btnView_Click. Renumbering them here changes which rows show picInfo or
                         ' open a viewer.
                         Call AddListItem(clsLanguage.langStr(197), "ER1")
-                    Case enumCodes.enumNoParentSurface
+                    Case enumCodes.ER2_NO_DATA
                         Call AddListItem(clsLanguage.langStr(198), "ER2")
-                    Case enumCodes.enumNoGeometry
+                    Case enumCodes.ER3_UNMATCHABLE_OUTLINE
                         Call AddListItem(clsLanguage.langStr(199), "ER3")
-                    Case enumCodes.enumToolSyntax
+                    Case enumCodes.ER4_UNROTATABLE_GEOMETRY
                         Call AddListItem(clsLanguage.langStr(200, ErrorsIn(I).ErrorLine.ToString), "ER4")
                         ' lErrorLine keeps only the last line number seen among ER4, ER5 and ER17.
                         ' A later entry overwrites an earlier one.
                         lErrorLine = ErrorsIn(I).ErrorLine
-                    Case enumCodes.enumIDFLayoutSyntax
+                    Case enumCodes.ER5_UNMIRRORABLE_GEOMETRY
                         Call AddListItem(clsLanguage.langStr(201, ErrorsIn(I).ErrorLine.ToString), "ER5")
                         lErrorLine = ErrorsIn(I).ErrorLine
-                    Case enumCodes.enumIDFLibrarySyntax
+                    Case enumCodes.ER6_UNIDENTIFIED_GEOMETRY
                         Call AddListItem(clsLanguage.langStr(202, ErrorsIn(I).ErrorLine.ToString, ErrorsIn(I).ErrorString), "ER6")
-                    Case enumCodes.enumNoV5
+                    Case enumCodes.ER7_NO_MODELS
                         Call AddListItem(clsLanguage.langStr(203), "ER7")
-                    Case enumCodes.enumNoImportLibrary
+                    Case enumCodes.ER8_NO_BOARD_MODEL
                         Call AddListItem(clsLanguage.langStr(204), "ER8")
-                    Case enumCodes.enumNoLayoutFileName
+                    Case enumCodes.ER9_NO_PART_MODELS
                         Call AddListItem(clsLanguage.langStr(205), "ER9")
-                    Case enumCodes.enumNoV5Font
+                    Case enumCodes.ER10_NO_PARTS
                         Call AddListItem(clsLanguage.langStr(206), "ER10")
-                    Case enumCodes.enumStroke2DNotInstalled
+                    Case enumCodes.ER11_BOARD_IDENTIFIED_BUT_ECAD_NOT
                         Call AddListItem(clsLanguage.langStr(207, ErrorsIn(I).ErrorString), "ER11")
-                    Case enumCodes.enumStroke3DNotInstalled
+                    Case enumCodes.ER12_BOARD_IDENTIFIED_BUT_LIB_NOT
                         Call AddListItem(clsLanguage.langStr(208, ErrorsIn(I).ErrorString), "ER12")
-                    Case enumCodes.enumCircuitWorksLayerNotFound
+                    Case enumCodes.ER13_COMPONENT_IDENTIFIED_BUT_ECAD_NOT
                         lStr = clsLanguage.langStr(209, ErrorsIn(I).ErrorString)
                         ' With an empty ErrorString, the message would hold two adjacent single
                         ' quotes with nothing between them. That pair is stripped out.
@@ -117,50 +117,50 @@ Public Class frmSaveErrors
                             lStr = Replace(lStr, "''", "")
                         End If
                         Call AddListItem(lStr, "ER13")
-                    Case enumCodes.enumCircuitWorksCopperRegionsCreationOffNotifier
+                    Case enumCodes.ER14_DEVICE_TYPE_NOT_FOUND
                         Call AddListItem(clsLanguage.langStr(210), "ER14")
-                    Case enumCodes.enumNoOutlines
+                    Case enumCodes.ER15_PROTOTYPICAL_PART_ERROR
                         Call AddListItem(clsLanguage.langStr(211, ErrorsIn(I).ErrorString), "ER15")
-                    Case enumCodes.enumNoCircleFound
+                    Case enumCodes.ER16_CELL_ERROR
                         Call AddListItem(clsLanguage.langStr(212, ErrorsIn(I).ErrorString), "ER16")
-                    Case enumCodes.enumIDFExportV2
+                    Case enumCodes.ER17_UNMIRRORABLE_AND_UNROTATABLE_GEOMETRY
                         Call AddListItem(clsLanguage.langStr(213, ErrorsIn(I).ErrorLine.ToString), "ER17")
                         lErrorLine = ErrorsIn(I).ErrorLine
-                    Case enumCodes.enumCopper
+                    Case enumCodes.ER18_BOARD_NOT_IN_IDF
                         Call AddListItem(clsLanguage.langStr(214, ErrorsIn(I).ErrorString), "ER18")
-                    Case enumCodes.enumPDF
+                    Case enumCodes.ER19_MATERIAL_CODE_NOT_HANDLED_RULE_1
                         Call AddListItem(clsLanguage.langStr(1063), "ER19")
-                    Case enumCodes.enumPDF_EPS
+                    Case enumCodes.ER20_MATERIAL_CODE_NOT_HANDLED_RULE_2
                         Call AddListItem(clsLanguage.langStr(1064), "ER20")
-                    Case enumCodes.enumPDF_BtnFilletCorner
+                    Case enumCodes.ER21_MULTIPLE_MATERIAL_CODES_FOUND_RULE_2
                         Call AddListItem(clsLanguage.langStr(1065), "ER21")
-                    Case enumCodes.enumPDF_BtnLines
+                    Case enumCodes.ER22_MULTIPLE_MATERIAL_CODES_FOUND
                         Call AddListItem(clsLanguage.langStr(1066), "ER22")
-                    Case enumCodes.enumPDF_BtnIDFFile
+                    Case enumCodes.ER23_COMPOUND_CIRCUIT_NOT_PROCESSED
                         Call AddListItem(clsLanguage.langStr(1067), "ER23")
-                    Case enumCodes.enumPDF_FinDirect
+                    Case enumCodes.ER24_COMPOUND_CIRCUIT_HAS_RULE
                         Call AddListItem(clsLanguage.langStr(1068), "ER24")
-                    Case enumCodes.enumPDF_FRMAttribute
+                    Case enumCodes.ER25_MORE_THAN_ONE_RULE_AVAILABLE
                         Call AddListItem(clsLanguage.langStr(1069, ErrorsIn(I).ErrorString), "ER25")
-                    Case enumCodes.enumCAMExport
+                    Case enumCodes.ER26_MORE_THAN_ONE_RULE_AVAILABLE_SEVERE
                         Call AddListItem(clsLanguage.langStr(1070, ErrorsIn(I).ErrorString), "ER26")
-                    Case enumCodes.enumCAMExportBoardOutline
+                    Case enumCodes.ER27_NO_RULES_AVAILABLE
                         Call AddListItem(clsLanguage.langStr(1071), "ER27")
-                    Case enumCodes.enumCAMExportTraceRegion
+                    Case enumCodes.ER28_MATERIAL_CODE_NO_MODEL_DEF
                         Call AddListItem(clsLanguage.langStr(1072), "ER28")
-                    Case enumCodes.enumCAMDrillExport
+                    Case enumCodes.ER29_ROTATION_BY_USER_BLOCKED
                         Call AddListItem(clsLanguage.langStr(1073), "ER29")
-                    Case enumCodes.enumCAM_Spec
+                    Case enumCodes.ER30_UNEXPECTED_ERROR
                         Call AddListItem(clsLanguage.langStr(1074), "ER30")
-                    Case enumCodes.enumCAM_InternalPlane
+                    Case enumCodes.ER31_NO_PURE_SHAPES
                         Call AddListItem(clsLanguage.langStr(1075), "ER31")
-                    Case enumCodes.enumCAM_DRC_NotInstalled
+                    Case enumCodes.ER32_PURE_SHAPES_NO_GOOD_MATCH
                         Call AddListItem(clsLanguage.langStr(1076, ErrorsIn(I).ErrorString), "ER32")
-                    Case enumCodes.enumCAM_DRC_Trace_Width
+                    Case enumCodes.ER33_NO_RULES_FOUND_PURE_SHAPE
                         Call AddListItem(clsLanguage.langStr(1077, ErrorsIn(I).ErrorString), "ER33")
-                    Case enumCodes.enumCAM_DRC_Via_Supported
+                    Case enumCodes.ER34_NO_VALID_DEVICE_TYPES
                         Call AddListItem(clsLanguage.langStr(1078), "ER34")
-                    Case enumCodes.enumCAM_DRC_Drill_Tool_Supported
+                    Case enumCodes.ER35_MULTIPLE_GEOS_WITHIN_GRAPHIC_BLOCK
                         Call AddListItem(clsLanguage.langStr(1079), "ER35")
                     Case enumCodes.enumFilletRadiusCleaned
                         Call AddListItem(clsLanguage.langStr(1284, ErrorsIn(I).ErrorString, ErrorsIn(I).ErrorString2), "ER36")
@@ -175,7 +175,7 @@ Public Class frmSaveErrors
                 End Select
                 ' A single critical entry anywhere in the array makes the whole dialog critical.
                 ' It is not reset by later warnings.
-                If ErrorsIn(I).ErrorSeverity = cwUDTDEF.clsImportError.enumSeverity.enumSevenerrCritical Then
+                If ErrorsIn(I).ErrorSeverity = cwUDTDEF.clsImportError.enumSeverity.Critical Then
                     CriticalError = True
                 End If
             Next
@@ -274,7 +274,7 @@ Public Class frmSaveErrors
         End Try
     End Sub
 
-    Private Sub frmLoadError_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSaveErrors_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 
@@ -300,7 +300,7 @@ Public Class frmSaveErrors
         End Try
     End Sub
 
-    Private Sub frmLoadErrors_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+    Private Sub frmSaveErrors_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' Keeps the single headerless column as wide as the list as the form resizes. The 2 pixels
         ' leave room so the row fits inside the list.
         Me.lvErrors.Columns(0).Width = Me.lvErrors.Width - 2

@@ -113,7 +113,7 @@ Public Class frmSummary
         End If
 
         ' Both path checks can fire for the same board, giving two rows and NoBoard = True.
-        If objECAD.Boards(0).Buildstatus <> cwUDTDEF.clsBaseComponent.enmBuildStatus.ebsUnknown Then
+        If objECAD.Boards(0).Buildstatus <> cwUDTDEF.clsBaseComponent.enmBuildStatus.CanBuild Then
             If objECAD.Boards(0).CADPath = "" Then
                 ' Input box for existing board part is empty.
                 AddListItem(clsLanguage.langStr(244), "BD1", 0)
@@ -167,8 +167,8 @@ Public Class frmSummary
                 bIssues = True
             End If
         End If
-        'resistors
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Resistor, n)
+        'route keep-ins
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kRouteKeepin, n)
         ' All component types below share OutlineWarning and text 259 and differ only in their
         ' tag. Each tag must appear in the 1424 case of lvWarnings_ItemSelectionChanged to get a
         ' description.
@@ -176,62 +176,62 @@ Public Class frmSummary
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "RI", 0)
             bIssues = True
         End If
-        'capacitors
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Capacitor, n)
+        'placement keep-ins
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kPlacementKeepin, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "CI", 0)
             bIssues = True
         End If
-        'rack
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Rack, n)
+        'route keep-outs
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kRouteKeepout, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "RK", 0)
             bIssues = True
         End If
-        'cooling
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Cooling, n)
+        'placement keep-outs
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kPlacementKeepout, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "CK", 0)
             bIssues = True
         End If
         'via
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Via, n)
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.WIRE, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "VK", 0)
             bIssues = True
         End If
-        'test
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Test, n)
+        'trace keep-outs
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kTraceKeepout, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "TK", 0)
             bIssues = True
         End If
-        'particle
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Particle, n)
+        'test-point keep-outs
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.TestPKeepOut, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "PK", 0)
             bIssues = True
         End If
-        'sink
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Sink, n)
+        'silkscreen keep-outs
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kSilkKeepout, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "SK", 0)
             bIssues = True
         End If
-        'heatsink
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Heatsink, n)
+        'hole keep-outs
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.HoleKeepOut, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "HK", 0)
             bIssues = True
         End If
         'other
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Other, n)
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kOtherOutline, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "OO", 0)
             bIssues = True
         End If
-        'Housing
-        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.Housing, n)
+        'component groups
+        i = objECAD.Boards(0).nComponentsOfType(cwUDTDEF.clsBaseComponent.ComponentType.kCompGroup, n)
         If i - n > clsOptions.Instance.OutlineWarning Then
             AddListItem(clsLanguage.langStr(259, ShortAppName, (i - n).ToString), "CG", 0)
             bIssues = True

@@ -1,6 +1,6 @@
 Namespace EDMD3X
     ' The schema 1.3 ("IDX 3.0") dialect: the EDMD classes, always writing schema 1.3 and reading into
-    ' sets of format EDMD_MODEL (= align_3x_idx), with the callers' own types for overload resolution.
+    ' sets of format EDMD300, with the callers' own types for overload resolution.
 
     Public MustInherit Class EDMDBase
         Inherits EDMD.EDMDBase
@@ -41,7 +41,7 @@ Namespace EDMD3X
 
         Friend Overrides ReadOnly Property Format As clsECADRevisions.eSourceFormat
             Get
-                Return clsECADRevisions.eSourceFormat.EDMD_MODEL
+                Return clsECADRevisions.eSourceFormat.EDMD300
             End Get
         End Property
 

@@ -58,7 +58,7 @@ Namespace EDMD
         Friend Overridable ReadOnly Property Format As clsECADRevisions.eSourceFormat
             Get
                 ' the IDX version read: schema 1.0 is IDX 1.2, 1.2 is IDX 2.0 (EDMD)
-                Return If(Schema = Namespaces.EDMDSchemaVersion.OneZero, clsECADRevisions.eSourceFormat.EDMD120, clsECADRevisions.eSourceFormat.EDMD)
+                Return If(Schema = Namespaces.EDMDSchemaVersion.OneZero, clsECADRevisions.eSourceFormat.EDMD120, clsECADRevisions.eSourceFormat.EDMD200)
             End Get
         End Property
 #End Region

@@ -311,7 +311,7 @@ Namespace EDMD
                 d.Xpos = n.Xpos - a.Xpos : d.Ypos = n.Ypos - a.Ypos : d.Zpos = n.Zpos - a.Zpos
                 d.Rotation = (n.Rotation - a.Rotation + 540) Mod 360 - 180
                 d.SideChanged = n.OnTop <> a.OnTop : d.OnTop = d.SideChanged AndAlso n.OnTop
-                If Not (Near(d.Xpos, 0) AndAlso Near(d.Ypos, 0) AndAlso Near(d.Zpos, 0) AndAlso Near(d.Rotation, 0) AndAlso Not d.SideChanged) Then f = IC.Moved
+                If Not (Near(d.Xpos, 0) AndAlso Near(d.Ypos, 0) AndAlso Near(d.Zpos, 0) AndAlso Near(d.Rotation, 0) AndAlso Not d.SideChanged) Then f = IC.Changed
                 Dim ea = If(a.InstanceHeight > 0, a.InstanceHeight, ac.Height), en = If(n.InstanceHeight > 0, n.InstanceHeight, nc.Height)
                 If Not Near(ea, en) Then f = f Or IC.HeightChanged : d.instanceHeight = ea + n.InstanceHeight - en
                 If Not SameText(ac.Name, nc.Name) OrElse Not SameText(ac.PartNumber, nc.PartNumber) OrElse (attr AndAlso f = 0) Then f = f Or IC.Configuration
@@ -320,15 +320,15 @@ Namespace EDMD
                 If Not Near(a.Height, n.Height) Then f = IC.HeightChanged
                 Dim pa = If(a.Shape.nExtrusions > 0, a.Shape.Extrusions(0).Points, Nothing), pn = If(n.Shape.nExtrusions > 0, n.Shape.Extrusions(0).Points, Nothing)
                 If If(pa?.Length, 0) <> If(pn?.Length, 0) Then
-                    f = f Or IC.Moved
+                    f = f Or IC.Changed
                 ElseIf pa IsNot Nothing Then
                     d.Xpos = pn(0).X - pa(0).X : d.Ypos = pn(0).Y - pa(0).Y
                     If pa.Where(Function(p, j) Not Near(pn(j).X - p.X, d.Xpos) OrElse Not Near(pn(j).Y - p.Y, d.Ypos)).Any() OrElse
-                       Not Near(d.Xpos, 0) OrElse Not Near(d.Ypos, 0) Then f = f Or IC.Moved
+                       Not Near(d.Xpos, 0) OrElse Not Near(d.Ypos, 0) Then f = f Or IC.Changed
                 End If
                 If attr AndAlso f = 0 AndAlso TypeOf o Is clsKeepout Then f = IC.FLAGGED
             End If
-            Return If(f = 0, IC.Moved, f)
+            Return If(f = 0, IC.Changed, f)
         End Function
 #End Region
     End Class

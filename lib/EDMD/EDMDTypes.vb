@@ -51,7 +51,7 @@ Namespace EDMD
         End Enum
 
         Public Enum AngularUnitsEnum
-            angunit_degree = 0 : Degrees = 0
+            angunit_degree = 0
         End Enum
 
         Friend Shared ReadOnly UnitNames() As String = {"UNIT_MM", "UNIT_INCH", "UNIT_MIL", "UNIT_CM", "UNIT_MICRON"}

@@ -159,11 +159,11 @@ Public Class clsLibrary
             If row Is Nothing Then
                 If addIfMissing AndAlso Not String.IsNullOrEmpty(cpt.CADPath) Then
                     WriteEntry(Nothing, cpt)
-                    cpt.Buildstatus = enmBuildStatus.BuildStatusLibrary
+                    cpt.Buildstatus = enmBuildStatus.CAD
                     dbUpdated = True
                     Return True
                 End If
-                If updateComponent AndAlso cpt.Buildstatus = enmBuildStatus.BuildStatusLibrary Then cpt.Buildstatus = enmBuildStatus.CanBuild
+                If updateComponent AndAlso cpt.Buildstatus = enmBuildStatus.CAD Then cpt.Buildstatus = enmBuildStatus.CanBuild
                 Return False
             End If
             cpt.ID = CStr(row("ID"))
@@ -180,7 +180,7 @@ Public Class clsLibrary
                     Dim p = line.Split({vbTab}, 2, StringSplitOptions.None)
                     If p.Length = 2 AndAlso cpt.GetProperty(p(0)) Is Nothing Then cpt.AddProperty(p(0), p(1))
                 Next
-                cpt.Buildstatus = enmBuildStatus.BuildStatusLibrary
+                cpt.Buildstatus = enmBuildStatus.CAD
             End If
             Return True
         End SyncLock

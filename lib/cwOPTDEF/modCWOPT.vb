@@ -9,14 +9,11 @@ Public Module cwConst
     Public Const WARNING As Integer = 37
     ''' <summary>The error image: always shown, and the tag WarnImportErrors looks for.</summary>
     Public Const ERR As Integer = 7
-    Public Const USERERR As Integer = 7
 End Module
 
 Public Module Enumerations
     ''' <summary>Feedback images of the build steps.</summary>
     Public Enum CWBuildOps As Integer
-        BuildNotesToAssy = 0
-        CWError = 7
         ' both are shown with text 1115 "update completed", like the other finished updates
         BuildResumed = 8
         BuildCancelledByVisFilter = 8

@@ -11,58 +11,56 @@ End Class
 <Serializable>
 Public Class clsBaseComponent
 
-    ''' <summary>Kinds of items. Aliases share a value; each keep-out list has its own value (see
+    ''' <summary>Kinds of items. Each keep-out list has its own value (see
     ''' clsBoard.ListCodes) because nComponentsOfType maps a value to one list.</summary>
     Public Enum ComponentType
-        COMP_BOARD = 1 : BOARD = 1 : ComponentType_Package = 1 : clsCPTTypeBoard = 1
+        COMP_BOARD = 1
         ' electrical part
-        COMP_CMOS_CHIP = 2 : SOIC = 2 : ComponentType_Part_Board = 2 : ActiveComponent = 2 : clsCPTTypeComponent = 2 : Component = 2
+        COMP_CMOS_CHIP = 2
         ' mechanical part
-        COMP_PCB_PART = 3 : VertComponent = 3 : ComponentType_Label = 3 : PassiveComponent = 3
-        ConnectorComponent = 4 : connector = 4 : clsCPTTypeConnector = 4
+        COMP_PCB_PART = 3
+        ConnectorComponent = 4
         ' outline-filter vocabulary (never an item type)
-        clsCPTTypeBoardOutline = 15 : Kepout = 15 : clsCPTTypeGenericComponent = 15 : clsCPTTypeICPackage = 15
-        clsCPTTypeHDWROD = 15 : clsCPTTypeHDWScrew = 15 : clsCPTTypeMicroHDWROD = 15 : clsCPTTypeMicroHDWSHO = 15
-        clsCPTTypeMicroHDWSCR = 15 : clsCPTTypeMicroHDWSCO = 15 : clsCPTTypeMicroHDWSCV = 15 : clsCPTTypeMicroHDWSCA = 15
+        clsCPTTypeBoardOutline = 15
         ' keep-out lists, in the order of clsBoard.ListCodes
-        kPlacementKeepout = 20 : COMP_COMPONENT_PLACEMENT_DEAD = 20 : Cooling = 20
-        kRouteKeepout = 21 : COMP_ROUTE_KEEPOUT = 21 : RouteKeepOut = 21 : keepout = 21 : Rack = 21
-        kViaKeepout = 22 : ViaKeepOut = 22 : COMP_VIA_PLACEMENT_OUTLINE = 22
-        kTraceKeepout = 23 : TraceKeepOut = 23 : COMP_KEEPOUT_POLYLINE = 23 : Test = 23
-        TestPKeepOut = 24 : Particle = 24
-        kSilkKeepout = 25 : SilkKeepOut = 25 : Sink = 25
-        HoleKeepOut = 26 : Heatsink = 26
+        kPlacementKeepout = 20
+        kRouteKeepout = 21
+        kViaKeepout = 22
+        kTraceKeepout = 23
+        TestPKeepOut = 24
+        kSilkKeepout = 25
+        HoleKeepOut = 26
         SoldermaskKeepOut = 27
-        kPlacementKeepin = 28 : COMP_SPECIAL_ZONE_OUTLINE = 28 : POSCluster = 28 : Capacitor = 28
-        kRouteKeepin = 29 : keepin = 29 : COMP_ROUTE_PLACEMENT_OUTLINE = 29 : Resistor = 29
-        kCompGroup = 30 : COMP_COMPONENT_COLLISION_OUTLINE = 30 : CIRCluster = 30 : Housing = 30
-        kOtherOutline = 31 : COMP_OUTLINE = 31 : Other = 31
+        kPlacementKeepin = 28
+        kRouteKeepin = 29
+        kCompGroup = 30
+        kOtherOutline = 31
         ' kinds no list holds
         COMP_BOARD_CENTERLINE = 40 : COMP_VIA = 41 : FiducialKeepOut = 42 : CIREcadLevel = 43
         ' copper and drilling (item types of the other lists; also option keys)
         LAY_TOP = 50 : LAY_BOTT = 51 : pin = 52
-        COPPER_TRACE = 53 : Trace = 53 : clsCPTTypeTrace = 53
-        WIRE = 54 : Via = 54 : clsCPTTypeVia = 54
-        filledArea = 55 : clsCPTTypeFilledArea = 55
-        CWPAD = 56 : Pad = 56 : clsCPTTypePad = 56
-        NON_PLATED_HOLE = 57 : NonPlatedHole = 57 : clsCPTTypeNonPlatedHole = 57
-        PLATED_HOLE = 58 : PlatedHole = 58 : clsCPTTypePlatedHole = 58
-        Annotation = 59 : clsCPTTypeNote = 59
+        COPPER_TRACE = 53
+        WIRE = 54
+        filledArea = 55
+        CWPAD = 56
+        NON_PLATED_HOLE = 57
+        PLATED_HOLE = 58
+        Annotation = 59
     End Enum
 
     ''' <summary>CanBuild (= new, also a library match whose part file is missing), CanRebuild (a part
     ''' exists), CAD (linked to a library part), Database (library entry without a part).</summary>
     Public Enum enmBuildStatus
-        CanBuild = 0 : BuildIt = 0 : ebsUnknown = 0 : BuildStatusUnknown = 0
-        CanRebuild = 1 : UpdateIt = 1
-        CAD = 2 : BuildStatusLibrary = 2 : BuildStatusOK = 2
+        CanBuild = 0
+        CanRebuild = 1
+        CAD = 2
         Database = 3
     End Enum
 
     ''' <summary>Orientation codes of the options: 0 not determined, 1 front Z+, 2 top Z+, 3 right Z+,
     ''' 4 front Z-, 5 top Z-, 6 right Z-.</summary>
     Public Enum ePCBOrientation As Byte
-        COMP_ORIENT_NOT_DETERMINED = 0 : COMP_ORIENT_ZERO = 0
+        COMP_ORIENT_NOT_DETERMINED = 0
         FrontZPlus = 1 : TopZPlus = 2 : RightZPlus = 3 : FrontZMinus = 4 : TopZMinus = 5 : RightZMinus = 6
     End Enum
 
@@ -89,19 +87,19 @@ Public Class clsBaseComponent
     ''' <summary>Sets the usual Type of each kind of item.</summary>
     Public Sub New()
         If TypeOf Me Is clsBoard Then
-            [Type] = ComponentType.BOARD
+            [Type] = ComponentType.COMP_BOARD
         ElseIf TypeOf Me Is clsComponent Then
             [Type] = ComponentType.COMP_CMOS_CHIP
         ElseIf TypeOf Me Is clsTrace Then
-            [Type] = ComponentType.Trace
+            [Type] = ComponentType.COPPER_TRACE
         ElseIf TypeOf Me Is clsPad Then
-            [Type] = ComponentType.Pad
+            [Type] = ComponentType.CWPAD
         ElseIf TypeOf Me Is clsFilledArea Then
             [Type] = ComponentType.filledArea
         ElseIf TypeOf Me Is clsNote Then
             [Type] = ComponentType.Annotation
         ElseIf TypeOf Me Is clsVia Then
-            [Type] = ComponentType.Via
+            [Type] = ComponentType.WIRE
         ElseIf TypeOf Me Is clsHole Then
             [Type] = ComponentType.NON_PLATED_HOLE
         End If
@@ -168,11 +166,11 @@ Public Class clsInstance
     <Flags>
     Public Enum InstanceChanged
         NoChange = 0
-        Changed = 1 : Moved = 1 : Location = 1 : LocationChanged = 1
-        Added = 2 : ctNew = 2
-        Removed = 4 : Deleted = 4 : ctDeleted = 4
+        Changed = 1
+        Added = 2
+        Removed = 4
         FLAGGED = 8
-        HeightChanged = 16 : Height = 16 : ctHeight = 16
+        HeightChanged = 16
         Configuration = 32
         Geometry = 64
     End Enum

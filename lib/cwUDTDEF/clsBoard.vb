@@ -198,14 +198,14 @@ Public Class clsBoard
     ''' <summary>The list that holds items of this type (a board type gives this board).</summary>
     Public Function ItemsOfType(ByVal type As ComponentType) As clsBaseComponent()
         Select Case type
-            Case ComponentType.BOARD : Return {Me}
+            Case ComponentType.COMP_BOARD : Return {Me}
             Case ComponentType.COMP_CMOS_CHIP, ComponentType.COMP_PCB_PART, ComponentType.ConnectorComponent : Return Components
-            Case ComponentType.Trace : Return Traces
-            Case ComponentType.Via : Return Vias
+            Case ComponentType.COPPER_TRACE : Return Traces
+            Case ComponentType.WIRE : Return Vias
             Case ComponentType.filledArea : Return FilledAreas
-            Case ComponentType.Pad : Return Pads
-            Case ComponentType.NonPlatedHole : Return NonPlatedHoles
-            Case ComponentType.PlatedHole : Return PlatedHoles
+            Case ComponentType.CWPAD : Return Pads
+            Case ComponentType.NON_PLATED_HOLE : Return NonPlatedHoles
+            Case ComponentType.PLATED_HOLE : Return PlatedHoles
             Case ComponentType.Annotation : Return Notes
         End Select
         Return KeepoutList(KeepoutCode(type))

@@ -178,10 +178,10 @@ Public Class clsCWCompare
         Dim bits As IC = 0, dx, dy As Double
         Dim d As New clsLocation
         If compareLocations AndAlso Not (skipEmpty AndAlso (ba.Shape.nExtrusions = 0 OrElse bb.Shape.nExtrusions = 0)) AndAlso ba.Shape.CompareTo(bb.Shape, dx, dy, False) <> 0 Then
-            bits = IC.LocationChanged : d.Xpos = dx : d.Ypos = dy
+            bits = IC.Changed : d.Xpos = dx : d.Ypos = dy
         End If
         If compareLocations AndAlso ba.nInstances > 0 AndAlso bb.nInstances > 0 AndAlso Not ba.Instances(0).SamePlace(bb.Instances(0)) Then
-            bits = IC.LocationChanged : SetDelta(d, ba.Instances(0), bb.Instances(0))
+            bits = IC.Changed : SetDelta(d, ba.Instances(0), bb.Instances(0))
         End If
         If Not (skipEmpty AndAlso (ba.Height = 0 OrElse bb.Height = 0)) AndAlso Not Near(ba.Height, bb.Height) Then bits = bits Or IC.HeightChanged
         If bits = 0 Then Return
@@ -201,11 +201,11 @@ Public Class clsCWCompare
     Private Shared Function KeepoutBits(ByVal ka As clsKeepout, ByVal kb As clsKeepout, ByVal d As clsLocation, ByVal compareLocations As Boolean) As IC
         Dim bits As IC = 0, dx, dy As Double
         Select Case ka.Shape.CompareTo(kb.Shape, dx, dy)
-            Case 1 : If compareLocations Then bits = IC.Moved : d.Xpos = dx : d.Ypos = dy
+            Case 1 : If compareLocations Then bits = IC.Changed : d.Xpos = dx : d.Ypos = dy
             Case 2 : bits = IC.FLAGGED
         End Select
         Dim ia = If(ka.nInstances > 0, ka.Instances(0), New clsInstance), ib = If(kb.nInstances > 0, kb.Instances(0), New clsInstance)
-        If compareLocations AndAlso Not ia.SamePlace(ib) Then bits = bits Or IC.Moved : SetDelta(d, ia, ib)
+        If compareLocations AndAlso Not ia.SamePlace(ib) Then bits = bits Or IC.Changed : SetDelta(d, ia, ib)
         If Not SameText(ka.RoutingLayersAsString, kb.RoutingLayersAsString) OrElse ka.BothSides <> kb.BothSides Then bits = bits Or IC.FLAGGED
         If Not Near(ka.Height, kb.Height) Then bits = bits Or IC.HeightChanged
         Return bits
@@ -250,7 +250,7 @@ Public Class clsCWCompare
             If compareLocations AndAlso Not ia.SamePlace(ib) Then
                 Dim d As New clsLocation
                 SetDelta(d, ia, ib)
-                AddInstance(rb, cb, ib, kv.Key, IC.Moved, d)
+                AddInstance(rb, cb, ib, kv.Key, IC.Changed, d)
             End If
             If Not Near(ia.InstanceHeight, ib.InstanceHeight) Then
                 Dim effA = If(ia.InstanceHeight > 0, ia.InstanceHeight, ca.Height), effB = If(ib.InstanceHeight > 0, ib.InstanceHeight, cb.Height)

@@ -260,7 +260,7 @@ Public Class clsSerializer
             Return r
         Catch ex As Exception
             ErrorsFound = True
-            clsImportError.AddError(objErrors, clsImportError.enumCodes.ER2_NO_DATA, clsImportError.enumSeverity.EROSession, 0,
+            clsImportError.AddError(objErrors, clsImportError.enumCodes.ER2_NO_DATA, clsImportError.enumSeverity.Critical, 0,
                                     path, If(ex.InnerException, ex).Message)
             Return Nothing
         End Try

@@ -79,7 +79,7 @@ Public Class clsUDTDEF
         If nBoards = 0 Then nBoards = 1
         Dim t = Boards(0), s = d.Boards(0)
         If s.nInstances > 0 Then
-            If (s.Instances(0).Changed And clsInstance.InstanceChanged.LocationChanged) <> 0 Then
+            If (s.Instances(0).Changed And clsInstance.InstanceChanged.Changed) <> 0 Then
                 t.Shape = DeepCopy(s.Shape)
                 If t.nInstances > 0 Then t.Instances(0).CopyPlaceFrom(s.Instances(0))
             End If
@@ -142,7 +142,7 @@ End Class
 <Serializable>
 Public Class clsRevision
     Public Enum RevisionStatus
-        None = 0 : rsNone = 0
+        None = 0
         Changed = 1
         Pending = 2
         rvsRebuild = 3
@@ -151,7 +151,7 @@ Public Class clsRevision
     End Enum
 
     Public Enum RevisionOwner
-        eECAD = 0 : rvoECAD = 0
+        eECAD = 0
         roSldWks = 1
     End Enum
 
@@ -221,22 +221,22 @@ End Class
 Public Class clsECADRevisions
     ''' <summary>Every EDMD value is at least EDMD120 (the revision tree depends on that).</summary>
     Public Enum eSourceFormat
-        UDT = 0 : CWX = 0
+        UDT = 0
         IDF20 = 1
-        IDF30 = 2 : IDF3 = 2
-        IDF40 = 3 : IDF4 = 3
+        IDF30 = 2
+        IDF40 = 3
         PADS = 4
-        EDMD120 = 5 : ProStep = 5
-        EDMD200 = 6 : EDMD = 6  ' ProStep, EDMD and EDMD_MODEL name the three IDX versions (IsSourceProstep)
-        EDMD300 = 7 : align_3x_idx = 7 : EDMD_MODEL = 7
+        EDMD120 = 5
+        EDMD200 = 6
+        EDMD300 = 7
     End Enum
 
     ''' <summary>0 idle, 1 building/comparing, 2 board only, 3 cancelled, 4 cancelled by the visibility filter.</summary>
     Public Enum eBuildStage As Byte
-        None = 0 : Idle = 0 : NoBuildStage = 0 : NothingInProgress = 0 : bsNoBuildStarted = 0
-        BuildCAD = 1 : bsCreatingModels = 1 : BUILDING = 1 : Models = 1 : Comparing = 1
+        Idle = 0
+        BuildCAD = 1
         DoBoardOnly = 2
-        Cancelling = 3 : bsComplete = 3
+        Cancelling = 3
         BuildCancelledByVisFilter = 4
         Saved = 5
     End Enum
@@ -394,46 +394,45 @@ Public Class clsHolesList
     Public listPlatedHoles As New List(Of clsHolesInfo)
 End Class
 
-''' <summary>A problem found by a reader or writer. Both naming sets of the codes share values
-''' (ERn = n); severity EROSession = enumSevenerrCritical discards the data.</summary>
+''' <summary>A problem found by a reader or writer (code ERn = n); severity Critical discards the data.</summary>
 <Serializable>
 Public Class clsImportError
     Public Enum enumCodes
-        ER1_PROGRAM_ABORTED = 1 : enumNoSurfaceFound = 1
-        ER2_NO_DATA = 2 : enumNoParentSurface = 2
-        ER3_UNMATCHABLE_OUTLINE = 3 : enumNoGeometry = 3
-        ER4_UNROTATABLE_GEOMETRY = 4 : enumToolSyntax = 4
-        ER5_UNMIRRORABLE_GEOMETRY = 5 : enumIDFLayoutSyntax = 5
-        ER6_UNIDENTIFIED_GEOMETRY = 6 : enumIDFLibrarySyntax = 6
-        ER7_NO_MODELS = 7 : enumNoV5 = 7
-        ER8_NO_BOARD_MODEL = 8 : enumNoImportLibrary = 8
-        ER9_NO_PART_MODELS = 9 : enumNoLayoutFileName = 9
-        ER10_NO_PARTS = 10 : enumNoV5Font = 10
-        ER11_BOARD_IDENTIFIED_BUT_ECAD_NOT = 11 : enumStroke2DNotInstalled = 11
-        ER12_BOARD_IDENTIFIED_BUT_LIB_NOT = 12 : enumStroke3DNotInstalled = 12
-        ER13_COMPONENT_IDENTIFIED_BUT_ECAD_NOT = 13 : enumCircuitWorksLayerNotFound = 13
-        ER14_DEVICE_TYPE_NOT_FOUND = 14 : enumCircuitWorksCopperRegionsCreationOffNotifier = 14
-        ER15_PROTOTYPICAL_PART_ERROR = 15 : enumNoOutlines = 15
-        ER16_CELL_ERROR = 16 : enumNoCircleFound = 16
-        ER17_UNMIRRORABLE_AND_UNROTATABLE_GEOMETRY = 17 : enumIDFExportV2 = 17
-        ER18_BOARD_NOT_IN_IDF = 18 : enumCopper = 18
-        ER19_MATERIAL_CODE_NOT_HANDLED_RULE_1 = 19 : enumPDF = 19
-        ER20_MATERIAL_CODE_NOT_HANDLED_RULE_2 = 20 : enumPDF_EPS = 20
-        ER21_MULTIPLE_MATERIAL_CODES_FOUND_RULE_2 = 21 : enumPDF_BtnFilletCorner = 21
-        ER22_MULTIPLE_MATERIAL_CODES_FOUND = 22 : enumPDF_BtnLines = 22
-        ER23_COMPOUND_CIRCUIT_NOT_PROCESSED = 23 : enumPDF_BtnIDFFile = 23
-        ER24_COMPOUND_CIRCUIT_HAS_RULE = 24 : enumPDF_FinDirect = 24
-        ER25_MORE_THAN_ONE_RULE_AVAILABLE = 25 : enumPDF_FRMAttribute = 25
-        ER26_MORE_THAN_ONE_RULE_AVAILABLE_SEVERE = 26 : enumCAMExport = 26
-        ER27_NO_RULES_AVAILABLE = 27 : enumCAMExportBoardOutline = 27
-        ER28_MATERIAL_CODE_NO_MODEL_DEF = 28 : enumCAMExportTraceRegion = 28
-        ER29_ROTATION_BY_USER_BLOCKED = 29 : enumCAMDrillExport = 29
-        ER30_UNEXPECTED_ERROR = 30 : enumCAM_Spec = 30
-        ER31_NO_PURE_SHAPES = 31 : enumCAM_InternalPlane = 31
-        ER32_PURE_SHAPES_NO_GOOD_MATCH = 32 : enumCAM_DRC_NotInstalled = 32
-        ER33_NO_RULES_FOUND_PURE_SHAPE = 33 : enumCAM_DRC_Trace_Width = 33
-        ER34_NO_VALID_DEVICE_TYPES = 34 : enumCAM_DRC_Via_Supported = 34
-        ER35_MULTIPLE_GEOS_WITHIN_GRAPHIC_BLOCK = 35 : enumCAM_DRC_Drill_Tool_Supported = 35
+        ER1_PROGRAM_ABORTED = 1
+        ER2_NO_DATA = 2
+        ER3_UNMATCHABLE_OUTLINE = 3
+        ER4_UNROTATABLE_GEOMETRY = 4
+        ER5_UNMIRRORABLE_GEOMETRY = 5
+        ER6_UNIDENTIFIED_GEOMETRY = 6
+        ER7_NO_MODELS = 7
+        ER8_NO_BOARD_MODEL = 8
+        ER9_NO_PART_MODELS = 9
+        ER10_NO_PARTS = 10
+        ER11_BOARD_IDENTIFIED_BUT_ECAD_NOT = 11
+        ER12_BOARD_IDENTIFIED_BUT_LIB_NOT = 12
+        ER13_COMPONENT_IDENTIFIED_BUT_ECAD_NOT = 13
+        ER14_DEVICE_TYPE_NOT_FOUND = 14
+        ER15_PROTOTYPICAL_PART_ERROR = 15
+        ER16_CELL_ERROR = 16
+        ER17_UNMIRRORABLE_AND_UNROTATABLE_GEOMETRY = 17
+        ER18_BOARD_NOT_IN_IDF = 18
+        ER19_MATERIAL_CODE_NOT_HANDLED_RULE_1 = 19
+        ER20_MATERIAL_CODE_NOT_HANDLED_RULE_2 = 20
+        ER21_MULTIPLE_MATERIAL_CODES_FOUND_RULE_2 = 21
+        ER22_MULTIPLE_MATERIAL_CODES_FOUND = 22
+        ER23_COMPOUND_CIRCUIT_NOT_PROCESSED = 23
+        ER24_COMPOUND_CIRCUIT_HAS_RULE = 24
+        ER25_MORE_THAN_ONE_RULE_AVAILABLE = 25
+        ER26_MORE_THAN_ONE_RULE_AVAILABLE_SEVERE = 26
+        ER27_NO_RULES_AVAILABLE = 27
+        ER28_MATERIAL_CODE_NO_MODEL_DEF = 28
+        ER29_ROTATION_BY_USER_BLOCKED = 29
+        ER30_UNEXPECTED_ERROR = 30
+        ER31_NO_PURE_SHAPES = 31
+        ER32_PURE_SHAPES_NO_GOOD_MATCH = 32
+        ER33_NO_RULES_FOUND_PURE_SHAPE = 33
+        ER34_NO_VALID_DEVICE_TYPES = 34
+        ER35_MULTIPLE_GEOS_WITHIN_GRAPHIC_BLOCK = 35
         enumFilletRadiusCleaned = 36
         enumLineTypeAdded = 37
         enumFilletRadiusInit = 38
@@ -448,7 +447,7 @@ Public Class clsImportError
     Public Enum enumSeverity
         Information = 0
         Warning = 1
-        Critical = 2 : EROSession = 2 : enumSevenerrCritical = 2
+        Critical = 2
     End Enum
 
     Public ErrorCode As enumCodes

@@ -312,10 +312,10 @@ Partial Public Class clsSWFunc
         If d Is Nothing OrElse Revisions Is Nothing Then Return 1
         Dim u = Revisions.objECAD, bd = u.Boards(0), o = Orient(bd.Orientation)
         Dim decals = useTracesDecal AndAlso AddTraceDecals(d)
-        Dim kinds = {Tuple.Create(CT.Trace, 10, 11, 22, If(decals, Nothing, CType(bd.Traces, clsBaseComponent()))),
-                     Tuple.Create(CT.Pad, 4, 49, 20, CType(bd.Pads, clsBaseComponent())),
+        Dim kinds = {Tuple.Create(CT.COPPER_TRACE, 10, 11, 22, If(decals, Nothing, CType(bd.Traces, clsBaseComponent()))),
+                     Tuple.Create(CT.CWPAD, 4, 49, 20, CType(bd.Pads, clsBaseComponent())),
                      Tuple.Create(CT.filledArea, 35, 36, 21, CType(bd.FilledAreas, clsBaseComponent())),
-                     Tuple.Create(CT.Via, 1539, 1540, 36, CType(bd.Vias, clsBaseComponent()))}
+                     Tuple.Create(CT.WIRE, 1539, 1540, 36, CType(bd.Vias, clsBaseComponent()))}
         For Each kd In kinds
             Dim items = If(kd.Item5, {}).Where(Function(x) Not x.IsFilteredOut).ToArray()
             If items.Length = 0 Then Continue For

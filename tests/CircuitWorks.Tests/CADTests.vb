@@ -36,7 +36,7 @@ Public Class CADTests
         Dim id = "", ids = "", names = ""
         Assert.True(sw.CreateCADPart())
         sw.CreateZOffsetPlane(1.6, "Top TOP")
-        Assert.True(sw.ModelGeometry(board, 2, 1, FeatureName(CT.BOARD), 0, 128, 0, 0, False, "", ""))
+        Assert.True(sw.ModelGeometry(board, 2, 1, FeatureName(CT.COMP_BOARD), 0, 128, 0, 0, False, "", ""))
         sw.InsertSketch(1, True)
         Dim h = board.NonPlatedHoles(0)
         Assert.True(sw.ModelGeometry(h, 0, 1, "", 0, 0, 0, 0, h.Xpos, h.Ypos, 0, False, False, ids, names))
@@ -47,7 +47,7 @@ Public Class CADTests
         board.CADPath = id
 
         Assert.True(sw.CreateCADPart())
-        Assert.True(sw.ModelGeometry(comp, 1, 1, FeatureName(CT.Component), 0, 0, 0, 0, False, "", ""))
+        Assert.True(sw.ModelGeometry(comp, 1, 1, FeatureName(CT.COMP_CMOS_CHIP), 0, 0, 0, 0, False, "", ""))
         sw.AddComponentConfigurations(comp)
         sw.AddCustomProperty("", "CW_Number", comp.PartNumber)
         sw.AddCustomProperty("", "CW_Name", comp.Name)
@@ -139,7 +139,7 @@ Public Class CADTests
         Dim changes As New clsBoard With {.Height = 2}
         changes.NewInstance().Changed = clsInstance.InstanceChanged.HeightChanged
         Assert.True(sw.UpdateBoardEntities(sw.GetBoardComponentName(Nothing), changes, board, ""))
-        changes.Instances(0).Changed = clsInstance.InstanceChanged.Moved
+        changes.Instances(0).Changed = clsInstance.InstanceChanged.Changed
         Assert.False(sw.UpdateBoardEntities(sw.GetBoardComponentName(Nothing), changes, board, ""))
         Dim b = Export()
         Assert.Equal({2.0, 0, 0}, {b.Height, Inst(b, "R1").Zpos, Inst(b, "R3").Zpos}.Select(Function(v) Math.Round(v, 6)))
@@ -163,12 +163,12 @@ Public Class CADTests
         sw.SetDecalImages(Path.Combine(dir, "PCB1_top.bmp"), Path.Combine(dir, "missing.bmp"))
         For Each useDecal In {False, True}
             Assert.True(sw.CreateCADPart())
-            sw.ModelGeometry(board, 2, 1, FeatureName(CT.BOARD), 0, 0, 0, 0, False, "", "")
+            sw.ModelGeometry(board, 2, 1, FeatureName(CT.COMP_BOARD), 0, 0, 0, 0, False, "", "")
             sw.useTracesDecal = useDecal
             Assert.NotEqual(3, sw.ModelTracesPads(revs, 0, 0, 0, 0, True, Nothing, Nothing, False))
-            sw.FindFeatureName(FeatureName(CT.Trace) & " TOP", found)
+            sw.FindFeatureName(FeatureName(CT.COPPER_TRACE) & " TOP", found)
             Assert.Equal(Not useDecal, found)
-            sw.FindFeatureName(FeatureName(CT.Pad) & " BOTTOM", found)
+            sw.FindFeatureName(FeatureName(CT.CWPAD) & " BOTTOM", found)
             Assert.True(found)
             Assert.Equal(If(useDecal, 1, 0), ActiveDoc().Extension.GetDecalsCount())
             sw.CloseActiveDoc(True)

@@ -57,7 +57,7 @@ Public Class EDMDTests
     ' A baseline written with the current data, opened as the ECAD side would open it.
     Private Function Baseline(ByVal revs As clsECADRevisions) As String
         Dim f = Path.Combine(mDir, "PCB1", "ECAD_baseline.idx")
-        Assert.True(EDMDMain.FromUDT("PCB1", revs, -1, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.Degrees, "MCADSYSTEM", 1, ".", False).Save(f, True, False, 1, ".", True))
+        Assert.True(EDMDMain.FromUDT("PCB1", revs, -1, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.angunit_degree, "MCADSYSTEM", 1, ".", False).Save(f, True, False, 1, ".", True))
         Return f
     End Function
 
@@ -70,7 +70,7 @@ Public Class EDMDTests
         Dim c = b.NewComponent(src.Name, src.PartNumber)
         c.Height = src.Height : c.Shape = src.Shape
         Dim i = c.NewInstance("R1")
-        i.Xpos = 12 : i.Ypos = 7 : i.Changed = IC.Moved
+        i.Xpos = 12 : i.Ypos = 7 : i.Changed = IC.Changed
         Dim msgs() As EDMDMain = Nothing
         Dim revs = EDMDMain.GetRevisionsToBeSaved(mDir, ".idx", mcad, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.angunit_degree, 1, ".", False, msgs)
         Assert.Equal({rev}, revs)
@@ -84,13 +84,13 @@ Public Class EDMDTests
     Public Sub BaselineWrittenAndReadBackIsTheSameBoard()
         Dim revs = NewBoard()
         Dim f = Path.Combine(mDir, "pcb1.idx")
-        Dim msg = EDMDMain.FromUDT("PCB1", revs, -1, EDMDBase.UnitsEnumFromExportUnits(1), EDMDBase.AngularUnitsEnum.Degrees, "MCADSYSTEM", 1, ",", False)
+        Dim msg = EDMDMain.FromUDT("PCB1", revs, -1, EDMDBase.UnitsEnumFromExportUnits(1), EDMDBase.AngularUnitsEnum.angunit_degree, "MCADSYSTEM", 1, ",", False)
         Assert.True(msg.Save(f, True, False, 1, ",", True))
         Dim errs() As clsImportError = Nothing
         Dim back = EDMDMain.ToUDTAll(f, ",", errs, Nothing, False, Nothing)
         Assert.Null(errs)
         AssertSameBoard(revs, back)
-        Assert.Equal(clsECADRevisions.eSourceFormat.EDMD, back.SourceFormat)
+        Assert.Equal(clsECADRevisions.eSourceFormat.EDMD200, back.SourceFormat)
         Assert.Equal("PCB1", back.BoardName)
         Assert.True(back.Revisions(0).synchronised)
         Assert.Equal(f, back.Revisions(0).ECADFilePath)
@@ -111,7 +111,7 @@ Public Class EDMDTests
         Assert.Same(ecad, Read(msg.fileName, ecad))
         Assert.Equal(2, ecad.nRevisions)
         Dim r1 = Inst(ecad.Revisions(1).objECAD.Boards(0), "R1")
-        Assert.Equal(IC.Moved, r1.Changed)
+        Assert.Equal(IC.Changed, r1.Changed)
         Assert.Equal(12, r1.Xpos, 6)
         Assert.Equal(2, r1.dLocation.Xpos, 6)
         Assert.Equal(7, r1.dLocation.Ypos, 6)
@@ -146,7 +146,7 @@ Public Class EDMDTests
     Public Sub IdzArchiveOfTheThreeXDialectRoundTrips()
         Dim revs = NewBoard()
         Dim f = Path.Combine(mDir, "pcb1.idz")
-        Assert.True(EDMD3X.EDMDMain.FromUDT("PCB1", revs, -1, EDMD3X.EDMDBase.UnitsEnum.unit_mm, EDMD3X.EDMDBase.AngularUnitsEnum.Degrees, "MCADSYSTEM", 2, ".", False, "").Save(f, True, False, 2, ".", True))
+        Assert.True(EDMD3X.EDMDMain.FromUDT("PCB1", revs, -1, EDMD3X.EDMDBase.UnitsEnum.unit_mm, EDMD3X.EDMDBase.AngularUnitsEnum.angunit_degree, "MCADSYSTEM", 2, ".", False, "").Save(f, True, False, 2, ".", True))
         Assert.Equal("PK", Text.Encoding.ASCII.GetString(File.ReadAllBytes(f), 0, 2))
         Assert.Equal(Namespaces.EDMDSchemaVersion.OneThree, SendInformation.GetEDMDVersion(f))
         Assert.True(EDMDMain.IsEDMDFile(f))
@@ -155,7 +155,7 @@ Public Class EDMDTests
         Assert.Equal(f, m.idzFileName)
         Dim back = EDMD3X.EDMDMain.ToUDTAll(f, ".", errs, m, False, Nothing)
         Assert.Null(errs)
-        Assert.Equal(clsECADRevisions.eSourceFormat.EDMD_MODEL, back.SourceFormat)
+        Assert.Equal(clsECADRevisions.eSourceFormat.EDMD300, back.SourceFormat)
         AssertSameBoard(revs, back)
     End Sub
 

@@ -152,9 +152,9 @@ Public Class IDFTests
     Public Sub FileWithoutHeaderGivesNothingWithCriticalEntry()
         Dim errs() As clsImportError = Nothing
         Assert.Null(Read3(Temp("n.emn", "not an idf file" & vbLf), "", errs))
-        Assert.Contains(errs, Function(x) x.ErrorSeverity = clsImportError.enumSeverity.EROSession)
+        Assert.Contains(errs, Function(x) x.ErrorSeverity = clsImportError.enumSeverity.Critical)
         Assert.Null(Read4(Temp("n.idf", "Board_Part (Name ""x"");"), errs))
-        Assert.Contains(errs, Function(x) x.ErrorSeverity = clsImportError.enumSeverity.EROSession)
+        Assert.Contains(errs, Function(x) x.ErrorSeverity = clsImportError.enumSeverity.Critical)
     End Sub
 
     <Fact>

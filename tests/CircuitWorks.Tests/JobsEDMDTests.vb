@@ -60,7 +60,7 @@ Public Class JobsEDMDTests
         With c.NewInstance("R1") : .Xpos = 10 : .Ypos = 10 : End With
         With c.NewInstance("R2") : .Xpos = 20 : .Ypos = 10 : End With
         Dim f = Path.Combine(mShared, board, name)
-        Assert.True(EDMDMain.FromUDT(board, revs, -1, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.Degrees, "ECADSYSTEM", 1, ".", False).Save(f, True, False, 1, ".", True))
+        Assert.True(EDMDMain.FromUDT(board, revs, -1, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.angunit_degree, "ECADSYSTEM", 1, ".", False).Save(f, True, False, 1, ".", True))
         Return f
     End Function
 
@@ -71,7 +71,7 @@ Public Class JobsEDMDTests
         rev.Owner = clsRevision.RevisionOwner.roSldWks
         Dim c = rev.objECAD.NewBoard(revs.BoardName).NewComponent(src.Name, src.PartNumber)
         c.Height = src.Height : c.Shape = src.Shape
-        With c.NewInstance("R1") : .Xpos = x : .Ypos = 10 : .Changed = clsInstance.InstanceChanged.Moved : End With
+        With c.NewInstance("R1") : .Xpos = x : .Ypos = 10 : .Changed = clsInstance.InstanceChanged.Changed : End With
     End Sub
 
     ' The ECAD side moves R1 to x 30 and R2 to x 40 on its baseline (or only R2, to r2) and writes the change message next to it as name.
@@ -82,7 +82,7 @@ Public Class JobsEDMDTests
         Dim c = ecad.Revisions(1).objECAD.Boards(0).Components(0)
         If r2 IsNot Nothing Then c.Instances = Nothing
         r2 = If(r2, {40.0, 10.0})
-        With c.NewInstance("R2") : .Xpos = r2(0) : .Ypos = r2(1) : .Changed = clsInstance.InstanceChanged.Moved : End With
+        With c.NewInstance("R2") : .Xpos = r2(0) : .Ypos = r2(1) : .Changed = clsInstance.InstanceChanged.Changed : End With
         Dim msgs() As EDMDMain = Nothing
         EDMDMain.GetRevisionsToBeSaved(mShared, ".idx", ecad, EDMDBase.UnitsEnum.unit_mm, EDMDBase.AngularUnitsEnum.angunit_degree, 1, ".", False, msgs)
         Dim f = Path.Combine(Path.GetDirectoryName(baseline), name)
@@ -176,7 +176,7 @@ Public Class JobsEDMDTests
             grid.EndEdit()      ' the user leaves the row: the entry is stored
             Application.DoEvents()
             Dim cpt = Child(frm).objRevisions.objECAD.Boards(0).Components(0)
-            Assert.Equal((clsBaseComponent.enmBuildStatus.BuildStatusLibrary, model), (cpt.Buildstatus, cpt.CADPath))
+            Assert.Equal((clsBaseComponent.enmBuildStatus.CAD, model), (cpt.Buildstatus, cpt.CADPath))
 
             ClickItem(frm, "btnLibrary")    ' the open window is brought forward
             Assert.Single(Application.OpenForms.OfType(Of cwLibrary.frmMain)())

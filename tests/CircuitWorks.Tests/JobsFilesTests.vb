@@ -63,7 +63,7 @@ Public Class JobsFilesTests
     Private Shared Function EdmdBoard(ByVal name As String) As String
         Dim file = Path.ChangeExtension(Board(name), ".idx"), d = clsOptions.Instance.GetEDMDDecimalDelimiter
         Dim revs = (New cwIDFUDT.clsIDFUDT).IDFFiletoUDT(Path.ChangeExtension(file, ".emn"), Path.ChangeExtension(file, ".emp"), False, Nothing)
-        Assert.True(EDMD.EDMDMain.FromUDT(name, revs, -1, EDMD.EDMDBase.UnitsEnum.unit_mm, EDMD.EDMDBase.AngularUnitsEnum.Degrees, "MCADSYSTEM", 1, d, False).Save(file, True, False, 1, d, True))
+        Assert.True(EDMD.EDMDMain.FromUDT(name, revs, -1, EDMD.EDMDBase.UnitsEnum.unit_mm, EDMD.EDMDBase.AngularUnitsEnum.angunit_degree, "MCADSYSTEM", 1, d, False).Save(file, True, False, 1, d, True))
         Return file
     End Function
 

@@ -31,7 +31,7 @@ Public Class JobsViewTests
     ' test-point keep-out TP1. With a change it is an EDMD board whose revision 1 moves R2 to (30, 10).
     Private Function OpenB1(ByVal frm As frmCWMain, Optional ByVal withChange As Boolean = False) As frmCWChild
         Dim revs As New clsECADRevisions With {.BoardName = "B1",
-            .SourceFormat = If(withChange, clsECADRevisions.eSourceFormat.EDMD120, clsECADRevisions.eSourceFormat.CWX)}
+            .SourceFormat = If(withChange, clsECADRevisions.eSourceFormat.EDMD120, clsECADRevisions.eSourceFormat.UDT)}
         revs.AddRevision()
         Dim b = revs.objECAD.NewBoard("B1")
         b.Height = 1.6
@@ -46,7 +46,7 @@ Public Class JobsViewTests
             Dim rev = revs.AddRevision()
             rev.EDMDChangeFile = "c1.idx"
             Dim i = NewR0805(rev.objECAD.NewBoard("B1")).NewInstance("R2")
-            i.Xpos = 30 : i.Ypos = 10 : i.Changed = clsInstance.InstanceChanged.Moved : i.dLocation.Xpos = 5
+            i.Xpos = 30 : i.Ypos = 10 : i.Changed = clsInstance.InstanceChanged.Changed : i.dLocation.Xpos = 5
         End If
         Dim file = Path.Combine(folder, Guid.NewGuid().ToString("N") & ".cwx")
         Assert.True(New clsSerializer().SerializeAsXML(file, revs))

@@ -35,7 +35,7 @@ Public Class LibraryTests
 
         Dim found = Part("r0805 ", "res-10k")      ' case and spaces do not matter
         Assert.True(store.IsComponentInLibrary(found, False, True, False, False))
-        Assert.Equal(("/models/r0805.sldprt", "0.6mm", enmBuildStatus.BuildStatusLibrary, c.ID),
+        Assert.Equal(("/models/r0805.sldprt", "0.6mm", enmBuildStatus.CAD, c.ID),
                      (found.CADPath, found.CADConfig, found.Buildstatus, found.ID))
 
         found.CADPath = "/models/r0805b.sldprt"
@@ -54,7 +54,7 @@ Public Class LibraryTests
         Assert.False(store.DeleteComponent(again.ID))
         Assert.True(Reload())
         Dim gone = Part()
-        gone.Buildstatus = enmBuildStatus.BuildStatusLibrary
+        gone.Buildstatus = enmBuildStatus.CAD
         Assert.False(store.IsComponentInLibrary(gone, False, True, False, False))
         Assert.Equal(enmBuildStatus.CanBuild, gone.Buildstatus)    ' no longer marked as having a model
         Assert.True(store.IsComponentInLibrary(Part("C0603", "CAP-1U"), False, False, False, False))

@@ -38,7 +38,7 @@ Public Class MessagingTests
         Dim o = b.Shape.AddExtrusion(, 1.6)
         o.AddPoint(0, 0) : o.AddPoint(50, 0) : o.AddPoint(50, 40) : o.AddPoint(0, 0)
         Dim f = Path.Combine(mShared, "PCB1", name)
-        Assert.True(EDMD.EDMDMain.FromUDT("PCB1", revs, -1, EDMD.EDMDBase.UnitsEnum.unit_mm, EDMD.EDMDBase.AngularUnitsEnum.Degrees,
+        Assert.True(EDMD.EDMDMain.FromUDT("PCB1", revs, -1, EDMD.EDMDBase.UnitsEnum.unit_mm, EDMD.EDMDBase.AngularUnitsEnum.angunit_degree,
                                            "ECADSYSTEM", 1, ".", False).Save(f, True, False, 1, ".", True))
         Return f
     End Function

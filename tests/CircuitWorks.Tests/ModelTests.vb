@@ -64,7 +64,7 @@ Public Class ModelTests
         Dim res = Compare(cmp, a, b)
         Dim rows = ResultRows(res)
         Assert.Equal({"R1", "R2", "R3", "R4"}, rows.Keys.OrderBy(Function(x) x).ToArray())
-        Assert.Equal(IC.Moved, rows("R1").Single().Item1)
+        Assert.Equal(IC.Changed, rows("R1").Single().Item1)
         Assert.Equal(IC.HeightChanged, rows("R2").Single().Item1)
         Assert.Equal(IC.Removed, rows("R3").Single().Item1)
         Assert.Equal(IC.Added, rows("R4").Single().Item1)
@@ -109,7 +109,7 @@ Public Class ModelTests
         b.objECAD.Layers(1).height = 0.07
         Dim res = Compare(cmp, a, b)
         Dim k = res.Boards(0).RouteKeepOuts.Single()
-        Assert.Equal(IC.Moved Or IC.HeightChanged, k.Instances(0).Changed)
+        Assert.Equal(IC.Changed Or IC.HeightChanged, k.Instances(0).Changed)
         Assert.Equal(3, k.Instances(0).dLocation.Xpos, 6)
         Assert.Equal("RK", k.TypeCode)
         Assert.Equal({IC.Added, IC.Removed}, res.Boards(0).NonPlatedHoles.Select(Function(x) x.Changed).OrderBy(Function(x) x).ToArray())
@@ -197,7 +197,7 @@ Public Class ModelTests
 
             Assert.Null(ser.DeserializeFromXML(Path.Combine(dir, "none.cwx"), bad, errs))
             Assert.True(bad)
-            Assert.Equal(clsImportError.enumSeverity.enumSevenerrCritical, errs.Single().ErrorSeverity)
+            Assert.Equal(clsImportError.enumSeverity.Critical, errs.Single().ErrorSeverity)
 
             ' .cwf: LoadRules flags the current format, LoadRulesFromEarlierFile the earlier (binary) one
             Dim rules As New clsRules
@@ -239,12 +239,12 @@ Public Class ModelTests
         Assert.Equal(30.0, Inst(revs, "R1").Ypos)
         Assert.Equal(10.0, revs.Revisions(0).objECAD.Boards(0).Components(0).Instances(0).Ypos)
         Assert.True(revs.AnyChangesOfType(clsRevision.RevisionStatus.Changed, clsRevision.RevisionOwner.roSldWks))
-        Assert.False(revs.AnyChangesOfType(clsRevision.RevisionStatus.Changed, clsRevision.RevisionOwner.rvoECAD))
+        Assert.False(revs.AnyChangesOfType(clsRevision.RevisionStatus.Changed, clsRevision.RevisionOwner.eECAD))
         Assert.Equal(clsInstance.RevisionStatus.Accepted, rev.objECAD.Boards(0).GetAllInstances().Single().Status)
 
         revs.UndoChange(1, False)
         Assert.Equal(10.0, Inst(revs, "R1").Ypos)
-        Assert.Equal(clsRevision.RevisionStatus.rsNone, rev.GetRevisionStatus())
+        Assert.Equal(clsRevision.RevisionStatus.None, rev.GetRevisionStatus())
 
         ' pending (CAD update running) becomes current once the update is done
         revs.AcceptRejectRevision(1, True, True, False, True, False)

@@ -179,7 +179,7 @@ COPPER_THICKNESS 1.4
         Dim info = pads.GetErrorInfo()
         Assert.Equal({"1 keep-outs RI", "1 holes"}, info.Select(Function(e) e.ErrorString))
         Assert.All(info, Sub(e) Assert.Equal(clsImportError.enumSeverity.Warning, e.ErrorSeverity))
-        Assert.Equal(clsImportError.enumCodes.enumIDFLibrarySyntax, info(0).ErrorCode)
+        Assert.Equal(clsImportError.enumCodes.ER6_UNIDENTIFIED_GEOMETRY, info(0).ErrorCode)
         ' a file that cannot be written: False and one more entry
         Assert.False(pads.ToFile(Path.Combine(Path.GetTempPath(), "no_such_dir", "x.asc")))
         Assert.Equal(3, pads.GetErrorInfo().Length)
@@ -198,7 +198,7 @@ COPPER_THICKNESS 1.4
         Assert.Equal(2, revs.objECAD.Boards(0).nTraces())
         ' not a PADS file: nothing, with a critical entry
         Assert.Null(Read(Temp("*PADS-LOGIC-V9.0*"), errs))
-        Assert.Equal(clsImportError.enumSeverity.EROSession, errs.Single().ErrorSeverity)
+        Assert.Equal(clsImportError.enumSeverity.Critical, errs.Single().ErrorSeverity)
     End Sub
 
 End Class

@@ -127,7 +127,7 @@ Public Class PreviewTests
         Dim revs = NewBoard(), rev = revs.AddRevision()
         Dim b = rev.objECAD.NewBoard("P"), c = b.NewComponent("SQ8", "PN")
         Square(c.Shape.AddExtrusion(, 1), 0, 0, 4, 4)
-        Dim i = c.NewInstance("U1") : i.Xpos = 50 : i.Ypos = 25 : i.Changed = clsInstance.InstanceChanged.Moved
+        Dim i = c.NewInstance("U1") : i.Xpos = 50 : i.Ypos = 25 : i.Changed = clsInstance.InstanceChanged.Changed
         i.dLocation.Xpos = 30 ' from (20, 25) to (50, 25)
         Dim p = Show(revs), board = p.Pixel(100, 60)
         p.DisplayedRevision = 3 ' Revisions(1)

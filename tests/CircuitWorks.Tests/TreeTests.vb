@@ -24,7 +24,7 @@ Public Class TreeTests
         Dim rev = revs.AddRevision()
         rev.EDMDChangeFile = file
         Dim i = rev.objECAD.NewBoard("B1").NewComponent("R0805", "RES-10K").NewInstance("R2")
-        i.Xpos = x2 : i.Changed = IC.Moved
+        i.Xpos = x2 : i.Changed = IC.Changed
     End Sub
 
     Private Shared Function R2x(ByVal revs As clsECADRevisions) As Double

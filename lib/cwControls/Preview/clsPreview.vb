@@ -834,7 +834,7 @@ Namespace cwPreviewCtl
             Dim b = Board()
             For i = 0 To b.nComponents - 1
                 For Each inst In If(b.Components(i).Instances, New clsInstance() {})
-                    If (inst.Changed And clsInstance.InstanceChanged.Moved) <> 0 AndAlso inst.dLocation IsNot Nothing Then mMoves(inst) = inst.dLocation
+                    If (inst.Changed And clsInstance.InstanceChanged.Changed) <> 0 AndAlso inst.dLocation IsNot Nothing Then mMoves(inst) = inst.dLocation
                 Next
             Next
             If mMoves.Count = 0 Then Return False

@@ -26,7 +26,7 @@ Namespace cwPADSUDT
                 w.Build(objRevisions, Units, swapName)
             Catch ex As Exception
                 w.failed = True
-                clsImportError.AddError(w.errs, EC.enumCAM_Spec, ES.Warning, 0, ex.Message)
+                clsImportError.AddError(w.errs, EC.ER30_UNEXPECTED_ERROR, ES.Warning, 0, ex.Message)
             End Try
             Return w
         End Function
@@ -37,7 +37,7 @@ Namespace cwPADSUDT
                 File.WriteAllText(FileName, String.Join(vbCrLf, Out) & vbCrLf)
                 Return True
             Catch ex As Exception
-                clsImportError.AddError(errs, EC.enumCAM_Spec, ES.Warning, 0, ex.Message)
+                clsImportError.AddError(errs, EC.ER30_UNEXPECTED_ERROR, ES.Warning, 0, ex.Message)
                 Return False
             End Try
         End Function
@@ -86,7 +86,7 @@ Namespace cwPADSUDT
                     Out.AddRange(Piece(e, If(boss, "CLOSED", "BRDCUT"), If(boss, "CIRCLE", "BRDCCO"), "0 0 0", False))
                 Next
             Else
-                clsImportError.AddError(errs, EC.enumNoImportLibrary, ES.Warning, 0, "")
+                clsImportError.AddError(errs, EC.ER8_NO_BOARD_MODEL, ES.Warning, 0, "")
             End If
             Dim letters As New Dictionary(Of String, String) From {{"CK", "P"}, {"RK", "R"}, {"VK", "V"}, {"TK", "C"}, {"PK", "T"}}
             Dim nk = 0
@@ -210,7 +210,7 @@ Namespace cwPADSUDT
         End Sub
 
         Private Sub Lost(n As Integer, what As String)
-            If n > 0 Then clsImportError.AddError(errs, EC.enumIDFLibrarySyntax, ES.Warning, 0, n & " " & what)
+            If n > 0 Then clsImportError.AddError(errs, EC.ER6_UNIDENTIFIED_GEOMETRY, ES.Warning, 0, n & " " & what)
         End Sub
 
         ''' <summary>Decal and part type names of a component (PADS names have no blanks).</summary>

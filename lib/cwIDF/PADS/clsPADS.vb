@@ -43,7 +43,7 @@ Namespace cwPADSUDT
             Try
                 revs = r.Run(FileName)
             Catch ex As Exception
-                clsImportError.AddError(r.Errs, EC.ER1_PROGRAM_ABORTED, ES.EROSession, 0, ex.Message)
+                clsImportError.AddError(r.Errs, EC.ER1_PROGRAM_ABORTED, ES.Critical, 0, ex.Message)
             End Try
             objErrors = r.Errs
             ErrorsFound = objErrors IsNot Nothing
@@ -115,7 +115,7 @@ Namespace cwPADSUDT
             k = Array.FindIndex(L, Function(s) s.Trim() <> "") + 1
             Dim m = Regex.Match(If(k > 0, L(k - 1), ""), "^\s*!PADS-(.+?)-V([\d.]+)-(\w+)", RegexOptions.IgnoreCase)
             If Not m.Success Then
-                clsImportError.AddError(Errs, EC.ER2_NO_DATA, ES.EROSession, 0, file)
+                clsImportError.AddError(Errs, EC.ER2_NO_DATA, ES.Critical, 0, file)
                 Return Nothing
             End If
             Dim u = UnitsEnum.MILS

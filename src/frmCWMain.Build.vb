@@ -23,7 +23,7 @@ Partial Public Class frmCWMain
 
         Try
 
-            objOverwriteForm.OverwriteStatus = 0
+            objOverwriteForm.OverwriteStatus = cwConstants.iOVERWRITE_GEOMETRY.None
 
             ' The build stage must be BuildCAD before any group is built, because BuildCADModels
             ' stops as soon as the stage differs. The Finally block resets it.

@@ -286,7 +286,7 @@ SkipComponent:
 #End Region
 
 #Region " Private Methods "
-    Private Sub frmCircuitWorks_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmCWMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         ' Skips saving when another handler has already cancelled the close, so settings are
         ' stored only when the window really goes away.

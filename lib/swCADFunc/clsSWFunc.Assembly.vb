@@ -213,8 +213,8 @@ Partial Public Class clsSWFunc
         Return f
     End Function
 
-    ''' <summary>Changes the board part in place where that is possible: a new thickness (the components on top move
-    ''' with the top face). Changed outlines, holes or keep-outs need the board rebuilt: False.</summary>
+    ''' <summary>Changes the board part in place where that is possible: a new thickness (the cut-outs go as deep, the keep-outs
+    ''' and components on top move with the top face). Changed outlines, holes or keep-outs need the board rebuilt: False.</summary>
     Public Function UpdateBoardEntities(ByVal AssemblyName As String, ByVal Changes As clsBoard, ByVal Current As clsBoard, ByVal ItemToUpdate As String) As Boolean
         Dim a = ActiveAssembly
         Dim bc = FindComp(a, AssemblyName)
@@ -226,9 +226,16 @@ Partial Public Class clsSWFunc
         If bits = 0 Then Return True
         Dim o As Integer, top As Double
         BoardFrame(a, o, top)
-        Dim body = BodyFeature(p), def = CType(body.GetDefinition(), ExtrudeFeatureData2)
-        def.SetDepth(True, Changes.Height * MM)
-        If Not body.ModifyDefinition(def, p, Nothing) OrElse Not SaveDoc(p, p.GetPathName()) Then Return False
+        ' as a rebuild at the new thickness: the body and the blind cuts through the board take the new depth, and
+        ' what starts on or above the top face (keep-outs, top copper) moves up with it
+        Dim body = BodyFeature(p), up = If(o > 3, -1, 1)
+        For Each f In Features(p).Where(Function(x) x.GetTypeName2() = "Extrusion" OrElse x.GetTypeName2() = "Cut").ToList()
+            Dim def = CType(f.GetDefinition(), ExtrudeFeatureData2)
+            If (f Is body OrElse f.GetTypeName2() = "Cut") AndAlso FeatureDepth(f) = top Then def.SetDepth(True, Changes.Height * MM)
+            If def.FromOffsetDistance / MM * If(def.FromOffsetReverse, -up, up) >= top - 0.000001 Then def.FromOffsetDistance += (Changes.Height - top) * MM
+            If Not f.ModifyDefinition(def, p, Nothing) Then Return False
+        Next
+        If Not SaveDoc(p, p.GetPathName()) Then Return False
         For Each c In Comps(a).Where(Function(x) x IsNot bc)
             Dim inst = ReadInstance(c, o, top)
             If inst.OnTop Then MoveTo(c, inst, o, Changes.Height)

@@ -51,7 +51,8 @@ Namespace SldWorks
         ' Only extrusions and cuts have a definition here.
         Public Function GetDefinition() As Object
             If TypeName <> "Extrusion" AndAlso TypeName <> "Cut" Then Return Nothing
-            Return New ExtrudeFeatureData2 With {.Depth = CurrentDepth(), .EndCondition = EndCondition, .ReverseDirection = Reverse}
+            Return New ExtrudeFeatureData2 With {.Depth = CurrentDepth(), .EndCondition = EndCondition, .ReverseDirection = Reverse,
+                .FromOffsetDistance = Math.Abs(StartOffset), .FromOffsetReverse = StartOffset < 0}
         End Function
 
         Public Function ModifyDefinition(Definition As Object, TopDoc As Object, Component As Object) As Boolean
@@ -59,6 +60,8 @@ Namespace SldWorks
             If x Is Nothing OrElse GetDefinition() Is Nothing Then Return False
             ConfigDepths(Doc.ActiveConfig) = x.Depth
             Reverse = x.ReverseDirection
+            ' the offset counts only for a feature that starts at one (swStartOffset), not on its sketch plane
+            If StartOffset <> 0 Then StartOffset = If(x.FromOffsetReverse, -1, 1) * x.FromOffsetDistance
             Return True
         End Function
 
@@ -102,6 +105,8 @@ Namespace SldWorks
         Friend Depth As Double, EndCondition As Integer
 
         Public Property ReverseDirection As Boolean
+        Public Property FromOffsetDistance As Double
+        Public Property FromOffsetReverse As Boolean
 
         Public Function GetDepth(Forward As Boolean) As Double
             Return If(Forward, Depth, 0)

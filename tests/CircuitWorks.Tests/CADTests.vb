@@ -12,13 +12,14 @@ Public Class CADTests
     Private ReadOnly revs As New clsECADRevisions With {.BoardName = "PCB1"}
     Private ReadOnly board As clsBoard, comp As clsComponent
 
-    ' A 100 x 80 x 1.6 mm board with a round cut-out and a 3 mm hole; R0805 (0.6 mm) as R1 on top, R2 below, 1 mm high.
+    ' A 100 x 80 x 1.6 mm board with a round cut-out (as deep as the board, as read from IDF) and a 3 mm hole; R0805
+    ' (0.6 mm) as R1 on top, R2 below, 1 mm high. Build adds a 1 mm placement keep-out on the board's top face.
     Public Sub New()
         revs.AddRevision()
         board = revs.objECAD.NewBoard("PCB1")
         board.Height = 1.6 : board.Orientation = clsBaseComponent.ePCBOrientation.FrontZPlus
         Rect(board.Shape.AddExtrusion(, 1.6), 0, 0, 100, 80)
-        board.Shape.AddCircle(50, 40, 5, clsExtrusion.enmExtrudeType.CUT)
+        board.Shape.AddCircle(50, 40, 5, clsExtrusion.enmExtrudeType.CUT, 1.6)
         board.AddHole(New clsHole(5, 5, 3, False))
         comp = board.NewComponent("R0805", "RES-10K")
         comp.Height = 0.6 : comp.Orientation = clsBaseComponent.ePCBOrientation.FrontZPlus
@@ -37,6 +38,9 @@ Public Class CADTests
         Assert.True(sw.CreateCADPart())
         sw.CreateZOffsetPlane(1.6, "Top TOP")
         Assert.True(sw.ModelGeometry(board, 2, 1, FeatureName(CT.COMP_BOARD), 0, 128, 0, 0, False, "", ""))
+        Dim ko As New clsKeepout With {.Height = 1}
+        Rect(ko.Shape.AddExtrusion(), 60, 60, 70, 70)
+        Assert.True(sw.ModelGeometry(ko, 1, 1, "Placement Keepout 1", 0, 0, 0, 0, False, "", ""))
         sw.InsertSketch(1, True)
         Dim h = board.NonPlatedHoles(0)
         Assert.True(sw.ModelGeometry(h, 0, 1, "", 0, 0, 0, 0, h.Xpos, h.Ypos, 0, False, False, ids, names))
@@ -144,6 +148,10 @@ Public Class CADTests
         Dim b = Export()
         Assert.Equal({2.0, 0, 0}, {b.Height, Inst(b, "R1").Zpos, Inst(b, "R3").Zpos}.Select(Function(v) Math.Round(v, 6)))
         Assert.Null(Inst(b, "R2"))
+        ' the cut-out goes through the thicker board and the keep-out stands on its top face, as after a rebuild
+        Assert.Equal(2.0, b.Shape.Extrusions(1).Depth)
+        Dim keepout = XDocument.Load(Path.Combine(dir, "PCB1.sldprt")).Root.<Feature>.Single(Function(e) e.@name = "Placement Keepout 1")
+        Assert.Equal(0.002, Math.Round(CDbl(keepout.Attribute("startOffset")), 9))
         Assert.Equal({30.0, 20, 180, 1}, {Inst(b, "R1").Xpos, Inst(b, "R1").Ypos, Inst(b, "R1").Rotation, Inst(b, "R1").InstanceHeight}.Select(Function(v) Math.Round(v, 6)))
         Assert.Equal({70.0, 10}, {Inst(b, "R3").Xpos, Inst(b, "R3").Ypos}.Select(Function(v) Math.Round(v, 6)))
         Assert.StartsWith("PCB1-", sw.GetBoardComponentName(Nothing))

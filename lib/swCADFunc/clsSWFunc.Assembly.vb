@@ -231,9 +231,11 @@ Partial Public Class clsSWFunc
         Dim body = BodyFeature(p), up = If(o > 3, -1, 1)
         For Each f In Features(p).Where(Function(x) x.GetTypeName2() = "Extrusion" OrElse x.GetTypeName2() = "Cut").ToList()
             Dim def = CType(f.GetDefinition(), ExtrudeFeatureData2)
-            If (f Is body OrElse f.GetTypeName2() = "Cut") AndAlso FeatureDepth(f) = top Then def.SetDepth(True, Changes.Height * MM)
-            If def.FromOffsetDistance / MM * If(def.FromOffsetReverse, -up, up) >= top - 0.000001 Then def.FromOffsetDistance += (Changes.Height - top) * MM
-            If Not f.ModifyDefinition(def, p, Nothing) Then Return False
+            Dim deeper = (f Is body OrElse f.GetTypeName2() = "Cut") AndAlso FeatureDepth(f) = top
+            Dim higher = def.FromOffsetDistance / MM * If(def.FromOffsetReverse, -up, up) >= top - 0.000001
+            If deeper Then def.SetDepth(True, Changes.Height * MM)
+            If higher Then def.FromOffsetDistance += (Changes.Height - top) * MM
+            If (deeper OrElse higher) AndAlso Not f.ModifyDefinition(def, p, Nothing) Then Return False
         Next
         If Not SaveDoc(p, p.GetPathName()) Then Return False
         For Each c In Comps(a).Where(Function(x) x IsNot bc)
